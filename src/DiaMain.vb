@@ -16,6 +16,24 @@ Public Structure CellLoc
 End Structure
 
 ''' <summary>
+''' Facing numbers (0 = south-west, then clockwise) and the MonAction values that the monster code
+''' names.
+''' </summary>
+Public Enum GameConsts As Byte
+    FaceSW = 0
+    FaceW = 1
+    FaceNW = 2
+    FaceN = 3
+    FaceNE = 4
+    FaceE = 5
+    FaceSE = 6
+    FaceS = 7
+    MonPrepare = 2
+    MonDeath = 4
+    MonHitTaken = 6
+End Enum
+
+''' <summary>
 ''' Progress that SaveGameVars writes as one comma-separated line. The file order is not the
 ''' declaration order: Map13No–Map16No come after the portal fields, and the quests follow.
 ''' LoadGameVars must read the same order.
@@ -882,6 +900,171 @@ Public Sub TalkClick(ByVal x As Integer, ByVal y As Integer)
         End If
     End If
 End Sub
+
+''' <summary>
+''' Map taps in town. The townspeople stand at fixed cells, listed in PerTalk order 0–7; the
+''' wounded townsman (PerTalk 8) stands at (27, 6) while ButcherQuest is 1.
+''' </summary>
+Public Sub TownClick(ByVal x As Short, ByVal y As Short)
+    If LevelUpClick(x, y) Then Exit Sub
+    Dim c As CellLoc = ClickCell(x, y)
+    Dim MapX As Short = GameVars.ScrLhsX + c.x
+    Dim MapY As Short = GameVars.ScrTopY + c.y
+    Dim TownX() As Short = {11, 11, 11, 7, 5, 1, 28, 18}
+    Dim TownY() As Short = {19, 14, 23, 24, 20, 26, 30, 2}
+    For i As SByte = 0 To 7
+        If MapX = TownX(i) And MapY = TownY(i) Then
+            TalkCounter = 0
+            TalkAction = 0
+            PerTalk = i
+            ' A pending quest step is spoken at once, through its quest speaker's Case in TalkClick.
+            If i = 0 And (GameVars.LeoricQuest = 1 Or GameVars.LeoricQuest = 9 Or (GameVars.OgdenQuest = 1 And GameVars.BeenChurch) Or GameVars.OgdenQuest = 9) Then
+                QuestTalk(10)
+            ElseIf i = 2 And (GameVars.RockQuest = 2 Or GameVars.RockQuest = 9) Then
+                QuestTalk(13)
+            ElseIf i = 4 And (GameVars.WaterQuest = 1 Or GameVars.WaterQuest = 9) Then
+                QuestTalk(9)
+            ElseIf (i = 4 And GameVars.MushroomQuest = 7 And InInv("Demon's Brain")) Or (i = 6 And ((GameVars.MushroomQuest = 2 And InInv("Fungal Tome")) Or (GameVars.MushroomQuest = 5 And InInv("Giant Mushroom")) Or (GameVars.MushroomQuest = 8 And InInv("Spectral Elixir")))) Then
+                QuestTalk(18)
+            Else
+                TownMeetSound(i)
+            End If
+            DrawMain(1)
+            Exit Sub
+        End If
+    Next
+    If MapX = 27 And MapY = 6 And GameVars.ButcherQuest = 1 Then
+        GameVars.ButcherQuest = 2
+        TalkCounter = 0
+        QuestTalk(8)
+        DrawMain(1)
+    ElseIf Not PickUpItem(MapX, MapY) Then
+        GameVars.DestX = c.x
+        GameVars.DestY = c.y
+    End If
+End Sub
+
+''' <summary>
+''' Map taps in the dungeon: quest speakers, then spells, attacks, adjacent items and objects, and
+''' otherwise a walk to the tapped cell.
+''' </summary>
+Public Sub MainClick(ByVal x As Short, ByVal y As Short)
+    If LevelUpClick(x, y) Then Exit Sub
+    Dim c As CellLoc = ClickCell(x, y)
+    If GameVars.LevelNo = 33 Then
+        If Not GharbadClick(c.x, c.y) Then Exit Sub
+    ElseIf GameVars.LevelNo = 34 Then
+        If Not OgdenClick(c.x, c.y) Then Exit Sub
+    ElseIf GameVars.LevelNo = 38 Then
+        If Not ZharClick(c.x, c.y) Then Exit Sub
+    End If
+    Dim MapX As Short = GameVars.ScrLhsX + c.x
+    Dim MapY As Short = GameVars.ScrTopY + c.y
+    If MapX >= 0 And MapY >= 0 And MapX <= 31 And MapY <= 31 Then WriteMonsterInfo(MapX, MapY)
+    GameVars.RangedX = x
+    GameVars.RangedY = y
+    Dim Adjacent As Boolean = IsAdjacent(GameVars.ScrLhsX + GameVars.CharX, GameVars.ScrTopY + GameVars.CharY, MapX, MapY)
+    If (Diablo.SpellOnly And ActiveSpell <> -1) Or Diablo.SwingOnly Then
+        FaceCell(c)
+        If Not Diablo.SwingOnly Then
+            CharActCounter = 0
+            CharAction = 4
+        End If
+    ElseIf GetMapSquare(MapX, MapY).HasMonster Then
+        If CharVar.IsRanged Or Adjacent Then
+            FaceCell(c)
+            CharActCounter = 0
+            CharAction = 3
+        Else
+            GameVars.DestX = c.x
+            GameVars.DestY = c.y
+        End If
+    ElseIf PickUpItem(MapX, MapY) Then
+    ElseIf Adjacent And Not (c.x = GameVars.CharX And c.y = GameVars.CharY) And (GetMapSquare(MapX, MapY).CellBg = 5 Or GetMapSquare(MapX, MapY).CellBg = 6 Or GetMapSquare(MapX, MapY).CellBg = 11 Or GetMapSquare(MapX, MapY).HasObject = 1 Or GetMapSquare(MapX, MapY).HasObject = 3 Or GetMapSquare(MapX, MapY).HasObject = 5 Or GetMapSquare(MapX, MapY).HasObject = 9 Or GetMapSquare(MapX, MapY).HasObject = 11) Then
+        If GetMapSquare(MapX, MapY).CellBg = 5 Then
+            SoundPlay("obj\dooropen.wav")
+            OpenDoor(MapX, MapY)
+        ElseIf GetMapSquare(MapX, MapY).CellBg = 6 Then
+            SoundPlay("obj\doorclos.wav")
+            CloseDoor(MapX, MapY)
+        ElseIf GetMapSquare(MapX, MapY).CellBg = 11 Then
+            SoundPlay("obj\sarc.wav")
+            MapList(MapX, MapY).HasObject = 13
+            AddTreasure(MapX, MapY, GenerateContainerItem(CByte(GameVars.LevelNo * 2), "Sarc", MapX, MapY))
+        ElseIf GetMapSquare(MapX, MapY).HasObject = 9 Or GetMapSquare(MapX, MapY).HasObject = 11 Then
+            SoundPlay(If(GetMapSquare(MapX, MapY).HasObject = 9, "obj\flipbook.wav", "obj\flipscrl.wav"))
+            MapList(MapX, MapY).HasObject += 1
+            AddTreasure(MapX, MapY, GenerateBookItem(GameVars.LevelNo, If(MapList(MapX, MapY).HasObject = 10, "Shelf", "Stand")))
+        Else
+            SoundPlay("obj\chest.wav")
+            MapList(MapX, MapY).HasObject += 1
+            Dim Rnd As New Random
+            For i As Byte = 0 To GetChestItemCount(CShort(Rnd.Next(1, 1001)), MapX, MapY)
+                AddTreasure(MapX, MapY, GenerateContainerItem(GameVars.LevelNo, "Chest", MapX, MapY))
+            Next
+        End If
+        DrawMain(1)
+    ElseIf GetMapSquare(MapX, MapY).HasObject = 22 And GameVars.LevelNo >= 35 And GameVars.LevelNo <= 37 Then
+        QuestTalk(GameVars.LevelNo - 21)
+        DrawMain(1)
+    Else
+        GameVars.DestX = c.x
+        GameVars.DestY = c.y
+        If CharAction = 3 Then
+            CharAction = 1
+            CharActCounter = 0
+        End If
+    End If
+End Sub
+
+''' <summary>
+''' Shared first steps of both map taps: a tap while the talk box is open goes to TalkClick, and a
+''' tap on the level-up button opens the character panel as the lower panel's button does.
+''' </summary>
+Private Function LevelUpClick(ByVal x As Short, ByVal y As Short) As Boolean
+    If PerTalk <> -1 Then
+        TalkClick(x, y)
+        Return True
+    End If
+    Dim lx As Short = MainBottom.Width - LevelUp.Width - 10 * Diablo.ResType
+    If CharVar.DisbPoints > 0 And x >= lx And x < lx + LevelUp.Width And y >= 15 * Diablo.ResType And y < 15 * Diablo.ResType + LevelUp.Height Then
+        LowerClick(5 * Diablo.ResType, 5 * Diablo.ResType + MainTop.Height)
+        Return True
+    End If
+    Return False
+End Function
+
+''' <summary>
+''' Opens a quest speaker's talk and plays its next step, as GharbadClick does.
+''' </summary>
+Private Sub QuestTalk(ByVal Speaker As SByte)
+    PerTalk = Speaker
+    TalkAction = 6
+    TalkClick(85 * Diablo.ResType, 56 * Diablo.ResType)
+End Sub
+
+''' <summary>
+''' Turns the hero towards screen cell c without walking there.
+''' </summary>
+Private Sub FaceCell(ByVal c As CellLoc)
+    GameVars.DestX = c.x
+    GameVars.DestY = c.y
+    GameVars.Facing = GetAttDir()
+    GameVars.DestX = GameVars.CharX
+    GameVars.DestY = GameVars.CharY
+End Sub
+
+''' <summary>
+''' Takes the item on map cell MapX, MapY into the inventory when it lies next to the hero.
+''' </summary>
+Private Function PickUpItem(ByVal MapX As Short, ByVal MapY As Short) As Boolean
+    If GetMapSquare(MapX, MapY).Treasure = 0 Or Not IsAdjacent(GameVars.ScrLhsX + GameVars.CharX, GameVars.ScrTopY + GameVars.CharY, MapX, MapY) Then Return False
+    If AddToInv(MapList(MapX, MapY).Treasure) Then
+        MapList(MapX, MapY).Treasure = 0
+        DrawMain(1)
+    End If
+    Return True
+End Function
 
 ''' <summary>
 ''' Fetches line TalkString from Dialogue.dia and word-wraps it into TalkStrArr.

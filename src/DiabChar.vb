@@ -85,7 +85,7 @@ Public Module DiabChar
     Public CharAction As Byte '0 = dead, 1=standing 2=walking 3=attacking 4=ranged 5=blocking 6=getting hit 7=casting a spell
 #Region "Character"
     Public Sub DrawChar()
-        '0 dir from F1 (north) to F8 (cont round to NorthWest), so...N, NE, E, SE, S, SW, W, NW
+        'Facing 0 is south-west, then clockwise: SW, W, NW, N, NE, E, SE, S (GameConsts.FaceSW to FaceS)
         Dim PicNo As Byte
         Dim YadjmentQ As SByte = 0
         Dim XadjmentQ As SByte = 0

@@ -79,7 +79,7 @@ Public Module Drawing
     ''' buffer, so a 64x48 file loads as 32x24.
     ''' </summary>
     Public Function DiabGetImage(ByVal ImgPath As String) As Image
-        Dim DiabImg As New Bitmap(Diablo.ImgLoc & ImgPath)
+        Dim DiabImg As New Bitmap((Diablo.ImgLoc & ImgPath).Replace("\"c, IO.Path.DirectorySeparatorChar))
 
         If Diablo.ResType = 1 Then
             DiabImg = PicScale(0.5, DiabImg)

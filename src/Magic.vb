@@ -28,6 +28,13 @@ Partial Public Module Magic
 
     Public MagRangedPic As String
 
+    ''' <summary>
+    ''' Spells entries that other modules name.
+    ''' </summary>
+    Public Enum ScrMagic
+        Hold = 13
+    End Enum
+
 
     Public CharMagPrefix As String
     Public CharMagFrames As Byte

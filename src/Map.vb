@@ -1996,6 +1996,40 @@ Public Module Map
         End If
 
     End Function
+    ''' <summary>
+    ''' Puts ItemList entry ItemNo on the ground at x, y; 0 means no item. A cell holds one item, so
+    ''' when x, y holds one already the nearest free cell that WalkCell allows is used.
+    ''' </summary>
+    Public Sub AddTreasure(ByVal x As Short, ByVal y As Short, ByVal ItemNo As Short)
+        If ItemNo = 0 Then Exit Sub
+        For r As Short = 0 To MapLen
+            For cy As Short = y - r To y + r
+                For cx As Short = x - r To x + r
+                    If Math.Max(Math.Abs(cx - x), Math.Abs(cy - y)) <> r Or cx < 0 Or cy < 0 Or cx > MapLen Or cy > MapLen Then Continue For
+                    If MapList(cx, cy).Treasure = 0 And (r = 0 OrElse DiabChar.WalkCell(cx, cy)) Then
+                        MapList(cx, cy).Treasure = ItemNo
+                        PlayItGrSound(ItemNo)
+                        Exit Sub
+                    End If
+                Next
+            Next
+        Next
+    End Sub
+    ''' <summary>
+    ''' Opens a portal (HasObject 16) one cell +X of x, y, or on the nearest walkable neighbour when
+    ''' that cell is blocked, and returns its cell. The hero comes back out one cell -X of it.
+    ''' </summary>
+    Public Function AddPortal(ByVal x As SByte, ByVal y As SByte) As DiaMain.CellLoc
+        Dim Loc As DiaMain.CellLoc
+        Loc.x = x + 1 : Loc.y = y
+        If Not DiabChar.WalkCell(Loc.x, Loc.y) Then
+            For Each d As Point In {New Point(0, 1), New Point(0, -1), New Point(-1, 0), New Point(1, 1), New Point(-1, 1), New Point(1, -1), New Point(-1, -1)}
+                If DiabChar.WalkCell(x + d.X, y + d.Y) Then Loc.x = x + d.X : Loc.y = y + d.Y : Exit For
+            Next
+        End If
+        MapList(Loc.x, Loc.y).HasObject = 16
+        Return Loc
+    End Function
 #End Region
 #Region "Map Loading and Saving Subroutines & Functions"
     ''' <summary>

@@ -10,6 +10,21 @@ Partial Public Module Monster
     Private RunMon As Short = 0
 
     ''' <summary>
+    ''' The town's MonList slots, named after the sprite each slot animates.
+    ''' </summary>
+    Public Enum MonNumType
+        Fallen = 0
+        Cain = 1
+        Gillian = 2
+        Pepin = 3
+        Griswold = 4
+        Ogden = 5
+        Adria = 6
+        Lester = 7
+        Isaac = 8
+    End Enum
+
+    ''' <summary>
     ''' Item level for the unique monster is four above Mon1's level when MonUType is 3, and
     ''' four above Mon2's otherwise.
     ''' </summary>

@@ -27,12 +27,12 @@ Partial Public Class Diablo
 
     Public MainMenu As Image
 
-    Public DGr As Drawing.Graphics = Me.CreateGraphics
+    Public DGr As Graphics = Me.CreateGraphics
 
     Dim ScrOrient
-    Dim Background As Drawing.Image
-    Dim ChooseChar As Drawing.Image
-    Dim Done As Drawing.Image
+    Dim Background As Image
+    Dim ChooseChar As Image
+    Dim Done As Image
     Dim PName As New TextBox
     Dim LoadCharName As List(Of String)
 
@@ -44,7 +44,7 @@ Partial Public Class Diablo
         Dim LineCounter As Byte = 1
         Dim ConfigLines As String
         Dim ReadingFile As StreamReader
-        Dim ConfigLoc As String = Path.Combine(Path.GetDirectoryName(GetExecutingAssembly().GetName().CodeBase), "config.txt")
+        Dim ConfigLoc As String = Path.Combine(Path.GetDirectoryName(GetExecutingAssembly().Location), "config.txt")
 
         If File.Exists(ConfigLoc) Then
             ReadingFile = New StreamReader(ConfigLoc)
@@ -101,7 +101,7 @@ Partial Public Class Diablo
 
             ' With a config file the data folder is the executable's folder. Without one it falls
             ' back to "Storage Card\Diablo\".
-            MainLoc = Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) + "\" 'Default Main loc
+            MainLoc = Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location) + "\" 'Default Main loc
 
         Else
             PlaySounds = False
