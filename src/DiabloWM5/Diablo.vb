@@ -248,6 +248,11 @@ Partial Public Class Diablo
         Microsoft.WindowsCE.Forms.SystemSettings.ScreenOrientation = ScrOrient
     End Sub
 
+    Private Sub Diablo_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+        ' Under Mono a form's Graphics only covers the size the form had when it was made.
+        DGr = Me.CreateGraphics
+    End Sub
+
     Private Sub Diablo_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.LostFocus
         Microsoft.WindowsCE.Forms.SystemSettings.ScreenOrientation = ScrOrient
     End Sub
