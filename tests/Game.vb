@@ -18,10 +18,21 @@ Public Module Game
     End Property
 
     ''' <summary>
-    ''' Class choice, then Done on the name entry, as StatusTwoClick and StatusThreeClick do it.
+    ''' A fresh form in place of the default instance, loaded anew with its title pictures, for
+    ''' tests of the title screens after a game has disposed them.
+    ''' </summary>
+    Public Function NewForm() As DiabloWM5.Diablo
+        DiabloWM5.PDiablo.My.MyProject.Forms.Diablo = Nothing
+        Return Form
+    End Function
+
+    ''' <summary>
+    ''' The title menu's item tables, the class choice, then Done on the name entry, as
+    ''' StatusZeroClick, StatusTwoClick and StatusThreeClick do it.
     ''' </summary>
     Public Sub NewGame(ByVal Prefix As String, Optional ByVal Name As String = "Tester")
         Dim f As DiabloWM5.Diablo = Form
+        Items.LoadItType()
         DiabChar.NewGame(Prefix)
         DiabChar.LoadDefaults(Prefix)
         DiabChar.CharVar.CharName = Name
