@@ -408,6 +408,8 @@ Partial Public Module Monster
             'Specifically for maze level in "The Chamber of Boneshade"
             If LevelNo = 15 Then CreateMonster(3, tCell.x, tCell.y)
         End If
+        ' Load_Map placed this level's quest items and objects, so the map is saved with them.
+        SaveMap()
         SaveMon()
     End Sub
     Public Sub StoneMon(ByVal MonHit As Byte)
