@@ -769,22 +769,22 @@ Public Module DiabChar
     End Sub
     ''' <summary>
     ''' Sets per-class asset names and walk speed, and loads attack frame counts for the weapon
-    ''' letter NewGame gives that class. It then rebuilds stats. CalcStats must run first because
+    ''' letter NewGame or LoadChar set. It then rebuilds stats. CalcStats must run first because
     ''' CalcAC reads CurrDex and CalcDam reads CurrStr and CurrDex.
     ''' </summary>
     Public Sub LoadDefaults(ByVal CharType As String) 'load settings for char type - also remove previous items
         ReDim Preserve CharVar.InvCells(9, 3)
         If CharType = "w" Then
             CharVar.CharPrefix = "w" : CharVar.FolderPrefix = "WarriorGIF" : CharVar.CharWalkSpeed = 50
-            GameMenus.GetAttFrames("d")
+            GameMenus.GetAttFrames(CharVar.CharWeapPrefix)
             CharVar.SoundPrefix = "Warrior"
         ElseIf CharType = "r" Then
             CharVar.CharPrefix = "r" : CharVar.FolderPrefix = "RogueGIF" : CharVar.CharWalkSpeed = 50
-            GameMenus.GetAttFrames("b")
+            GameMenus.GetAttFrames(CharVar.CharWeapPrefix)
             CharVar.SoundPrefix = "Rogue"
         ElseIf CharType = "s" Then
             CharVar.CharPrefix = "s" : CharVar.FolderPrefix = "SorcererGIF" : CharVar.CharWalkSpeed = 50
-            GameMenus.GetAttFrames("t")
+            GameMenus.GetAttFrames(CharVar.CharWeapPrefix)
             CharVar.SoundPrefix = "Sorcerer"
         End If
         CalcStats()
