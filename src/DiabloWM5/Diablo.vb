@@ -536,17 +536,18 @@ Partial Public Class Diablo
     Public Sub StatusFiveClick(ByVal x As Short, y As Short)
         Dim DefRect As Rectangle
         Dim LNo As Byte
-        ' The CANCEL region is tested first, so it wins over the list area below it.
+        ' The CANCEL region is tested first, so it wins over the list area below it. Once a game
+        ' is loaded the title picture is gone, and CANCEL returns to the in-game options.
         If x > 150 * ResType And y > 220 * ResType Then
             Status = 0
-            PDiablo.Drawing.DiabDrawImage(Background, 0, 0)
+            If Background Is Nothing Then Status = 4 : PDiablo.DiaMain.DrawMain(1) Else PDiablo.Drawing.DiabDrawImage(Background, 0, 0)
             PDiablo.Drawing.DrawOverlay(PDiablo.Drawing.DrGr, New Rectangle(0, 0, MainMenu.Width, MainMenu.Height), MainMenu, 96, 87)
             PDiablo.Drawing.DrawToScreen()
         ElseIf x > 80 * ResType And y >= 62 * ResType Then
             ' Row n of the load list is drawn at y = (50 + 12n) * ResType with n starting at 1.
-            ' Here the tap is mapped back to a zero-based index, e.g. with ResType 1, y = 75 gives
-            ' (25 - 1) / 12 - 1 = 1, the second name.
-            LNo = ((y - 50 * ResType) - ((y - 50 * ResType) Mod 12)) / 12 - 1
+            ' Here the tap is mapped back to a zero-based index, e.g. with ResType 2, y = 150 gives
+            ' (50 - 2) / 24 - 1 = 1, the second name.
+            LNo = ((y - 50 * ResType) - ((y - 50 * ResType) Mod (12 * ResType))) / (12 * ResType) - 1
             ' Taps below the last listed name do nothing. LoadCharName is rebuilt on every visit
             ' to the list, so indices match the names on screen.
             If LNo < LoadCharName.Count Then
