@@ -74,6 +74,8 @@ Partial Public Module Items
 
         '------------------------------------------------------------------------------
 
+        GriswIt.Clear()
+        GriswPrIt.Clear()
         j = rndNo.Next(10, 20)
         For i = 0 To j
             MakeGrisBasIt()
