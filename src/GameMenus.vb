@@ -2522,7 +2522,8 @@ Public Module GameMenus
 
     ''' <summary>
     ''' Takes gold pile by pile in scan order, clearing the anchor cell of each pile it empties.
-    ''' Returns True as soon as one pile covers the rest of the amount and still has gold left.
+    ''' Returns True once the amount is paid; when the gold is short it takes nothing and returns
+    ''' False.
     ''' </summary>
     Public Function RemInvGold(ByVal Amount As Long) As Boolean
         ' Remove gold from player's inventory
@@ -2531,6 +2532,7 @@ Public Module GameMenus
         Dim ItY As Byte
 
         RemInvGold = False
+        If CalcGold() < Amount Then Return False
         ' Loop through all slots on inventory until runs out of gold
         For ItY = 0 To 3
             For ItX = 0 To 9
@@ -2541,6 +2543,7 @@ Public Module GameMenus
                         ItemList(CharVar.InvCells(ItX, ItY)).Count = Nothing
                         ItemList(CharVar.InvCells(ItX, ItY)).ItType = ""
                         CharVar.InvCells(ItX, ItY) = Nothing
+                        If Amount = 0 Then Return True
                     Else
                         ' Gold is only part way through the pile
                         ItemList(CharVar.InvCells(ItX, ItY)).Count -= CInt(Amount)
