@@ -1096,7 +1096,7 @@ Public Sub LoadTalkString()
         p = 33
         While (True)
             If i + p >= str.Length Then
-                p = str.Length - i - 1
+                p = str.Length - i
                 Exit While
             ElseIf str.Substring(i + p, 1) = " " Then
                 Exit While
