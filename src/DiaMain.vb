@@ -1109,8 +1109,9 @@ Public Sub LoadTalkString()
 End Sub
 
 ''' <summary>
-''' Maps a quest-list row to a line number. Each active quest takes one row, in the order below. A
-''' quest's lines for townspeople 0–7 are consecutive from its base, e.g. 78 + PerTalk.
+''' Maps a quest-list row to a line number. Each active quest takes one row, in the order and under
+''' the conditions of Map.QuestGossip, which draws the rows. A quest's lines for townspeople 0–7
+''' are consecutive from its base, e.g. 78 + PerTalk.
 ''' </summary>
 Public Function GetQuestGossTalkString(ByVal target As Byte) As Byte
     Dim i As Byte = 0
@@ -1124,10 +1125,7 @@ Public Function GetQuestGossTalkString(ByVal target As Byte) As Byte
     End If
     ' Some active quests take a row but have no line. A click on such a row returns 0, the Byte
     ' default.
-    If GameVars.GharbadQuest = 2 Then
-        i = i + 1
-    End If
-    If GameVars.OgdenQuest > 0 And GameVars.OgdenQuest < 9 Then
+    If GameVars.OgdenQuest = 2 Then
         If i = target Then
             ii = 110 + PerTalk
         End If
@@ -1163,16 +1161,13 @@ Public Function GetQuestGossTalkString(ByVal target As Byte) As Byte
         End If
         i = i + 1
     End If
-    If GameVars.ZharQuest = 2 Then
-        i = i + 1
-    End If
     If GameVars.MushroomQuest > 2 And GameVars.MushroomQuest < 10 Then
         If i = target Then
             ii = 162 + PerTalk
         End If
         i = i + 1
     End If
-    If GameVars.AnvilQuest = 2 Then
+    If GameVars.AnvilQuest > 2 And GameVars.AnvilQuest < 10 Then
         i = i + 1
     End If
     If GameVars.WarlordQuest = 2 Then
