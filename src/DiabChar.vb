@@ -696,6 +696,8 @@ Public Module DiabChar
     ''' inventory and asks Items for a default item list.
     ''' </summary>
     Public Sub NewGame(ByVal CharType As String)
+        ' A class picked before Back on the class choice leaves nothing behind.
+        CharVar = Nothing
         If CharType = "w" Then
             CharVar.CharArmPrefix = "l"
             CharVar.CharWeapPrefix = "d"

@@ -18,11 +18,11 @@ Public Module Game
     End Property
 
     ''' <summary>
-    ''' A fresh form in place of the default instance, loaded anew with its title pictures, for
-    ''' tests of the title screens after a game has disposed them.
+    ''' The form closed, as the program ends, and a fresh one loaded anew with its title pictures,
+    ''' for tests of the title screens after a game has disposed them.
     ''' </summary>
     Public Function NewForm() As DiabloWM5.Diablo
-        DiabloWM5.PDiablo.My.MyProject.Forms.Diablo = Nothing
+        Form.Close()
         Return Form
     End Function
 

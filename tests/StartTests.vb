@@ -12,6 +12,22 @@ Public Class StartTests
         f.StatusZeroClick(100 * f.ResType, 90 * f.ResType, 0)
         Assert.Equal(2, CInt(f.Status))
     End Sub
+
+    ''' <summary>
+    ''' A class picked, then Back and another class: the new hero carries nothing of the first.
+    ''' </summary>
+    <Fact>
+    Public Sub ClassPickedAgainAfterBackStartsClean()
+        Dim f As DiabloWM5.Diablo = Game.NewForm()
+        f.Status = 0
+        f.StatusZeroClick(100 * f.ResType, 90 * f.ResType, 0)
+        f.StatusTwoClick(50 * f.ResType, 40 * f.ResType)
+        f.Status = 2
+        f.StatusTwoClick(50 * f.ResType, 80 * f.ResType)
+        Assert.Equal("b", DiabChar.CharVar.CharWeapPrefix)
+        Assert.Equal(0, CInt(DiabChar.CharVar.ItHand2))
+        Assert.Equal(0, CInt(DiabChar.CharVar.InvCells(2, 1)))
+    End Sub
 End Class
 
 ''' <summary>

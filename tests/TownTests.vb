@@ -9,8 +9,6 @@ Imports System.IO
 Public Class TownTests
     Private Shared Sub NewTown()
         Game.Form.Status = 0
-        ' A fresh hero, as in a new process: NewGame keeps the inventory grid it finds.
-        DiabChar.CharVar = Nothing
         Game.NewGame("w")
         With DiaMain.GameVars
             .ButcherQuest = 0 : .GharbadQuest = 0 : .OgdenQuest = 0 : .LeoricQuest = 0
