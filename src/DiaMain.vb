@@ -430,7 +430,8 @@ End Sub
 ''' <summary>
 ''' Shows a warning icon for each equipped item at durability 6 or below. Icons 0–7 are used at 3 or
 ''' below, and the same icon + 8 at 4–6. Rows stack below the level-up button in this order:
-''' ItHand2, ItHand1, ItBody, ItHead. Every icon is placed and cut using DurIcons(0)'s size.
+''' ItHand2, ItHand1, ItBody, ItHead. Every icon is placed and cut using DurIcons(0)'s size. The
+''' picture sizes are screen pixels, so they are divided by ResType before DrawOverlay doubles them.
 ''' </summary>
 Public Sub DrawDurabilityIcons()
     ' 0 means an empty slot.
@@ -438,9 +439,9 @@ Public Sub DrawDurabilityIcons()
         If ItemList(CharVar.ItHand2).CurrDurability <= 3 Then
             ' The row position always includes LevelUp.Height, so the icons do not move when the
             ' level-up button is hidden.
-            DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(0), CShort(MainBottom.Width - DurIcons(0).Width - 10), CShort(15 + LevelUp.Height))
+            DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(0), CShort((MainBottom.Width - DurIcons(0).Width) / Diablo.ResType - 10), CShort(15 + LevelUp.Height / Diablo.ResType))
         ElseIf ItemList(CharVar.ItHand2).CurrDurability <= 6 Then
-            DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(8), CShort(MainBottom.Width - DurIcons(0).Width - 10), CShort(15 + LevelUp.Height))
+            DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(8), CShort((MainBottom.Width - DurIcons(0).Width) / Diablo.ResType - 10), CShort(15 + LevelUp.Height / Diablo.ResType))
         End If
     End If
     If CharVar.ItHand1 > 0 Then
@@ -448,43 +449,43 @@ Public Sub DrawDurabilityIcons()
             ' ItHand1's icon is picked by the item's picture file. For a picture not listed here,
             ' no icon is drawn.
             If FindItType(CharVar.ItHand1).GrPicNo = "Sw012.gif" Then
-                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(1), CShort(MainBottom.Width - DurIcons(0).Width - 10), CShort(15 + LevelUp.Height + DurIcons(0).Height))
+                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(1), CShort((MainBottom.Width - DurIcons(0).Width) / Diablo.ResType - 10), CShort(15 + (LevelUp.Height + DurIcons(0).Height) / Diablo.ResType))
             ElseIf FindItType(CharVar.ItHand1).GrPicNo = "Ma012.gif" Then
-                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(4), CShort(MainBottom.Width - DurIcons(0).Width - 10), CShort(15 + LevelUp.Height + DurIcons(0).Height))
+                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(4), CShort((MainBottom.Width - DurIcons(0).Width) / Diablo.ResType - 10), CShort(15 + (LevelUp.Height + DurIcons(0).Height) / Diablo.ResType))
             ElseIf FindItType(CharVar.ItHand1).GrPicNo = "Ax012.gif" Then
-                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(5), CShort(MainBottom.Width - DurIcons(0).Width - 10), CShort(15 + LevelUp.Height + DurIcons(0).Height))
+                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(5), CShort((MainBottom.Width - DurIcons(0).Width) / Diablo.ResType - 10), CShort(15 + (LevelUp.Height + DurIcons(0).Height) / Diablo.ResType))
             ElseIf FindItType(CharVar.ItHand1).GrPicNo = "Bo012.gif" Then
-                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(6), CShort(MainBottom.Width - DurIcons(0).Width - 10), CShort(15 + LevelUp.Height + DurIcons(0).Height))
+                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(6), CShort((MainBottom.Width - DurIcons(0).Width) / Diablo.ResType - 10), CShort(15 + (LevelUp.Height + DurIcons(0).Height) / Diablo.ResType))
             ElseIf FindItType(CharVar.ItHand1).GrPicNo = "St012.gif" Then
-                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(7), CShort(MainBottom.Width - DurIcons(0).Width - 10), CShort(15 + LevelUp.Height + DurIcons(0).Height))
+                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(7), CShort((MainBottom.Width - DurIcons(0).Width) / Diablo.ResType - 10), CShort(15 + (LevelUp.Height + DurIcons(0).Height) / Diablo.ResType))
             End If
         ElseIf ItemList(CharVar.ItHand1).CurrDurability <= 6 Then
             If FindItType(CharVar.ItHand1).GrPicNo = "Sw012.gif" Then
-                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(9), CShort(MainBottom.Width - DurIcons(0).Width - 10), CShort(15 + LevelUp.Height + DurIcons(0).Height))
+                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(9), CShort((MainBottom.Width - DurIcons(0).Width) / Diablo.ResType - 10), CShort(15 + (LevelUp.Height + DurIcons(0).Height) / Diablo.ResType))
             ElseIf FindItType(CharVar.ItHand1).GrPicNo = "Ma012.gif" Then
-                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(12), CShort(MainBottom.Width - DurIcons(0).Width - 10), CShort(15 + LevelUp.Height + DurIcons(0).Height))
+                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(12), CShort((MainBottom.Width - DurIcons(0).Width) / Diablo.ResType - 10), CShort(15 + (LevelUp.Height + DurIcons(0).Height) / Diablo.ResType))
             ElseIf FindItType(CharVar.ItHand1).GrPicNo = "Ax012.gif" Then
-                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(13), CShort(MainBottom.Width - DurIcons(0).Width - 10), CShort(15 + LevelUp.Height + DurIcons(0).Height))
+                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(13), CShort((MainBottom.Width - DurIcons(0).Width) / Diablo.ResType - 10), CShort(15 + (LevelUp.Height + DurIcons(0).Height) / Diablo.ResType))
             ElseIf FindItType(CharVar.ItHand1).GrPicNo = "Bo012.gif" Then
-                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(14), CShort(MainBottom.Width - DurIcons(0).Width - 10), CShort(15 + LevelUp.Height + DurIcons(0).Height))
+                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(14), CShort((MainBottom.Width - DurIcons(0).Width) / Diablo.ResType - 10), CShort(15 + (LevelUp.Height + DurIcons(0).Height) / Diablo.ResType))
             ElseIf FindItType(CharVar.ItHand1).GrPicNo = "St012.gif" Then
-                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(15), CShort(MainBottom.Width - DurIcons(0).Width - 10), CShort(15 + LevelUp.Height + DurIcons(0).Height))
+                DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(15), CShort((MainBottom.Width - DurIcons(0).Width) / Diablo.ResType - 10), CShort(15 + (LevelUp.Height + DurIcons(0).Height) / Diablo.ResType))
             End If
         End If
     End If
     ' Body is the third row (Height * 2) and head is the fourth (Height * 3).
     If CharVar.ItBody > 0 Then
         If ItemList(CharVar.ItBody).CurrDurability <= 3 Then
-            DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(2), CShort(MainBottom.Width - DurIcons(0).Width - 10), CShort(15 + LevelUp.Height + DurIcons(0).Height * 2))
+            DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(2), CShort((MainBottom.Width - DurIcons(0).Width) / Diablo.ResType - 10), CShort(15 + (LevelUp.Height + DurIcons(0).Height * 2) / Diablo.ResType))
         ElseIf ItemList(CharVar.ItBody).CurrDurability <= 6 Then
-            DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(10), CShort(MainBottom.Width - DurIcons(0).Width - 10), CShort(15 + LevelUp.Height + DurIcons(0).Height * 2))
+            DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(10), CShort((MainBottom.Width - DurIcons(0).Width) / Diablo.ResType - 10), CShort(15 + (LevelUp.Height + DurIcons(0).Height * 2) / Diablo.ResType))
         End If
     End If
     If CharVar.ItHead > 0 Then
         If ItemList(CharVar.ItHead).CurrDurability <= 3 Then
-            DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(3), CShort(MainBottom.Width - DurIcons(0).Width - 10), CShort(15 + LevelUp.Height + DurIcons(0).Height * 3))
+            DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(3), CShort((MainBottom.Width - DurIcons(0).Width) / Diablo.ResType - 10), CShort(15 + (LevelUp.Height + DurIcons(0).Height * 3) / Diablo.ResType))
         ElseIf ItemList(CharVar.ItHead).CurrDurability <= 6 Then
-            DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(11), CShort(MainBottom.Width - DurIcons(0).Width - 10), CShort(15 + LevelUp.Height + DurIcons(0).Height * 3))
+            DrawOverlay(DrGr, New Rectangle(0, 0, DurIcons(0).Width, DurIcons(0).Height), DurIcons(11), CShort((MainBottom.Width - DurIcons(0).Width) / Diablo.ResType - 10), CShort(15 + (LevelUp.Height + DurIcons(0).Height * 3) / Diablo.ResType))
         End If
     End If
 End Sub
@@ -1350,7 +1351,7 @@ Public Sub DrawMainBottom(ByVal RedrawMain As Boolean)
         DiabDrawImage(SpellIcon, 288, CShort(38 + (MainTop.Height / Diablo.ResType - 1)))
         SpellIcon.Dispose()
         If Diablo.SpellOnly = True Then
-            DrGr.DrawRectangle(New Pen(Color.Gold), 283, CInt(32 + MainTop.Height / Diablo.ResType), 29 * Diablo.ResType, 29 * Diablo.ResType)
+            DrGr.DrawRectangle(New Pen(Color.Gold), 283 * Diablo.ResType, CInt(32 * Diablo.ResType + MainTop.Height), 29 * Diablo.ResType, 29 * Diablo.ResType)
         End If
     End If
     'Hmn bar
@@ -1361,7 +1362,7 @@ Public Sub DrawMainBottom(ByVal RedrawMain As Boolean)
         p = CSByte(HBulbTop.Height * (((CharVar.CurrHP / CharVar.MaxHP) - (CShort(CharHgt - HBulbTop.Height) / CharHgt)) * 10))
 
         If p <> 0 Then
-            DrawOverlay(DrGr, New Rectangle(0, HBulbTop.Height - p, HBulbTop.Width, p), HBulbTop, 55, CShort(MainTop.Height - p))
+            DrawOverlay(DrGr, New Rectangle(0, HBulbTop.Height - p, HBulbTop.Width, p), HBulbTop, 55, CShort((MainTop.Height - p) / Diablo.ResType))
         End If
     Else
         ' Below the threshold, the empty bulb covers the bulb from the top down. Example: half
@@ -1380,7 +1381,7 @@ Public Sub DrawMainBottom(ByVal RedrawMain As Boolean)
         p = CSByte(MBulbTop.Height * (((CharVar.CurrMana / CharVar.MaxMana) - (CShort(CharHgt - MBulbTop.Height) / CharHgt)) * 10))
 
         If p <> 0 Then
-            DrawOverlay(DrGr, New Rectangle(0, MBulbTop.Height - p, MBulbTop.Width, p), MBulbTop, 238, CShort(MainTop.Height - p))
+            DrawOverlay(DrGr, New Rectangle(0, MBulbTop.Height - p, MBulbTop.Width, p), MBulbTop, 238, CShort((MainTop.Height - p) / Diablo.ResType))
         End If
     Else
         p = CSByte(CharHgt - (CharHgt * (CharVar.CurrMana / CharVar.MaxMana)) - MBulbTop.Height)

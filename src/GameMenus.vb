@@ -389,7 +389,7 @@ Public Module GameMenus
                 WriteItemInfo(SelectedItem)
                 DrawToScreen()
             End If
-        Else
+        ElseIf Not CharScrOpen Then
             ' Clicked on SpellBook
             ' Check for 'page flip' buttons
             If CBool(X >= 4 And X < 41) And CBool(Y >= 161 And Y < 174) Then
@@ -432,11 +432,11 @@ Public Module GameMenus
                     ' Spell X
                     ActiveSpell = CSByte(6 + (7 * (SpellBookPage - 1)))
                 End If
-                ' If no row band matched, ActiveSpell keeps its previous value. An unlearned spell
-                ' (SpellLvl 0) is cleared to -1. A learned one switches the magic picture
-                ' prefixes, which CloseMenus compares against its snapshot.
+                ' If no row band matched, ActiveSpell keeps its previous value, -1 included. An
+                ' unlearned spell (SpellLvl 0) is cleared to -1. A learned one switches the magic
+                ' picture prefixes, which CloseMenus compares against its snapshot.
                 Clicked = True
-                If Spells(ActiveSpell).SpellLvl = 0 Then
+                If ActiveSpell = -1 OrElse Spells(ActiveSpell).SpellLvl = 0 Then
                     ActiveSpell = -1
                 Else
                     Magic.CharMagPrefix = Spells(ActiveSpell).PicName
@@ -594,7 +594,7 @@ Public Module GameMenus
             DrawInv()
         Else
             ' Back Screen
-            DiabDrawImage(QuestScr, CShort(CharScr.Width), 0)
+            DiabDrawImage(QuestScr, CShort(CharScr.Width / Diablo.ResType), 0)
             DrawQuest()
         End If
 
@@ -992,15 +992,15 @@ Public Module GameMenus
                 ' Check if space to enter item
                 ok = True
                 xpossible = True
-                ' Check if no problems fitting into space vertically
+                ' Check if no problems fitting into space, each row across the item's width
                 For Y1 = 0 To H - 1
                     If Y + Y1 > 3 Then
                         ok = False
                         Exit For
-                    ElseIf CharVar.InvCells(X, Y + Y1) <> 0 Then
-                        ok = False
-                        Exit For
                     End If
+                    For X1 = 0 To CByte(Math.Min(W - 1, 9 - X))
+                        If CharVar.InvCells(X + X1, Y + Y1) <> 0 Then ok = False
+                    Next
                 Next
 
                 ' Check if no problems fitting into space horizontally
@@ -1122,15 +1122,15 @@ Public Module GameMenus
                 ' Check if space to enter item
                 ok = True
                 xpossible = True
-                ' Check if no problems fitting into space vertically
+                ' Check if no problems fitting into space, each row across the item's width
                 For Y1 = 0 To H - 1
                     If Y + Y1 > 3 Then
                         ok = False
                         Exit For
-                    ElseIf CharVar.InvCells(X, Y + Y1) <> 0 Then
-                        ok = False
-                        Exit For
                     End If
+                    For X1 = 0 To CByte(Math.Min(W - 1, 9 - X))
+                        If CharVar.InvCells(X + X1, Y + Y1) <> 0 Then ok = False
+                    Next
                 Next
 
                 ' Check if no problems fitting into space horizontally
@@ -1188,8 +1188,9 @@ Public Module GameMenus
     Public Sub QuestClick(ByVal X As Short, ByVal Y As Short)
         ' Refers to a click on the quest screen
         Dim SCount As Byte = 0 ' This text counter good positoning of the text
-        ' Row index from Y. Example: Y = 50 gives (25 - 1) / 12 = 2, the third listed quest.
-        Dim ClickRow As Byte = CByte(((Y - 25) - ((Y - 25) Mod 12)) / 12)
+        ' Row index from Y. Example: Y = 50 gives (25 - 1) / 12 = 2, the third listed quest. Above
+        ' Y 14 it is negative and matches no row.
+        Dim ClickRow As SByte = CSByte(((Y - 25) - ((Y - 25) Mod 12)) / 12)
         Dim tmp As Byte
         ' SCount advances for every listed quest, clickable or not, so later rows keep their
         ' index.
@@ -1202,11 +1203,13 @@ Public Module GameMenus
             End If
             SCount += 1
         End If
-        If GameVars.GharbadQuest > 1 And GameVars.GharbadQuest < 10 Then
+        If GameVars.GharbadQuest = 2 Then
             If SCount = ClickRow Then
+                GameVars.GharbadQuest = 1
                 DiaMain.PerTalk = 11
                 DiaMain.TalkAction = 6
                 DiaMain.TalkClick((85 * Diablo.ResType), (56 * Diablo.ResType))
+                GameVars.GharbadQuest = 2
                 CloseMenus()
             End If
             SCount += 1
@@ -1216,27 +1219,32 @@ Public Module GameMenus
         End If
         If GameVars.LeoricQuest = 2 Then
             If SCount = ClickRow Then
+                GameVars.LeoricQuest = 1
                 DiaMain.PerTalk = 10
                 DiaMain.TalkAction = 6
                 DiaMain.TalkClick((85 * Diablo.ResType), (56 * Diablo.ResType))
+                GameVars.LeoricQuest = 2
                 CloseMenus()
             End If
             SCount += 1
         End If
         If GameVars.WaterQuest = 2 Then
             If SCount = ClickRow Then
+                GameVars.WaterQuest = 1
                 DiaMain.PerTalk = 9
                 DiaMain.TalkAction = 6
                 DiaMain.TalkClick((85 * Diablo.ResType), (56 * Diablo.ResType))
+                GameVars.WaterQuest = 2
                 CloseMenus()
             End If
             SCount += 1
         End If
         If GameVars.RockQuest = 3 Or GameVars.RockQuest = 4 Then
             If SCount = ClickRow Then
-                ' TalkClick runs with the quest forced to stage 2 (for Zhar, one stage back), and
-                ' then the real stage is restored. Replaying the text from the log therefore
-                ' leaves quest progress unchanged.
+                ' TalkClick runs with the quest forced to the stage that speaks its line (1 for
+                ' Gharbad, Leoric and Water, 3 for Bone, 2 for the others), and then the real stage
+                ' is restored. Replaying the text from the log therefore leaves quest progress
+                ' unchanged.
                 tmp = GameVars.RockQuest
                 GameVars.RockQuest = 2
                 DiaMain.PerTalk = 13
@@ -1274,7 +1282,7 @@ Public Module GameMenus
         If GameVars.ZharQuest > 1 And GameVars.ZharQuest < 9 Then
             If SCount = ClickRow Then
                 tmp = GameVars.ZharQuest
-                GameVars.ZharQuest = CByte(GameVars.ZharQuest - 1)
+                GameVars.ZharQuest = 2
                 DiaMain.PerTalk = 17
                 DiaMain.TalkAction = 6
                 DiaMain.TalkClick((85 * Diablo.ResType), (56 * Diablo.ResType))
@@ -1283,10 +1291,10 @@ Public Module GameMenus
             End If
             SCount += 1
         End If
-        If GameVars.MushroomQuest = 2 Then
+        If GameVars.MushroomQuest > 3 And GameVars.MushroomQuest < 10 Then
             SCount += 1
         End If
-        If GameVars.AnvilQuest = 2 Then
+        If GameVars.AnvilQuest > 3 And GameVars.AnvilQuest < 10 Then
             SCount += 1
         End If
         If GameVars.WarlordQuest = 2 Then
@@ -1298,7 +1306,7 @@ Public Module GameMenus
         If GameVars.BoneQuest >= 2 And GameVars.BoneQuest < 10 Then
             If SCount = ClickRow Then
                 tmp = GameVars.BoneQuest
-                GameVars.BoneQuest = 2
+                GameVars.BoneQuest = 3
                 DiaMain.PerTalk = 16
                 DiaMain.TalkAction = 6
                 DiaMain.TalkClick((85 * Diablo.ResType), (56 * Diablo.ResType))
@@ -1543,6 +1551,7 @@ Public Module GameMenus
                 changed = True
             Else
                 Dim ItemNo2 As Short = SelectedItem
+                Dim Cells(,) As Short = CType(CharVar.InvCells.Clone(), Short(,))
                 SelectedItem = ItemNo
                 ' A gold pile is never lifted by a swap. Only held gold can go there, merging
                 ' through AddToInvCell, and if the pile reaches 5000 the rest stays held. Example:
@@ -1556,10 +1565,10 @@ Public Module GameMenus
                     RemoveFromInv(ItemNo)
                     bool = AddToInvCell(ItemNo2, InvX, InvY) ' Try to add the selected item to the same position
                 End If
-                ' Placement failed, so AddToInvCell re-adds the clicked item at the clicked cell
-                ' and the original item is held again.
+                ' Placement failed, so the grid is put back as it was and the original item is held
+                ' again.
                 If bool = False Then 'If inventory hasn't got space, put selected item back into inventory.
-                    bool = AddToInvCell(ItemNo, InvX, InvY)
+                    CharVar.InvCells = Cells
                     SelectedItem = ItemNo2
                 Else
                     changed = True 'Item put down.
@@ -1665,17 +1674,17 @@ Public Module GameMenus
         Dim ok As Boolean = True
         Dim xfit As Boolean = True
         AddToInvCell = False
-        ' Column InvX is tested downward for H rows and row InvY rightward for W columns. Cells
-        ' are written only when both pass; otherwise the grid is left untouched.
+        ' Each of the H rows is tested across the W columns, as far as the grid reaches, and row
+        ' InvY rightward for W columns. Cells are written only when both pass; otherwise the grid
+        ' is left untouched.
         For X2 = 0 To H - 1
             If InvY + X2 > 3 Then
                 ok = False
                 Exit For
             End If
-            If CharVar.InvCells(InvX, CByte(InvY + X2)) <> 0 Then
-                ok = False
-                Exit For
-            End If
+            For x5 = 0 To CByte(Math.Min(W - 1, 9 - InvX))
+                If CharVar.InvCells(CByte(InvX + x5), CByte(InvY + X2)) <> 0 Then ok = False
+            Next
         Next
 
         ' Check if no problems fitting into space horizontally
