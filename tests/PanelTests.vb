@@ -18,8 +18,6 @@ Public Class PanelTests
 
     Private Sub Start(ByVal Prefix As String)
         If Game.Form.Status = 12 Then Game.Form.Status = 0
-        Items.LoadItType() ' as the title menu's New game does
-        DiabChar.CharVar = Nothing
         Game.Form.SpellOnly = False
         Game.NewGame(Prefix)
         GameMenus.CloseMenus()
