@@ -229,17 +229,10 @@ Public Sub OnMainTimer(ByVal source As Object, ByVal e As EventArgs)
                 ActiveSpell = 3 Or _
                 ActiveSpell = 6 Or _
                 ActiveSpell = 8 Or _
-                ActiveSpell = 9 Or _
                 ActiveSpell = 10 Or _
                 ActiveSpell = 12 Or _
                 ActiveSpell = 13 Or _
-                ActiveSpell = 17 Or _
-                ActiveSpell = 18 Or _
-                ActiveSpell = 23 Or _
-                ActiveSpell = 25 Or _
-                ActiveSpell = 26 Or _
-                ActiveSpell = 27 Or _
-                ActiveSpell = 28 Then
+                ActiveSpell = 17 Then
                     AttackMonster()
                 Else
                     CastSpell()
@@ -1366,7 +1359,7 @@ Public Sub DrawMainBottom(ByVal RedrawMain As Boolean)
     Else
         ' Below the threshold, the empty bulb covers the bulb from the top down. Example: half
         ' health with CharHgt 82 and top 8 gives 82 - 41 - 8 = 33 rows.
-        p = CSByte(CharHgt - (CharHgt * (CharVar.CurrHP / CharVar.MaxHP)) - HBulbTop.Height)
+        p = CSByte(CharHgt - (CharHgt * (Math.Max(CharVar.CurrHP, 0) / CharVar.MaxHP)) - HBulbTop.Height)
         If p <> 0 Then
             Dim Hb As Bitmap = GetPicSection(HBulbEmpty, 0, 0, HBulbEmpty.Width, p)
             DiabDrawImage(Hb, 48, 175)

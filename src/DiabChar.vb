@@ -214,7 +214,7 @@ Public Module DiabChar
                     IncX = 0
                 ElseIf WalkCell(ScrX - 1, ScrY - 1) = True Then
                     IncY = -1
-                ElseIf WalkCell(ScrX + 1, ScrY - 1) = True Then
+                ElseIf WalkCell(ScrX + 1, ScrY + 1) = True Then
                     IncX = 1
                 Else
                     IncX = 0
@@ -525,7 +525,7 @@ Public Module DiabChar
                         Else
                             cell = Map.GetMapSquare((GameVars.ScrLhsX + GameVars.CharX), (GameVars.ScrTopY + GameVars.CharY))
                             If cell.CellBg = 15 Then 'a quest tile
-                                If GameVars.LevelNo = 5 Then 'to Wyrm
+                                If GameVars.LevelNo = 5 And GameVars.ValorQuest > 0 Then 'to Wyrm
                                     DiaMain.ExitLevel(2) 'exit to Wyrm
                                 End If
                             End If
@@ -654,12 +654,13 @@ Public Module DiabChar
         End If
     End Function
     ''' <summary>
-    ''' Acts only while attacking (3) or in a ranged action (4). SpellOnly takes precedence over a
-    ''' ranged weapon. A melee attack hits the one neighbouring map cell in the facing direction.
+    ''' Acts only while attacking (3) or in a ranged action (4). SpellOnly, with a spell chosen, takes
+    ''' precedence over a ranged weapon. A melee attack hits the one neighbouring map cell in the
+    ''' facing direction.
     ''' </summary>
     Public Sub AttackMonster()
         If CharAction = 3 Or CharAction = 4 Then
-            If Diablo.SpellOnly = True Then
+            If Diablo.SpellOnly = True And ActiveSpell <> -1 Then
                 Ranged.FireRanged("c", 2, GameVars.CharX, GameVars.CharY, GameVars.RangedX, GameVars.RangedY) 'NOTE changed tempsound - 2 = direct cell attack
             ElseIf CharVar.IsRanged Then
                 Ranged.FireRanged("c", 1, GameVars.CharX, GameVars.CharY, GameVars.RangedX, GameVars.RangedY) 'NOTE changed tempsound
@@ -691,7 +692,7 @@ Public Module DiabChar
 #Region "Char Stats"
     ''' <summary>
     ''' Sets level-1 stats for class code "w", "r" or "s". The HP and mana figures equal what
-    ''' CalcHPMana gives at level 1: for example, rogue HP is 20 + 0 + 2 + 23 = 45 and sorcerer mana
+    ''' CalcHPMana gives at level 1: for example, rogue HP is 20 + 2 + 23 = 45 and sorcerer mana
     ''' is 2*35 + 2 - 2 = 70. Any other code leaves the stats as they were but still sizes the
     ''' inventory and asks Items for a default item list.
     ''' </summary>
@@ -917,28 +918,28 @@ Public Module DiabChar
         End If
     End Sub
     ''' <summary>
-    ''' CurrVit and CurrMag still hold whatever the last CalcStats left, item bonuses included. A
-    ''' warrior reaching level 2 with Vit 25 gets 50 + 4 + 18 = 72. MaxHP and MaxMana are reset to
-    ''' the base here, so CalcStats must follow to re-add items.
+    ''' Built from BaseVit and BaseMag only: item bonuses are CalcStats' part. A warrior reaching
+    ''' level 2 with Vit 25 gets 50 + 4 + 18 = 72. MaxHP and MaxMana are reset to the base here, so
+    ''' CalcStats must follow to re-add items.
     ''' </summary>
     Public Sub CalcHPMana() 'calc BASE HP and base Mana to start each lvl of character with starting at current BaseVit and BaseMag
         If CharVar.CharPrefix = "w" Then
-            CharVar.BaseHP = ((2 * CharVar.CurrVit) + (2 * CharVar.Level) + 18) '+18 total starting at level 1
-            CharVar.BaseMana = ((1 * CharVar.CurrMag) + (1 * CharVar.Level) - 1) '=10+0...+1=11
+            CharVar.BaseHP = ((2 * CharVar.BaseVit) + (2 * CharVar.Level) + 18) '+18 total starting at level 1
+            CharVar.BaseMana = ((1 * CharVar.BaseMag) + (1 * CharVar.Level) - 1) '=10+0...+1=11
         ElseIf CharVar.CharPrefix = "r" Then
-            CharVar.BaseHP = ((1 * CharVar.BaseVit) + (1.5 * (CharVar.CurrVit - CharVar.BaseVit)) + (2 * CharVar.Level) + 23)
-            CharVar.BaseMana = ((1 * CharVar.BaseMag) + (1.5 * (CharVar.CurrMag - CharVar.BaseMag)) + (2 * CharVar.Level) + 5)
+            CharVar.BaseHP = ((1 * CharVar.BaseVit) + (2 * CharVar.Level) + 23)
+            CharVar.BaseMana = ((1 * CharVar.BaseMag) + (2 * CharVar.Level) + 5)
         ElseIf CharVar.CharPrefix = "s" Then
-            CharVar.BaseHP = ((1 * CharVar.CurrVit) + (1 * CharVar.Level) + 9)
-            CharVar.BaseMana = ((2 * CharVar.CurrMag) + (2 * CharVar.Level) - 2)
+            CharVar.BaseHP = ((1 * CharVar.BaseVit) + (1 * CharVar.Level) + 9)
+            CharVar.BaseMana = ((2 * CharVar.BaseMag) + (2 * CharVar.Level) - 2)
         End If
         CharVar.MaxHP = CharVar.BaseHP
         CharVar.MaxMana = CharVar.BaseMana
     End Sub
     Public Sub UpdateStats(ByVal ItemNo As Short)
-        ' A broken item, or one with empty Affects, contributes nothing. Resistances are Bytes and
-        ' the percentage fields are SBytes, so totals outside 0..255 or -128..127 throw
-        ' OverflowException.
+        ' A broken item, or one with empty Affects, contributes nothing. Resistances are Bytes: a
+        ' negative one (Armor of Gloom's -100, "All Res = 0") brings the total down to 0 at most.
+        ' The percentage fields are SBytes, so totals outside -128..127 throw OverflowException.
         If Items.ItemList(ItemNo).Affects = "" Or Items.ItemList(ItemNo).CurrDurability = 0 Then Exit Sub
         Dim temp As Items.ItemAffects = Items.FindItAffects(ItemNo)
         CharVar.CurrStr += temp.IncStr
@@ -947,9 +948,9 @@ Public Module DiabChar
         CharVar.CurrVit += temp.IncVit
         CharVar.MaxHP += temp.IncLife
         CharVar.MaxMana += temp.IncMana
-        CharVar.ResFire += temp.FireRes
-        CharVar.ResLgtning += temp.LightningRes
-        CharVar.ResMagic += temp.MagicRes
+        CharVar.ResFire = Math.Max(0, CharVar.ResFire + temp.FireRes)
+        CharVar.ResLgtning = Math.Max(0, CharVar.ResLgtning + temp.LightningRes)
+        CharVar.ResMagic = Math.Max(0, CharVar.ResMagic + temp.MagicRes)
         CharVar.IncSpellLvl += temp.IncSpellLvl
         CharVar.LessDmgTaken += temp.LessDmgTaken
         CharVar.PercentStealLife += temp.PercentStealLife

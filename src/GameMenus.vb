@@ -226,7 +226,7 @@ Public Module GameMenus
             ElseIf PicY >= (31 * Diablo.ResType) And PicY < (61 * Diablo.ResType) Then
                 ' For these spell numbers the button toggles SpellOnly, redrawing the bar when
                 ' turning it off. Any other spell clears SpellOnly and sets CharAction to 4.
-                If ActiveSpell = 1 Or ActiveSpell = 2 Or ActiveSpell = 3 Or ActiveSpell = 6 Or ActiveSpell = 8 Or ActiveSpell = 9 Or ActiveSpell = 10 Or ActiveSpell = 12 Or ActiveSpell = 13 Or ActiveSpell = 17 Or ActiveSpell = 18 Or ActiveSpell = 23 Or ActiveSpell = 25 Or ActiveSpell = 26 Or ActiveSpell = 27 Or ActiveSpell = 28 Then
+                If ActiveSpell = 1 Or ActiveSpell = 2 Or ActiveSpell = 3 Or ActiveSpell = 6 Or ActiveSpell = 8 Or ActiveSpell = 10 Or ActiveSpell = 12 Or ActiveSpell = 13 Or ActiveSpell = 17 Then
                     If Diablo.SpellOnly Then
                         Diablo.SpellOnly = False
                         DrawMainBottom(True)

@@ -159,7 +159,7 @@ Partial Public Module Monster
                     dX = 0
                 ElseIf WalkCell(CSByte(Monster.X - 1), CSByte(Monster.Y - 1)) Then
                     dY = -1
-                ElseIf WalkCell(CSByte(Monster.X + 1), CSByte(Monster.Y - 1)) Then
+                ElseIf WalkCell(CSByte(Monster.X + 1), CSByte(Monster.Y + 1)) Then
                     dX = +1
                 Else
                     dX = 0 : dY = 0
@@ -453,9 +453,10 @@ Partial Public Module Monster
 
     ''' <summary>
     ''' SpellOrWeap -1 means a weapon attack, and any other value is a spell number. Returns True
-    ''' only when the attack lands.
+    ''' only when the attack lands. X and Y may lie off the map, where a missile that flew past its
+    ''' edge is: no monster is there.
     ''' </summary>
-    Public Function HitMon(ByVal X As Byte, ByVal Y As Byte, ByVal SpellOrWeap As SByte) As Boolean
+    Public Function HitMon(ByVal X As Short, ByVal Y As Short, ByVal SpellOrWeap As SByte) As Boolean
         Dim Dam As Short, AC As Short
         Dim Mo As SByte
         Dim Hit As Boolean = False
@@ -605,7 +606,7 @@ Partial Public Module Monster
                     ' Exit Function here still returns the HitMon already set, so a refused
                     ' teleport keeps the hit.
                     If Not Map.MonCheckValid(CSByte(X + R1), CSByte(Y + R2)) Then Exit Function
-                    If Map.MapList(X, Y).HasMonster Then Exit Function
+                    If Map.MapList(X + R1, Y + R2).HasMonster Then Exit Function
                     MonList(Mo).X = CSByte(X + R1)
                     MonList(Mo).Y = CSByte(Y + R2)
                     NewScr.MonNo = Mo

@@ -861,136 +861,136 @@ skipit:
                     ' The tint depends only on the level, 1 to 15. On any other level nothing is
                     ' added, and MonU.MonWalk stays empty.
                     If GameVars.Levelno = 1 Then
-                        MonU.MonWalk.Add(RedToBlue(CType(Mon1.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(RedToBlue(CType(Mon1.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 2 Then
-                        MonU.MonWalk.Add(BlueToOrange(CType(Mon1.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(BlueToOrange(CType(Mon1.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 3 Then
-                        MonU.MonWalk.Add(RedToYellow(CType(Mon1.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(RedToYellow(CType(Mon1.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 4 Then
-                        MonU.MonWalk.Add(WhiteToGray(CType(Mon1.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonWalk.Add(WhiteToGray(CType(Mon1.MonWalk(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 5 Then
-                        MonU.MonWalk.Add(RedToBlack(CType(Mon1.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonWalk.Add(RedToBlack(CType(Mon1.MonWalk(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 6 Then
-                        MonU.MonWalk.Add(RedToGreen(CType(Mon1.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(RedToGreen(CType(Mon1.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 7 Then
-                        MonU.MonWalk.Add(RedToGreen(CType(Mon1.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(RedToGreen(CType(Mon1.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 8 Then
-                        MonU.MonWalk.Add(RedToBlue(CType(Mon1.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(RedToBlue(CType(Mon1.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 9 Then
-                        MonU.MonWalk.Add(RedToBlue(CType(Mon1.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(RedToBlue(CType(Mon1.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 10 Then
-                        MonU.MonWalk.Add(RedToGreen(CType(Mon1.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(RedToGreen(CType(Mon1.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 11 Then
-                        MonU.MonWalk.Add(RedToBlue(CType(Mon1.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(RedToBlue(CType(Mon1.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 12 Then
-                        MonU.MonWalk.Add(BlackToGray(CType(Mon1.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonWalk.Add(BlackToGray(CType(Mon1.MonWalk(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 13 Then
-                        MonU.MonWalk.Add(RedToBlue(CType(Mon1.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(RedToBlue(CType(Mon1.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 14 Then
-                        MonU.MonWalk.Add(BlueToGreen(CType(Mon1.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(BlueToGreen(CType(Mon1.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 15 Then
-                        MonU.MonWalk.Add(RedToBlack(CType(Mon1.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonWalk.Add(RedToBlack(CType(Mon1.MonWalk(i).Clone, Bitmap), False))
                     End If
                 Next i
                 ' The attack, hit and death loops below use the same level-to-tint table as the
                 ' walk loop above, so a change to one loop should be made in all four.
                 For i = 0 To Mon1.MonAttack.Count - 1
                     If GameVars.Levelno = 1 Then
-                        MonU.MonAttack.Add(RedToBlue(CType(Mon1.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(RedToBlue(CType(Mon1.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 2 Then
-                        MonU.MonAttack.Add(BlueToOrange(CType(Mon1.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(BlueToOrange(CType(Mon1.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 3 Then
-                        MonU.MonAttack.Add(RedToYellow(CType(Mon1.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(RedToYellow(CType(Mon1.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 4 Then
-                        MonU.MonAttack.Add(WhiteToGray(CType(Mon1.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonAttack.Add(WhiteToGray(CType(Mon1.MonAttack(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 5 Then
-                        MonU.MonAttack.Add(RedToBlack(CType(Mon1.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonAttack.Add(RedToBlack(CType(Mon1.MonAttack(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 6 Then
-                        MonU.MonAttack.Add(RedToGreen(CType(Mon1.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(RedToGreen(CType(Mon1.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 7 Then
-                        MonU.MonAttack.Add(RedToGreen(CType(Mon1.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(RedToGreen(CType(Mon1.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 8 Then
-                        MonU.MonAttack.Add(RedToBlue(CType(Mon1.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(RedToBlue(CType(Mon1.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 9 Then
-                        MonU.MonAttack.Add(RedToBlue(CType(Mon1.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(RedToBlue(CType(Mon1.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 10 Then
-                        MonU.MonAttack.Add(RedToGreen(CType(Mon1.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(RedToGreen(CType(Mon1.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 11 Then
-                        MonU.MonAttack.Add(RedToBlue(CType(Mon1.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(RedToBlue(CType(Mon1.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 12 Then
-                        MonU.MonAttack.Add(BlackToGray(CType(Mon1.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonAttack.Add(BlackToGray(CType(Mon1.MonAttack(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 13 Then
-                        MonU.MonAttack.Add(RedToBlue(CType(Mon1.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(RedToBlue(CType(Mon1.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 14 Then
-                        MonU.MonAttack.Add(BlueToGreen(CType(Mon1.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(BlueToGreen(CType(Mon1.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 15 Then
-                        MonU.MonAttack.Add(RedToBlack(CType(Mon1.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonAttack.Add(RedToBlack(CType(Mon1.MonAttack(i).Clone, Bitmap), False))
                     End If
                 Next i
                 For i = 0 To Mon1.MonHit.Count - 1
                     If GameVars.Levelno = 1 Then
-                        MonU.MonHit.Add(RedToBlue(CType(Mon1.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(RedToBlue(CType(Mon1.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 2 Then
-                        MonU.MonHit.Add(BlueToOrange(CType(Mon1.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(BlueToOrange(CType(Mon1.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 3 Then
-                        MonU.MonHit.Add(RedToYellow(CType(Mon1.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(RedToYellow(CType(Mon1.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 4 Then
-                        MonU.MonHit.Add(WhiteToGray(CType(Mon1.MonHit(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonHit.Add(WhiteToGray(CType(Mon1.MonHit(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 5 Then
-                        MonU.MonHit.Add(RedToBlack(CType(Mon1.MonHit(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonHit.Add(RedToBlack(CType(Mon1.MonHit(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 6 Then
-                        MonU.MonHit.Add(RedToGreen(CType(Mon1.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(RedToGreen(CType(Mon1.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 7 Then
-                        MonU.MonHit.Add(RedToGreen(CType(Mon1.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(RedToGreen(CType(Mon1.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 8 Then
-                        MonU.MonHit.Add(RedToBlue(CType(Mon1.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(RedToBlue(CType(Mon1.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 9 Then
-                        MonU.MonHit.Add(RedToBlue(CType(Mon1.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(RedToBlue(CType(Mon1.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 10 Then
-                        MonU.MonHit.Add(RedToGreen(CType(Mon1.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(RedToGreen(CType(Mon1.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 11 Then
-                        MonU.MonHit.Add(RedToBlue(CType(Mon1.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(RedToBlue(CType(Mon1.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 12 Then
-                        MonU.MonHit.Add(BlackToGray(CType(Mon1.MonHit(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonHit.Add(BlackToGray(CType(Mon1.MonHit(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 13 Then
-                        MonU.MonHit.Add(RedToBlue(CType(Mon1.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(RedToBlue(CType(Mon1.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 14 Then
-                        MonU.MonHit.Add(BlueToGreen(CType(Mon1.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(BlueToGreen(CType(Mon1.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 15 Then
-                        MonU.MonHit.Add(RedToBlack(CType(Mon1.MonHit(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonHit.Add(RedToBlack(CType(Mon1.MonHit(i).Clone, Bitmap), False))
                     End If
                 Next i
                 For i = 0 To Mon1.MonDeath.Count - 1
                     If GameVars.Levelno = 1 Then
-                        MonU.MonDeath.Add(RedToBlue(CType(Mon1.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(RedToBlue(CType(Mon1.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 2 Then
-                        MonU.MonDeath.Add(BlueToOrange(CType(Mon1.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(BlueToOrange(CType(Mon1.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 3 Then
-                        MonU.MonDeath.Add(RedToYellow(CType(Mon1.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(RedToYellow(CType(Mon1.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 4 Then
-                        MonU.MonDeath.Add(WhiteToGray(CType(Mon1.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonDeath.Add(WhiteToGray(CType(Mon1.MonDeath(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 5 Then
-                        MonU.MonDeath.Add(RedToBlack(CType(Mon1.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonDeath.Add(RedToBlack(CType(Mon1.MonDeath(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 6 Then
-                        MonU.MonDeath.Add(RedToGreen(CType(Mon1.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(RedToGreen(CType(Mon1.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 7 Then
-                        MonU.MonDeath.Add(RedToGreen(CType(Mon1.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(RedToGreen(CType(Mon1.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 8 Then
-                        MonU.MonDeath.Add(RedToBlue(CType(Mon1.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(RedToBlue(CType(Mon1.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 9 Then
-                        MonU.MonDeath.Add(RedToBlue(CType(Mon1.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(RedToBlue(CType(Mon1.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 10 Then
-                        MonU.MonDeath.Add(RedToGreen(CType(Mon1.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(RedToGreen(CType(Mon1.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 11 Then
-                        MonU.MonDeath.Add(RedToBlue(CType(Mon1.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(RedToBlue(CType(Mon1.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 12 Then
-                        MonU.MonDeath.Add(BlackToGray(CType(Mon1.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonDeath.Add(BlackToGray(CType(Mon1.MonDeath(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 13 Then
-                        MonU.MonDeath.Add(RedToBlue(CType(Mon1.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(RedToBlue(CType(Mon1.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 14 Then
-                        MonU.MonDeath.Add(BlueToGreen(CType(Mon1.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(BlueToGreen(CType(Mon1.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 15 Then
-                        MonU.MonDeath.Add(RedToBlack(CType(Mon1.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonDeath.Add(RedToBlack(CType(Mon1.MonDeath(i).Clone, Bitmap), False))
                     End If
                 Next i
             Else
@@ -1011,60 +1011,60 @@ skipit:
                     ' WhiteToGray differs by level, for example False on level 4 and True on level
                     ' 8.
                     If GameVars.Levelno = 1 Or GameVars.Levelno = 2 Then
-                        MonU.MonWalk.Add(RedToBlue(CType(Mon2.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(RedToBlue(CType(Mon2.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 3 Then
-                        MonU.MonWalk.Add(RedToYellow(CType(Mon2.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(RedToYellow(CType(Mon2.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 4 Then
-                        MonU.MonWalk.Add(BlueToBlack(CType(Mon2.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonWalk.Add(BlueToBlack(CType(Mon2.MonWalk(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 5 Then
-                        MonU.MonWalk.Add(WhiteToGray(CType(Mon2.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap), True))
+                        MonU.MonWalk.Add(WhiteToGray(CType(Mon2.MonWalk(i).Clone, Bitmap), True))
                     ElseIf GameVars.Levelno = 6 Then
-                        MonU.MonWalk.Add(RedToBlue(CType(Mon2.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(RedToBlue(CType(Mon2.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 7 Then
-                        MonU.MonWalk.Add(RedToGreen(CType(Mon2.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(RedToGreen(CType(Mon2.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 8 Then
-                        MonU.MonWalk.Add(BlueToBlack(CType(Mon2.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap), True))
+                        MonU.MonWalk.Add(BlueToBlack(CType(Mon2.MonWalk(i).Clone, Bitmap), True))
                     ElseIf GameVars.Levelno = 9 Then
-                        MonU.MonWalk.Add(RedToGreen(CType(Mon2.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(RedToGreen(CType(Mon2.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 10 Then
-                        MonU.MonWalk.Add(GreenToBlue(CType(Mon2.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(GreenToBlue(CType(Mon2.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 11 Then
-                        MonU.MonWalk.Add(GreenToRed(CType(Mon2.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(GreenToRed(CType(Mon2.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 12 Then
-                        MonU.MonWalk.Add(RedToGreen(CType(Mon2.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonWalk.Add(RedToGreen(CType(Mon2.MonWalk(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 13 Then
-                        MonU.MonWalk.Add(BlackToGray(CType(Mon2.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonWalk.Add(BlackToGray(CType(Mon2.MonWalk(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 14 Then
-                        MonU.MonWalk.Add(BlackToGray(CType(Mon2.MonWalk(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonWalk.Add(BlackToGray(CType(Mon2.MonWalk(i).Clone, Bitmap), False))
                     End If
                 Next i
                 For i = 0 To Mon2.MonAttack.Count - 1
                     If GameVars.Levelno = 1 Or GameVars.Levelno = 2 Then
-                        MonU.MonAttack.Add(RedToBlue(CType(Mon2.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(RedToBlue(CType(Mon2.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 3 Then
-                        MonU.MonAttack.Add(RedToYellow(CType(Mon2.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(RedToYellow(CType(Mon2.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 4 Then
-                        MonU.MonAttack.Add(BlueToBlack(CType(Mon2.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonAttack.Add(BlueToBlack(CType(Mon2.MonAttack(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 5 Then
-                        MonU.MonAttack.Add(WhiteToGray(CType(Mon2.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap), True))
+                        MonU.MonAttack.Add(WhiteToGray(CType(Mon2.MonAttack(i).Clone, Bitmap), True))
                     ElseIf GameVars.Levelno = 6 Then
-                        MonU.MonAttack.Add(RedToBlue(CType(Mon2.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(RedToBlue(CType(Mon2.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 7 Then
-                        MonU.MonAttack.Add(RedToGreen(CType(Mon2.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(RedToGreen(CType(Mon2.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 8 Then
-                        MonU.MonAttack.Add(BlueToBlack(CType(Mon2.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap), True))
+                        MonU.MonAttack.Add(BlueToBlack(CType(Mon2.MonAttack(i).Clone, Bitmap), True))
                     ElseIf GameVars.Levelno = 9 Then
-                        MonU.MonAttack.Add(RedToGreen(CType(Mon2.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(RedToGreen(CType(Mon2.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 10 Then
-                        MonU.MonAttack.Add(GreenToBlue(CType(Mon2.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(GreenToBlue(CType(Mon2.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 11 Then
-                        MonU.MonAttack.Add(GreenToRed(CType(Mon2.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(GreenToRed(CType(Mon2.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 12 Then
-                        MonU.MonAttack.Add(RedToGreen(CType(Mon2.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonAttack.Add(RedToGreen(CType(Mon2.MonAttack(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 13 Then
-                        MonU.MonAttack.Add(BlackToGray(CType(Mon2.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonAttack.Add(BlackToGray(CType(Mon2.MonAttack(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 14 Then
-                        MonU.MonAttack.Add(BlackToGray(CType(Mon2.MonAttack(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonAttack.Add(BlackToGray(CType(Mon2.MonAttack(i).Clone, Bitmap), False))
                     End If
                 Next i
                 ' In the hit loop, level 9 uses BlueToBlack while walk, attack and death use
@@ -1072,60 +1072,60 @@ skipit:
                 ' other frames.
                 For i = 0 To Mon2.MonHit.Count - 1
                     If GameVars.Levelno = 1 Or GameVars.Levelno = 2 Then
-                        MonU.MonHit.Add(RedToBlue(CType(Mon2.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(RedToBlue(CType(Mon2.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 3 Then
-                        MonU.MonHit.Add(RedToYellow(CType(Mon2.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(RedToYellow(CType(Mon2.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 4 Then
-                        MonU.MonHit.Add(BlueToBlack(CType(Mon2.MonHit(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonHit.Add(BlueToBlack(CType(Mon2.MonHit(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 5 Then
-                        MonU.MonHit.Add(WhiteToGray(CType(Mon2.MonHit(i / Diablo.FrameSkip).Clone, Bitmap), True))
+                        MonU.MonHit.Add(WhiteToGray(CType(Mon2.MonHit(i).Clone, Bitmap), True))
                     ElseIf GameVars.Levelno = 6 Then
-                        MonU.MonHit.Add(RedToBlue(CType(Mon2.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(RedToBlue(CType(Mon2.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 7 Then
-                        MonU.MonHit.Add(RedToGreen(CType(Mon2.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(RedToGreen(CType(Mon2.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 8 Then
-                        MonU.MonHit.Add(BlueToBlack(CType(Mon2.MonHit(i / Diablo.FrameSkip).Clone, Bitmap), True))
+                        MonU.MonHit.Add(BlueToBlack(CType(Mon2.MonHit(i).Clone, Bitmap), True))
                     ElseIf GameVars.Levelno = 9 Then
-                        MonU.MonHit.Add(BlueToBlack(CType(Mon2.MonHit(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonHit.Add(BlueToBlack(CType(Mon2.MonHit(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 10 Then
-                        MonU.MonHit.Add(GreenToBlue(CType(Mon2.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(GreenToBlue(CType(Mon2.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 11 Then
-                        MonU.MonHit.Add(GreenToRed(CType(Mon2.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(GreenToRed(CType(Mon2.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 12 Then
-                        MonU.MonHit.Add(RedToGreen(CType(Mon2.MonHit(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonHit.Add(RedToGreen(CType(Mon2.MonHit(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 13 Then
-                        MonU.MonHit.Add(BlackToGray(CType(Mon2.MonHit(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonHit.Add(BlackToGray(CType(Mon2.MonHit(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 14 Then
-                        MonU.MonHit.Add(BlackToGray(CType(Mon2.MonHit(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonHit.Add(BlackToGray(CType(Mon2.MonHit(i).Clone, Bitmap), False))
                     End If
                 Next i
                 For i = 0 To Mon2.MonDeath.Count - 1
                     If GameVars.Levelno = 1 Or GameVars.Levelno = 2 Then
-                        MonU.MonDeath.Add(RedToBlue(CType(Mon2.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(RedToBlue(CType(Mon2.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 3 Then
-                        MonU.MonDeath.Add(RedToYellow(CType(Mon2.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(RedToYellow(CType(Mon2.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 4 Then
-                        MonU.MonDeath.Add(BlueToBlack(CType(Mon2.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonDeath.Add(BlueToBlack(CType(Mon2.MonDeath(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 5 Then
-                        MonU.MonDeath.Add(WhiteToGray(CType(Mon2.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap), True))
+                        MonU.MonDeath.Add(WhiteToGray(CType(Mon2.MonDeath(i).Clone, Bitmap), True))
                     ElseIf GameVars.Levelno = 6 Then
-                        MonU.MonDeath.Add(RedToBlue(CType(Mon2.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(RedToBlue(CType(Mon2.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 7 Then
-                        MonU.MonDeath.Add(RedToGreen(CType(Mon2.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(RedToGreen(CType(Mon2.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 8 Then
-                        MonU.MonDeath.Add(BlueToBlack(CType(Mon2.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap), True))
+                        MonU.MonDeath.Add(BlueToBlack(CType(Mon2.MonDeath(i).Clone, Bitmap), True))
                     ElseIf GameVars.Levelno = 9 Then
-                        MonU.MonDeath.Add(RedToGreen(CType(Mon2.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(RedToGreen(CType(Mon2.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 10 Then
-                        MonU.MonDeath.Add(GreenToBlue(CType(Mon2.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(GreenToBlue(CType(Mon2.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 11 Then
-                        MonU.MonDeath.Add(GreenToRed(CType(Mon2.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(GreenToRed(CType(Mon2.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 12 Then
-                        MonU.MonDeath.Add(RedToGreen(CType(Mon2.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap)))
+                        MonU.MonDeath.Add(RedToGreen(CType(Mon2.MonDeath(i).Clone, Bitmap)))
                     ElseIf GameVars.Levelno = 13 Then
-                        MonU.MonDeath.Add(BlackToGray(CType(Mon2.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonDeath.Add(BlackToGray(CType(Mon2.MonDeath(i).Clone, Bitmap), False))
                     ElseIf GameVars.Levelno = 14 Then
-                        MonU.MonDeath.Add(BlackToGray(CType(Mon2.MonDeath(i / Diablo.FrameSkip).Clone, Bitmap), False))
+                        MonU.MonDeath.Add(BlackToGray(CType(Mon2.MonDeath(i).Clone, Bitmap), False))
                     End If
                 Next i
             Else

@@ -131,9 +131,8 @@ Partial Public Module Monster
                 RangTy = Mon1.RangedType
 
                 If GameVars.LevelNo = 34 Then            'Ogden not valid until quest active
-                    ' Exit For ends the whole pass, so no monster after this one is updated
-                    ' either.
-                    If GameVars.OgdenQuest < 8 Then Exit For
+                    ' Only this monster waits; the others on the level go on.
+                    If GameVars.OgdenQuest < 8 Then Continue For
                 End If
             Else
 
@@ -326,6 +325,7 @@ Partial Public Module Monster
                         'Killed Gharbad, add his staff
                         ItNo = ItemList.Length
                         ReDim Preserve ItemList(ItNo)
+                        ItemList(ItNo).MagNo = DefaultMagicItem(ItNo)
                         GetItUnique(ItNo, 7, "")
                         AddTreasure(MonList(B2).X, MonList(B2).Y, ItNo)
 

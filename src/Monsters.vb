@@ -199,7 +199,7 @@ Partial Public Module Monster
     Public Function RangeMonDistToChar(ByVal c As Byte) As Boolean
         Dim distfromchar As SByte
         'Is monster in range??
-        distfromchar = (GameVars.CharX - (MonList(c).X - GameVars.ScrLhsX)) + (GameVars.CharY - (MonList(c).Y - GameVars.ScrTopY))
+        distfromchar = Math.Abs(GameVars.CharX - (MonList(c).X - GameVars.ScrLhsX)) + Math.Abs(GameVars.CharY - (MonList(c).Y - GameVars.ScrTopY))
 
         If distfromchar > 4 Then
             RangeMonDistToChar = False

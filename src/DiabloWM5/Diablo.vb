@@ -335,14 +335,14 @@ Partial Public Class Diablo
             PDiablo.DiaMain.GameVars.Facing = 1
         End If
 
-        ' Spell animation length is divided by FrameSkip, e.g. FrameSkip 2 gives 8, 10 and 4
-        ' frames for "r", "w" and "s".
+        ' Spell animation frames per facing, as the sheets hold them: 16, 20 and 8 for "r", "w" and
+        ' "s". LoadCharMagPics, DrawChar and OnMainTimer divide by FrameSkip themselves.
         If PDiablo.DiabChar.CharVar.CharPrefix = "r" Then
-            PDiablo.Magic.CharMagFrames = 16 / FrameSkip
+            PDiablo.Magic.CharMagFrames = 16
         ElseIf PDiablo.DiabChar.CharVar.CharPrefix = "w" Then
-            PDiablo.Magic.CharMagFrames = 20 / FrameSkip
+            PDiablo.Magic.CharMagFrames = 20
         ElseIf PDiablo.DiabChar.CharVar.CharPrefix = "s" Then
-            PDiablo.Magic.CharMagFrames = 8 / FrameSkip
+            PDiablo.Magic.CharMagFrames = 8
         End If
 
         ' Empty or missing prefixes get the defaults "q" and "" before the magic pictures are
