@@ -19,9 +19,6 @@ Public Class DungeonTests
     ''' <summary>A new game in town (after Load, Status 0, the title menu's item types), then down the stairs.</summary>
     Private Shared Sub Dungeon(ByVal Prefix As String, Optional ByVal Levels As Integer = 1, Optional ByVal Town As Boolean = False)
         Game.Form.Status = 0
-        Items.LoadItType()
-        ' The game starts one new hero per run; here each test's new game starts from a blank one.
-        DiabChar.CharVar = New DiabChar.DiabloCharacter()
         Game.NewGame(Prefix)
         Magic.ActiveSpell = -1 : Game.Form.SpellOnly = False : Game.Form.SwingOnly = False
         If Town Then Exit Sub
