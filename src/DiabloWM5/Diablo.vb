@@ -211,6 +211,9 @@ Partial Public Class Diablo
             OutlineRct = New Rectangle(75, 100, 170, 40)
             e.Graphics.FillRectangle(New SolidBrush(Color.RoyalBlue), OutlineRct)
             e.Graphics.DrawString("Incorrect ""diabloui.dll"" file " + vbCrLf + "in the ""Diablo"" folder", New Font("Arial", 7, FontStyle.Regular), New SolidBrush(Color.White), 85, 110)
+        ElseIf Status = 3 Then
+            ' Under Mono the name entry's menu resizes the form, which repaints it blank.
+            PDiablo.Drawing.DrawToScreen()
         End If
     End Sub
 
