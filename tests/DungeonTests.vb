@@ -163,7 +163,7 @@ Public Class DungeonTests
     End Sub
 
     <Fact>
-    Public Sub TapOpensADoorAndAChest()
+    Public Sub TapOpensADoorAChestABookshelfAndAStand()
         Dungeon("w")
         OneMonster(-1, -1)
         Dim opened As Boolean = False
@@ -186,6 +186,14 @@ Public Class DungeonTests
         Tap(cx, cy)
         Assert.Equal(2, CInt(Map.MapList(cx, cy).HasObject))
         Assert.NotEqual(0, CInt(Map.MapList(cx, cy).Treasure))
+        ' A bookshelf (9) and a stand (11) on the same cell each give their item once.
+        For Each Obj As Short In {9, 11}
+            Map.MapList(cx, cy).Treasure = 0
+            Map.MapList(cx, cy).HasObject = Obj
+            Tap(cx, cy)
+            Assert.Equal(Obj + 1, CInt(Map.MapList(cx, cy).HasObject))
+            Assert.NotEqual(0, CInt(Map.MapList(cx, cy).Treasure))
+        Next
     End Sub
 
     <Fact>
@@ -247,6 +255,8 @@ Public Class DungeonTests
         Dim k As Integer = OneMonster(mx, my)
         Tap(mx, my)
         Assert.True(Ticks(Function() Mons()(k).MonAction = 5, 300))
+        ' It may have stepped towards the hero during the cast; from here it stays put.
+        mx = Mons()(k).X : my = Mons()(k).Y
         ' 5600 ms at spell level 1: the monster stays put for 4 s and wakes within 7 s.
         Ticks(Function() False, 400)
         Assert.Equal(5, CInt(Mons()(k).MonAction))
