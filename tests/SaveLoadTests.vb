@@ -18,13 +18,6 @@ Public Class SaveLoadTests
         Return f
     End Function
 
-    ''' <summary>Game.NewGame after what the title's New game does first: load the item types.</summary>
-    Private Shared Sub StartGame(ByVal Prefix As String, ByVal Name As String)
-        Game.Form.Show()
-        Items.LoadItType()
-        Game.NewGame(Prefix, Name)
-    End Sub
-
     Private Shared Sub OpenOptions()
         GameMenus.LowerClick(20, Map.MainTop.Height - 1 + 55 * 2)
         Assert.Equal(4, CInt(Game.Form.Status))
@@ -71,7 +64,7 @@ Public Class SaveLoadTests
 
     <Fact>
     Public Sub NameAlreadyUsedAsksFirst_CancelReturnsToNameEntry_YesStarts()
-        StartGame("r", "Taken")
+        Game.NewGame("r", "Taken")
         SaveInGame()
         Dim f As DiabloWM5.Diablo = NewRun()
         f.StatusZeroClick(MenuX, FirstBandY, 0)
@@ -93,7 +86,7 @@ Public Class SaveLoadTests
 
     <Fact>
     Public Sub ResumeSavesIntoTheNamesFolderOnlyWhileTheHeroLives()
-        StartGame("s", "Saver")
+        Game.NewGame("s", "Saver")
         If Directory.Exists(SaveDir("Saver")) Then Directory.Delete(SaveDir("Saver"), True)
         OpenOptions()
         DiabChar.CharVar.CurrHP = 0
@@ -110,7 +103,7 @@ Public Class SaveLoadTests
 
     <Fact>
     Public Sub LoadFromInGameOptionsRestoresTheSavedGame()
-        StartGame("w", "Roundtrip")
+        Game.NewGame("w", "Roundtrip")
         DiaMain.ExitLevel(1)
         DiaMain.MainTimer.Enabled = False
         Dim Axe As Short = Items.ItemList.Length
@@ -128,7 +121,7 @@ Public Class SaveLoadTests
         Dim Saved As GameInfo = DiaMain.GameVars
         Dim Frames As Integer() = {DiabChar.CharVar.CAttFrames, DiabChar.CharVar.CStandFrames, DiabChar.CharVar.CharAttSpeed}
 
-        StartGame("s", "Other")
+        Game.NewGame("s", "Other")
         OpenOptions()
         Game.Form.StatusZeroClick(MenuX, LoadY, 1)
         Assert.Equal(5, CInt(Game.Form.Status))
@@ -148,7 +141,7 @@ Public Class SaveLoadTests
 
     <Fact>
     Public Sub LoadCancelReturnsToTheInGameOptionsOrToTheTitle()
-        StartGame("r", "Canceller")
+        Game.NewGame("r", "Canceller")
         SaveInGame()
         OpenOptions()
         Dim f As DiabloWM5.Diablo = Game.Form
@@ -168,7 +161,7 @@ Public Class SaveLoadTests
 
     <Fact>
     Public Sub ExitDeletesTheWorkingFilesAndCloses_TheNextRunLoadsTheSave()
-        StartGame("r", "Exiter")
+        Game.NewGame("r", "Exiter")
         SaveInGame()
         Dim f As DiabloWM5.Diablo = Game.Form
         Dim Working As String() = {"Char", "GV", "Item", "Spell", "Town", "Map" & DiaMain.GameVars.Map1No, "Mon" & DiaMain.GameVars.Map16No, "Bone"}
@@ -200,7 +193,7 @@ Public Class SaveLoadTests
             Dim f As DiabloWM5.Diablo = NewRun()
             Assert.Equal({False, True, False, False, False}, {f.PlaySounds, f.PlayMusic, f.CellShading, f.MonLoS, f.UniqueCells})
             Assert.Equal({15, 1, 0}, {CInt(f.TimerInt), CInt(f.FrameSkip), CInt(f.ContWalk)})
-            StartGame("s", "Settler")
+            Game.NewGame("s", "Settler")
             Assert.Equal(15, DiaMain.MainTimer.Interval)
             Assert.Equal(8, CInt(Magic.CharMagFrames))
         Finally
@@ -213,7 +206,7 @@ Public Class SaveLoadTests
 
     <Fact>
     Public Sub EnterKeyTogglesSwingOnly()
-        StartGame("w", "Swinger")
+        Game.NewGame("w", "Swinger")
         Dim f As DiabloWM5.Diablo = Game.Form
         f.Activate()
         Dim Before As Boolean = f.SwingOnly
@@ -228,7 +221,7 @@ Public Class SaveLoadTests
 
     <Fact>
     Public Sub NewGameKeepsTheQuestObjectsForTheirLevels()
-        StartGame("w", "Quester")
+        Game.NewGame("w", "Quester")
         ' The town stairs at cell (28, 18) lead to level 5; level 6's side passage leads to 37.
         DiaMain.GameVars.ScrLhsX = 28 : DiaMain.GameVars.ScrTopY = 13
         DiaMain.ExitLevel(1)
