@@ -957,6 +957,7 @@ Public Sub MainClick(ByVal x As Short, ByVal y As Short)
     If MapX >= 0 And MapY >= 0 And MapX <= 31 And MapY <= 31 Then WriteMonsterInfo(MapX, MapY)
     GameVars.RangedX = x
     GameVars.RangedY = y
+    Dim Cell As MapCell = GetMapSquare(MapX, MapY)
     Dim Adjacent As Boolean = IsAdjacent(GameVars.ScrLhsX + GameVars.CharX, GameVars.ScrTopY + GameVars.CharY, MapX, MapY)
     If (Diablo.SpellOnly And ActiveSpell <> -1) Or Diablo.SwingOnly Then
         FaceCell(c)
@@ -964,7 +965,7 @@ Public Sub MainClick(ByVal x As Short, ByVal y As Short)
             CharActCounter = 0
             CharAction = 4
         End If
-    ElseIf GetMapSquare(MapX, MapY).HasMonster Then
+    ElseIf Cell.HasMonster Then
         If CharVar.IsRanged Or Adjacent Then
             FaceCell(c)
             CharActCounter = 0
@@ -974,21 +975,21 @@ Public Sub MainClick(ByVal x As Short, ByVal y As Short)
             GameVars.DestY = c.y
         End If
     ElseIf PickUpItem(MapX, MapY) Then
-    ElseIf Adjacent And Not (c.x = GameVars.CharX And c.y = GameVars.CharY) And (GetMapSquare(MapX, MapY).CellBg = 5 Or GetMapSquare(MapX, MapY).CellBg = 6 Or GetMapSquare(MapX, MapY).CellBg = 11 Or GetMapSquare(MapX, MapY).HasObject = 1 Or GetMapSquare(MapX, MapY).HasObject = 3 Or GetMapSquare(MapX, MapY).HasObject = 5 Or GetMapSquare(MapX, MapY).HasObject = 9 Or GetMapSquare(MapX, MapY).HasObject = 11) Then
-        If GetMapSquare(MapX, MapY).CellBg = 5 Then
+    ElseIf Adjacent And Not (c.x = GameVars.CharX And c.y = GameVars.CharY) And (Cell.CellBg = 5 Or Cell.CellBg = 6 Or Cell.CellBg = 11 Or Cell.HasObject = 1 Or Cell.HasObject = 3 Or Cell.HasObject = 5 Or Cell.HasObject = 9 Or Cell.HasObject = 11) Then
+        If Cell.CellBg = 5 Then
             SoundPlay("obj\dooropen.wav")
             OpenDoor(MapX, MapY)
-        ElseIf GetMapSquare(MapX, MapY).CellBg = 6 Then
+        ElseIf Cell.CellBg = 6 Then
             SoundPlay("obj\doorclos.wav")
             CloseDoor(MapX, MapY)
-        ElseIf GetMapSquare(MapX, MapY).CellBg = 11 Then
+        ElseIf Cell.CellBg = 11 Then
             SoundPlay("obj\sarc.wav")
             MapList(MapX, MapY).HasObject = 13
             AddTreasure(MapX, MapY, GenerateContainerItem(CByte(GameVars.LevelNo * 2), "Sarc", MapX, MapY))
-        ElseIf GetMapSquare(MapX, MapY).HasObject = 9 Or GetMapSquare(MapX, MapY).HasObject = 11 Then
-            SoundPlay(If(GetMapSquare(MapX, MapY).HasObject = 9, "obj\flipbook.wav", "obj\flipscrl.wav"))
+        ElseIf Cell.HasObject = 9 Or Cell.HasObject = 11 Then
+            SoundPlay(If(Cell.HasObject = 9, "obj\flipbook.wav", "obj\flipscrl.wav"))
             MapList(MapX, MapY).HasObject += 1
-            AddTreasure(MapX, MapY, GenerateBookItem(GameVars.LevelNo, If(MapList(MapX, MapY).HasObject = 10, "Shelf", "Stand")))
+            AddTreasure(MapX, MapY, GenerateBookItem(GameVars.LevelNo, If(Cell.HasObject = 9, "Shelf", "Stand")))
         Else
             SoundPlay("obj\chest.wav")
             MapList(MapX, MapY).HasObject += 1
@@ -998,7 +999,7 @@ Public Sub MainClick(ByVal x As Short, ByVal y As Short)
             Next
         End If
         DrawMain(1)
-    ElseIf GetMapSquare(MapX, MapY).HasObject = 22 And GameVars.LevelNo >= 35 And GameVars.LevelNo <= 37 Then
+    ElseIf Cell.HasObject = 22 And GameVars.LevelNo >= 35 And GameVars.LevelNo <= 37 Then
         QuestTalk(GameVars.LevelNo - 21)
         DrawMain(1)
     Else
