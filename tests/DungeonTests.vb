@@ -253,9 +253,16 @@ Public Class DungeonTests
         Dim d As Point = FreeLine(3)
         Dim mx As Integer = HeroX() + 3 * d.X, my As Integer = HeroY() + 3 * d.Y
         Dim k As Integer = OneMonster(mx, my)
-        Tap(mx, my)
-        Assert.True(Ticks(Function() Mons()(k).MonAction = 5, 300))
-        ' It may have stepped towards the hero during the cast; from here it stays put.
+        ' It may step out of the curse's reach during the cast: as a player does, tap it again.
+        Dim held As Boolean = False
+        For i As Integer = 1 To 5
+            DiabChar.CharVar.CurrMana = DiabChar.CharVar.MaxMana
+            Tap(Mons()(k).X, Mons()(k).Y)
+            held = Ticks(Function() Mons()(k).MonAction = 5, 100)
+            If held Then Exit For
+        Next
+        Assert.True(held)
+        ' From here it stays put.
         mx = Mons()(k).X : my = Mons()(k).Y
         ' 5600 ms at spell level 1: the monster stays put for 4 s and wakes within 7 s.
         Ticks(Function() False, 400)
