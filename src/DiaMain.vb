@@ -797,7 +797,7 @@ Public Sub TalkClick(ByVal x As Integer, ByVal y As Integer)
                             GameVars.BlindQuest = 3
                         Case 16
                             ' Stage 9 closes the box. No line is chosen for it.
-                            If GameVars.BoneQuest = 3 Then
+                            If GameVars.BoneQuest = 2 Then
                                 TalkString = 150
                                 SoundPlay(CharVar.SoundPrefix & "\Bone.wav")
                                 GameVars.BoneQuest = 4
@@ -1005,7 +1005,7 @@ Public Sub MainClick(ByVal x As Short, ByVal y As Short)
     Else
         GameVars.DestX = c.x
         GameVars.DestY = c.y
-        If CharAction = 3 Then
+        If CharAction = 3 Or CharAction = 5 Or CharAction = 6 Then
             CharAction = 1
             CharActCounter = 0
         End If

@@ -1306,7 +1306,7 @@ Public Module GameMenus
         If GameVars.BoneQuest >= 2 And GameVars.BoneQuest < 10 Then
             If SCount = ClickRow Then
                 tmp = GameVars.BoneQuest
-                GameVars.BoneQuest = 3
+                GameVars.BoneQuest = 2
                 DiaMain.PerTalk = 16
                 DiaMain.TalkAction = 6
                 DiaMain.TalkClick((85 * Diablo.ResType), (56 * Diablo.ResType))
@@ -1907,7 +1907,7 @@ Public Module GameMenus
 
         ' create black box background
         ym = 150 * Diablo.ResType
-        DrGr.FillRectangle(New SolidBrush(Color.Black), New Rectangle(ym, 195 * Diablo.ResType, 60, 24 * Diablo.ResType))
+        DrGr.FillRectangle(New SolidBrush(Color.Black), New Rectangle(ym, 195 * Diablo.ResType, 60 * Diablo.ResType, 24 * Diablo.ResType))
 
         BoxTop = 195
         'Write item name centered on 161,'boxtop'

@@ -212,7 +212,7 @@ Public Module Ranged
             Else
                 GetMissilePic = 4
             End If
-        ElseIf xx < 0 And yy < 0 Then
+        ElseIf xx <= 0 And yy < 0 Then
             '2
             ang = Math.Atan(xx * -1 / (yy * -1)) * 180 / Math.PI
             If ang <= 27 Then
@@ -226,7 +226,7 @@ Public Module Ranged
             Else
                 GetMissilePic = 4
             End If
-        ElseIf xx > 0 And yy < 0 Then
+        ElseIf xx > 0 And yy <= 0 Then
             '3
             ang = Math.Atan(xx / (yy * -1)) * 180 / Math.PI
             If ang <= 27 Then

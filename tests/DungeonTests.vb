@@ -63,9 +63,9 @@ Public Class DungeonTests
     End Function
 
     ''' <summary>A step (dx, dy) from the hero whose cells at 1 .. Reach steps are all floor.</summary>
-    Private Shared Function FreeLine(ByVal Reach As Integer, Optional ByVal Diagonal As Boolean = False) As Point
+    Private Shared Function FreeLine(ByVal Reach As Integer, Optional ByVal Diagonal As Boolean = False, Optional ByVal Axis As Boolean = False) As Point
         For Each d As Point In {New Point(1, 0), New Point(0, 1), New Point(-1, 0), New Point(0, -1), New Point(1, 1), New Point(-1, -1), New Point(1, -1), New Point(-1, 1)}
-            If Diagonal And (d.X = 0 Or d.Y = 0) Then Continue For
+            If Diagonal And (d.X = 0 Or d.Y = 0) Or Axis And d.X <> 0 And d.Y <> 0 Then Continue For
             Dim ok As Boolean = True
             For r As Integer = 1 To Reach
                 ok = ok AndAlso Floor(HeroX() + r * d.X, HeroY() + r * d.Y)
@@ -143,9 +143,10 @@ Public Class DungeonTests
         Dungeon("w")
         Assert.Equal(1, CInt(DiaMain.GameVars.LevelNo))
         OneMonster(-1, -1)
-        ' A tap two cells away walks there.
+        ' A tap two cells away walks there, even while the hero is being hit.
         Dim d As Point = FreeLine(2, True)
         Dim tx As Integer = HeroX() + 2 * d.X, ty As Integer = HeroY() + 2 * d.Y
+        DiabChar.CharAction = 6
         Tap(tx, ty)
         Assert.True(Ticks(Function() HeroX() = tx And HeroY() = ty))
         ' The stairs down (CellBg 9) lead to level 2, beside its stairs up.
@@ -224,11 +225,9 @@ Public Class DungeonTests
                 LearnAndChoose(1)
                 Game.Form.SpellOnly = True
             End If
-            ' Missiles step along the screen's diagonals, which are the map's diagonals: the arrow's
-            ' monster stands beside the hero, the firebolt's two cells away.
-            Dim r As Integer = If(cls = "r", 1, 2)
-            Dim d As Point = FreeLine(r, True)
-            Dim mx As Integer = HeroX() + r * d.X, my As Integer = HeroY() + r * d.Y
+            ' The monster stands one cell along a map axis, a slope of 1:2 on the screen.
+            Dim d As Point = FreeLine(1, Axis:=True)
+            Dim mx As Integer = HeroX() + d.X, my As Integer = HeroY() + d.Y
             Dim k As Integer = OneMonster(mx, my)
             Mons()(k).CurrHP = 300
             Dim mana As Short = DiabChar.CharVar.CurrMana
@@ -484,6 +483,48 @@ Public Class DungeonTests
     End Sub
 
     ''' <summary>Down to level 4, then its side level: 33 in a game with Gharbad, 34 (Ogden's sign) without.</summary>
+    <Fact>
+    Public Sub AShotStraightUpOrStraightRightFliesThatWay()
+        Dungeon("r")
+        Dim p As DiaMain.CellLoc = DiaMain.GetPixelCellLoc(DiaMain.GameVars.CharX, DiaMain.GameVars.CharY)
+        Dim RList As FieldInfo = GetType(Ranged).GetField("RList", BindingFlags.NonPublic Or BindingFlags.Static)
+        For Each shot In {(0, -60, 8), (60, 0, 12)}
+            Ranged.FireRanged("c", 1, DiaMain.GameVars.CharX, DiaMain.GameVars.CharY, CShort(p.x + shot.Item1), CShort(p.y + shot.Item2))
+            Dim l As Ranged.RangedList() = CType(RList.GetValue(Nothing), Ranged.RangedList())
+            Assert.Equal(shot.Item3, CInt(l(l.Length - 1).MissPic))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub AScrollOfTownPortalReadBesideTheStairsLeadsToTown()
+        Dungeon("w", 2)
+        OneMonster(-1, -1)
+        GameMenus.UseItem(NewItem("Scroll of Town Portal"))
+        Dim px As Integer = DiaMain.GameVars.TPortalX, py As Integer = DiaMain.GameVars.TPortalY
+        Assert.Equal(16, CInt(Map.MapList(px, py).HasObject))
+        Tap(px, py)
+        Assert.True(Ticks(Function() DiaMain.GameVars.LevelNo <> 2))
+        Assert.Equal(0, CInt(DiaMain.GameVars.LevelNo))
+    End Sub
+
+    <Fact>
+    Public Sub TheBoneLecternSpeaksAndMovesTheQuestOn()
+        Dungeon("w", 0, True)
+        ' The town stairs at cell (28, 18) lead to level 5; level 6's side passage leads to 37.
+        DiaMain.GameVars.ScrLhsX = 28 : DiaMain.GameVars.ScrTopY = 13
+        DiaMain.ExitLevel(1)
+        DiaMain.ExitLevel(1)
+        DiaMain.ExitLevel(2)
+        DiaMain.MainTimer.Enabled = False
+        Assert.Equal(2, CInt(DiaMain.GameVars.BoneQuest))
+        PlaceHero(14, 28)
+        DiaMain.TalkStrArr.Clear()
+        Tap(15, 28)
+        Assert.Equal(16, CInt(DiaMain.PerTalk))
+        Assert.NotEmpty(DiaMain.TalkStrArr)
+        Assert.Equal(4, CInt(DiaMain.GameVars.BoneQuest))
+    End Sub
+
     Private Shared Sub SideLevel(ByVal Gharbad As Boolean)
         For i As Integer = 1 To 40
             Dungeon("w", 0, True)

@@ -272,7 +272,7 @@ Public Class PanelTests
         ' Each quest alone in the log; the sign quest at 9 is ready for its reward, not listed.
         Dim wrong As New List(Of String)
         For Each q In {("ButcherQuest", 2, 77), ("GharbadQuest", 2, 106), ("LeoricQuest", 2, 96), ("WaterQuest", 2, 86), ("RockQuest", 3, 122),
-                       ("ValorQuest", 2, 132), ("BlindQuest", 2, 141), ("ZharQuest", 2, 160), ("BoneQuest", 3, 150)}
+                       ("ValorQuest", 2, 132), ("BlindQuest", 2, 141), ("ZharQuest", 2, 160), ("BoneQuest", 2, 150)}
             SetQuests(q.Item1, q.Item2, "OgdenQuest", 9)
             Dim n As Integer = ItemList.Length
             Tap(QuestBtn)
@@ -333,6 +333,9 @@ Public Class PanelTests
         Assert.Equal(Pic("Main/BulbTop0.bmp").GetPixel(30, 6).ToArgb(), scr.GetPixel(130, 347).ToArgb())
         Assert.Equal(Pic("Main/BulbTop1.bmp").GetPixel(30, 6).ToArgb(), scr.GetPixel(500, 347).ToArgb())
         Assert.Equal(Color.Gold.ToArgb(), scr.GetPixel(566, 440).ToArgb())
+        Drawing.DrGr.Clear(Color.White)
+        GameMenus.WriteItemInfo(CharVar.ItHand1)         ' its black box is 120 wide, right of the name
+        Assert.Equal(Color.Black.ToArgb(), scr.GetPixel(416, 391).ToArgb())
         Game.Form.SpellOnly = False
         Tap(BookBtn)
         Assert.Equal(Pic("Main/Quest.gif").GetPixel(160, 300).ToArgb(), scr.GetPixel(480, 300).ToArgb())

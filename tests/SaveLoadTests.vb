@@ -33,6 +33,11 @@ Public Class SaveLoadTests
         Return (50 + 12 * (Array.FindIndex(Rows, Function(d) d.Name = Name) + 1)) * 2 + 6
     End Function
 
+    ''' <summary>The map file numbers of the running game's sixteen levels.</summary>
+    Private Shared Function MapNos() As Object()
+        Return Enumerable.Range(1, 16).Select(Function(i) GetType(GameInfo).GetField("Map" & i & "No").GetValue(DiaMain.GameVars)).ToArray()
+    End Function
+
     Private Shared Sub SaveInGame()
         OpenOptions()
         Game.Form.StatusZeroClick(MenuX, FirstBandY, 1)
@@ -122,11 +127,16 @@ Public Class SaveLoadTests
         Dim Frames As Integer() = {DiabChar.CharVar.CAttFrames, DiabChar.CharVar.CStandFrames, DiabChar.CharVar.CharAttSpeed}
 
         Game.NewGame("s", "Other")
+        Dim OtherMaps As Object() = MapNos()
         OpenOptions()
         Game.Form.StatusZeroClick(MenuX, LoadY, 1)
         Assert.Equal(5, CInt(Game.Form.Status))
         Game.Form.StatusFiveClick(200, RowY("Roundtrip"))
         DiaMain.MainTimer.Enabled = False
+        ' The running game's working maps are gone, except those the loaded game uses too.
+        For Each n As Object In OtherMaps.Except(MapNos())
+            Assert.False(File.Exists(Game.Form.MainLoc & "Map" & n & ".dia"), "Map" & n)
+        Next
         Assert.Equal(1, CInt(Game.Form.Status))
         Assert.Equal("Roundtrip", DiabChar.CharVar.CharName)
         Assert.Equal(1, CInt(DiaMain.GameVars.LevelNo))
@@ -188,7 +198,12 @@ Public Class SaveLoadTests
     Public Sub ConfigLinesAreAppliedAtStart()
         Dim Config As String = Game.Form.MainLoc & "config.txt"
         Dim Shipped As String = File.ReadAllText(Config)
+        ' Load leaves its reader of config.txt open until the collector closes it.
+        Dim Collect As Action = Sub()
+                                    GC.Collect() : GC.WaitForPendingFinalizers()
+                                End Sub
         Try
+            Collect()
             File.WriteAllText(Config, "0 sounds" & vbLf & "1 music" & vbLf & "0" & vbLf & "20; interval" & vbLf & "1 skip" & vbLf & "0 walk" & vbLf & "0 shading" & vbLf & "0 sight" & vbLf & "0 colours" & vbLf)
             Dim f As DiabloWM5.Diablo = NewRun()
             Assert.Equal({False, True, False, False, False}, {f.PlaySounds, f.PlayMusic, f.CellShading, f.MonLoS, f.UniqueCells})
@@ -197,6 +212,7 @@ Public Class SaveLoadTests
             Assert.Equal(15, DiaMain.MainTimer.Interval)
             Assert.Equal(8, CInt(Magic.CharMagFrames))
         Finally
+            Collect()
             File.WriteAllText(Config, Shipped)
         End Try
         Dim g As DiabloWM5.Diablo = NewRun()
@@ -205,9 +221,13 @@ Public Class SaveLoadTests
     End Sub
 
     <Fact>
-    Public Sub EnterKeyTogglesSwingOnly()
-        Game.NewGame("w", "Swinger")
-        Dim f As DiabloWM5.Diablo = Game.Form
+    Public Sub EnterKeyTogglesSwingOnlyAfterNameEntry()
+        Dim f As DiabloWM5.Diablo = NewRun()
+        f.StatusZeroClick(MenuX, FirstBandY, 0)
+        f.StatusTwoClick(150, 100)
+        f.Controls(0).Text = "Swinger"
+        f.StatusThreeClick(260, 240)
+        DiaMain.MainTimer.Enabled = False
         f.Activate()
         Dim Before As Boolean = f.SwingOnly
         SendKeys.SendWait("{ENTER}")

@@ -298,6 +298,7 @@ Partial Public Class Diablo
         If Not PName Is Nothing Then
             PName.Dispose()
             PName = Nothing
+            Me.Focus()
         End If
         If Not ChooseChar Is Nothing Then
             ChooseChar.Dispose()
@@ -554,6 +555,7 @@ Partial Public Class Diablo
             ' Taps below the last listed name do nothing. LoadCharName is rebuilt on every visit
             ' to the list, so indices match the names on screen.
             If LNo < LoadCharName.Count Then
+                If Background Is Nothing Then PDiablo.DiaMain.DeleteAllFiles()
                 PDiablo.DiaMain.LoadAllFiles(LoadCharName.Item(LNo))
 
                 Initialisegame("L")
