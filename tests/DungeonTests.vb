@@ -508,7 +508,7 @@ Public Class DungeonTests
     End Sub
 
     <Fact>
-    Public Sub TheBoneLecternSpeaksAndMovesTheQuestOn()
+    Public Sub NewGameKeepsTheBoneLecterns_ATapOnOneSpeaksAndMovesTheQuestOn()
         Dungeon("w", 0, True)
         ' The town stairs at cell (28, 18) lead to level 5; level 6's side passage leads to 37.
         DiaMain.GameVars.ScrLhsX = 28 : DiaMain.GameVars.ScrTopY = 13
@@ -516,6 +516,8 @@ Public Class DungeonTests
         DiaMain.ExitLevel(1)
         DiaMain.ExitLevel(2)
         DiaMain.MainTimer.Enabled = False
+        Assert.Equal(37, CInt(DiaMain.GameVars.LevelNo))
+        Assert.Equal({22, 22, 24, 24}, {Map.MapList(15, 28).HasObject, Map.MapList(16, 9).HasObject, Map.MapList(12, 13).HasObject, Map.MapList(19, 13).HasObject})
         Assert.Equal(2, CInt(DiaMain.GameVars.BoneQuest))
         PlaceHero(14, 28)
         DiaMain.TalkStrArr.Clear()

@@ -238,17 +238,4 @@ Public Class SaveLoadTests
         Assert.Equal(Before, f.SwingOnly)
         Assert.Equal(If(Before, 3, 1), CInt(DiabChar.CharAction))
     End Sub
-
-    <Fact>
-    Public Sub NewGameKeepsTheQuestObjectsForTheirLevels()
-        Game.NewGame("w", "Quester")
-        ' The town stairs at cell (28, 18) lead to level 5; level 6's side passage leads to 37.
-        DiaMain.GameVars.ScrLhsX = 28 : DiaMain.GameVars.ScrTopY = 13
-        DiaMain.ExitLevel(1)
-        DiaMain.ExitLevel(1)
-        DiaMain.ExitLevel(2)
-        DiaMain.MainTimer.Enabled = False
-        Assert.Equal(37, CInt(DiaMain.GameVars.LevelNo))
-        Assert.Equal({22, 22, 24, 24}, {Map.MapList(15, 28).HasObject, Map.MapList(16, 9).HasObject, Map.MapList(12, 13).HasObject, Map.MapList(19, 13).HasObject})
-    End Sub
 End Class
