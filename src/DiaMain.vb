@@ -605,13 +605,13 @@ Public Sub TalkClick(ByVal x As Integer, ByVal y As Integer)
         Else
             If y > 120 * Diablo.ResType And y < 131 * Diablo.ResType Then
                 ' Quest speakers (8 and above) close the box. Townspeople go back to their menu,
-                ' with paging and the spoken line reset.
+                ' with the spoken line reset. Both reset the paging or scroll line.
                 If PerTalk >= 8 Then
                     PerTalk = -1
                 Else
-                    TalkCounter = 0
                     TalkString = 0
                 End If
+                TalkCounter = 0
                 TalkAction = 0
                 DrawMain(1)
             ElseIf TalkAction <= 5 Then

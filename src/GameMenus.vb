@@ -1242,7 +1242,7 @@ Public Module GameMenus
         If GameVars.RockQuest = 3 Or GameVars.RockQuest = 4 Then
             If SCount = ClickRow Then
                 ' TalkClick runs with the quest forced to the stage that speaks its line (1 for
-                ' Gharbad, Leoric and Water, 3 for Bone, 2 for the others), and then the real stage
+                ' Gharbad, Leoric and Water, 2 for the others), and then the real stage
                 ' is restored. Replaying the text from the log therefore leaves quest progress
                 ' unchanged.
                 tmp = GameVars.RockQuest

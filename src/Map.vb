@@ -2017,12 +2017,12 @@ Public Module Map
     End Sub
     ''' <summary>
     ''' Opens a portal (HasObject 16) one cell +X of x, y, or on the nearest walkable neighbour when
-    ''' that cell is blocked or is a stairs or exit tile (8, 9, 14, 15), and returns its cell. The
-    ''' hero comes back out one cell -X of it.
+    ''' that cell is blocked, is a stairs or exit tile (8, 9, 14, 15) or has a blocked -X neighbour,
+    ''' and returns its cell. The hero comes back out one cell -X of it.
     ''' </summary>
     Public Function AddPortal(ByVal x As SByte, ByVal y As SByte) As DiaMain.CellLoc
         Dim Loc As DiaMain.CellLoc
-        Dim Free = Function(cx As Integer, cy As Integer) DiabChar.WalkCell(cx, cy) And Array.IndexOf({8, 9, 14, 15}, CInt(GetMapSquare(cx, cy).CellBg)) < 0
+        Dim Free = Function(cx As Integer, cy As Integer) DiabChar.WalkCell(cx, cy) And DiabChar.WalkCell(cx - 1, cy) And Array.IndexOf({8, 9, 14, 15}, CInt(GetMapSquare(cx, cy).CellBg)) < 0
         Loc.x = x + 1 : Loc.y = y
         If Not Free(Loc.x, Loc.y) Then
             For Each d As Point In {New Point(0, 1), New Point(0, -1), New Point(-1, 0), New Point(1, 1), New Point(-1, 1), New Point(1, -1), New Point(-1, -1)}

@@ -237,7 +237,7 @@ Partial Public Module Monster
         ' scaling by ResType.
         l = (161 - 4 * Len("Armour Class :   " & thisMon.AC) / 2) * Diablo.ResType
         ' The box is 24 pixels high, enough for the three 8-pixel rows written below.
-        DrGr.FillRectangle(New SolidBrush(Color.Black), New Rectangle(l, 195 * Diablo.ResType, 4 * Len("Armour Class :   " & thisMon.AC), 24 * Diablo.ResType))
+        DrGr.FillRectangle(New SolidBrush(Color.Black), New Rectangle(l, 195 * Diablo.ResType, 4 * Len("Armour Class :   " & thisMon.AC) * Diablo.ResType, 24 * Diablo.ResType))
         writey = 195
         If isuni Then
             WriteGametext(thisMon.MonName, 161 - (4 * (thisMon.MonName.Length / 2)), writey, 7, Color.Gold)

@@ -205,6 +205,11 @@ Public Class DungeonTests
         ' The level's unique: its drop is always an item.
         Dim k As Integer = OneMonster(mx, my, 3)
         Mons()(k).CurrHP = 3
+        ' Its black info box is as wide as its text, 4 pixels a character doubled at 640x480.
+        Drawing.DrGr.Clear(Color.White)
+        Monster.WriteMonsterInfo(CByte(mx), CByte(my))
+        Dim scr As Bitmap = CType(GetType(Drawing).GetField("DrScr", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Bitmap)
+        Assert.Equal(Color.Black.ToArgb(), scr.GetPixel(380, 436).ToArgb())
         Tap(mx, my)
         Assert.Equal(3, CInt(DiabChar.CharAction))
         Assert.True(Ticks(Function() Mons()(k).MonDead))
@@ -482,7 +487,6 @@ Public Class DungeonTests
         Monster.LoadMonPics()
     End Sub
 
-    ''' <summary>Down to level 4, then its side level: 33 in a game with Gharbad, 34 (Ogden's sign) without.</summary>
     <Fact>
     Public Sub AShotStraightUpOrStraightRightFliesThatWay()
         Dungeon("r")
@@ -496,15 +500,21 @@ Public Class DungeonTests
     End Sub
 
     <Fact>
-    Public Sub AScrollOfTownPortalReadBesideTheStairsLeadsToTown()
+    Public Sub AScrollOfTownPortalReadBesideTheStairsLeadsToTownAndBackOntoFloor()
         Dungeon("w", 2)
-        OneMonster(-1, -1)
+        ' The stairs are +X of the hero; a monster stands -X of the next cell the portal may take.
+        Dim hx As Integer = HeroX(), hy As Integer = HeroY()
+        OneMonster(If(Floor(hx - 1, hy + 1), hx - 1, -1), hy + 1)
         GameMenus.UseItem(NewItem("Scroll of Town Portal"))
         Dim px As Integer = DiaMain.GameVars.TPortalX, py As Integer = DiaMain.GameVars.TPortalY
         Assert.Equal(16, CInt(Map.MapList(px, py).HasObject))
+        Assert.True(DiabChar.WalkCell(px - 1, py))
         Tap(px, py)
         Assert.True(Ticks(Function() DiaMain.GameVars.LevelNo <> 2))
         Assert.Equal(0, CInt(DiaMain.GameVars.LevelNo))
+        Tap(23, 22)
+        Assert.True(Ticks(Function() DiaMain.GameVars.LevelNo = 2))
+        Assert.Equal({px - 1, py}, {HeroX(), HeroY()})
     End Sub
 
     <Fact>
@@ -527,6 +537,7 @@ Public Class DungeonTests
         Assert.Equal(4, CInt(DiaMain.GameVars.BoneQuest))
     End Sub
 
+    ''' <summary>Down to level 4, then its side level: 33 in a game with Gharbad, 34 (Ogden's sign) without.</summary>
     Private Shared Sub SideLevel(ByVal Gharbad As Boolean)
         For i As Integer = 1 To 40
             Dungeon("w", 0, True)

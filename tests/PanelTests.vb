@@ -297,6 +297,15 @@ Public Class PanelTests
         Tap(QuestBtn)
         Tap(New Point(200, 30))
         Assert.True(Says(150))
+        ' Closed part-way through its scroll, the text replays from its first line.
+        For i As Integer = 1 To 30
+            DiaMain.DrawMain(1)
+        Next
+        DiaMain.TownClick(CShort(150 * R), CShort(125 * R))
+        Assert.Equal(-1, CInt(DiaMain.PerTalk))
+        Tap(QuestBtn)
+        Tap(New Point(200, 30))
+        Assert.InRange(CInt(DiaMain.TalkCounter), 0, 9)
     End Sub
 
     <Fact>
