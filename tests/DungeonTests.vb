@@ -208,8 +208,7 @@ Public Class DungeonTests
         ' Its black info box is as wide as its text, 4 pixels a character doubled at 640x480.
         Drawing.DrGr.Clear(Color.White)
         Monster.WriteMonsterInfo(CByte(mx), CByte(my))
-        Dim scr As Bitmap = CType(GetType(Drawing).GetField("DrScr", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Bitmap)
-        Assert.Equal(Color.Black.ToArgb(), scr.GetPixel(380, 436).ToArgb())
+        Assert.Equal(Color.Black.ToArgb(), PanelTests.Screen().GetPixel(380, 436).ToArgb())
         Tap(mx, my)
         Assert.Equal(3, CInt(DiabChar.CharAction))
         Assert.True(Ticks(Function() Mons()(k).MonDead))

@@ -67,7 +67,7 @@ Public Class PanelTests
         Return New Bitmap((Game.Form.ImgLoc & Name).Replace("\"c, "/"c))
     End Function
 
-    Private Function Screen() As Bitmap
+    Friend Shared Function Screen() As Bitmap
         Return CType(GetType(Drawing).GetField("DrScr", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Bitmap)
     End Function
 
