@@ -8,9 +8,11 @@ Partial Public Module Items
 #Region " Tn Add Item Affects "
     Public Function TnAddPrefixInfo(ByVal IVar As ItemVar, ByVal PrefixName As String) As ItemVar
         Dim GoodNo As Short = 0
-        Dim RandItm As New System.Random
+        Dim RandItm As System.Random = ItRnd
         GoodNo = FindItPrefix(PrefixName)
         Dim LVar As Short = 0
+        ' The entry LVar is rolled from, whose MaxValue scales the value at the end.
+        Dim RollNo As Integer = GoodNo
         ' Titles are matched by exact string. A title found in no list leaves the stats and
         ' Affects untouched.
         If Prefix(GoodNo).Title = "hyena" Or Prefix(GoodNo).Title = "frog" Or Prefix(GoodNo).Title = "spider" Or Prefix(GoodNo).Title = "raven" _
@@ -68,12 +70,13 @@ Partial Public Module Items
             ' range is set apart from the to-hit range. That entry must exist for every title in
             ' this list.
             Dim tmpIntVar As Integer = FindItPrefix(PrefixName + "d")
+            RollNo = tmpIntVar
             LVar = CShort(RandItm.Next(Prefix(tmpIntVar).MinValue, Prefix(tmpIntVar).MaxValue + 1))
 
             If LVar > 0 Then
                 ' Affects is replaced here, so the item text shows the damage bonus while both
                 ' stats are stored. LVar now holds the damage roll, and the value scaling below
-                ' divides it by the base prefix's MaxValue.
+                ' divides it by the "d" entry's MaxValue.
                 IVar.Affects = "+" + CStr(LVar) + "% To Damage"
             Else
                 IVar.Affects = CStr(LVar) + "% To Damage"
@@ -161,7 +164,7 @@ Partial Public Module Items
         ' 500, MaxValue 10, roll 5 adds 100 at the line above, then 5/10 * 400 = 200 here. A
         ' negative roll lowers the value. If no title list matched, LVar is still 0 and only Min
         ' is added. A MaxValue of 0 makes the ratio infinite or NaN, and CInt then throws.
-        IVar.Value = CInt(IVar.Value + ((CDbl(LVar) / CDbl(Prefix(GoodNo).MaxValue)) * (Prefix(GoodNo).Max - Prefix(GoodNo).Min)))
+        IVar.Value = CInt(IVar.Value + ((CDbl(LVar) / CDbl(Prefix(RollNo).MaxValue)) * (Prefix(GoodNo).Max - Prefix(GoodNo).Min)))
         Return IVar
     End Function
 #End Region

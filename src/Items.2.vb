@@ -5,13 +5,13 @@ Partial Public Module Items
         Dim Counter As Short, Num As Short
         Dim Value As SByte
         Dim PorS() As String
-        Dim NumGen As New Random
+        Dim NumGen As Random = ItRnd
 
         'Returns if the item is a potion or obviously a unique item
         If ItemList(ItemNo).ItType = "Healing Potion" Or ItemList(ItemNo).ItType = "Mana Potion" Or _
                ItemList(ItemNo).ItType = "Potion of Healing" Or ItemList(ItemNo).ItType = "Potion of Mana" Or _
                ItemList(ItemNo).ItType = "Potion of Full Healing" Or ItemList(ItemNo).ItType = "Potion of Full Mana" Or _
-               FindItType(ItemNo).ItemClass = "O" Or FindItType(ItemNo).ItemClass = "C" Then Exit Sub
+               FindItType(ItemNo).ItemClass = "O" Or FindItType(ItemNo).ItemClass = "C" Or FindItType(ItemNo).ItemClass = "M" Then Exit Sub
 
         'Checks if this is a unique item
         Num = NumGen.Next(1, 1001)
@@ -78,12 +78,12 @@ Partial Public Module Items
                 ItemList(ItemNo).ItName = PorS(Counter) & " " & ItemList(ItemNo).ItType
                 AddPrefixInfo(ItemNo, PorS(Counter))
                 ' A positive multiplier scales the price up. For example, multiplier 3 turns a
-                ' value of 100 into 300.
+                ' value of 100 into 300, while a cursed -4 turns it into 25.
                 Value = Prefix(FindItPrefix(PorS(Counter))).Multiplier
                 If Value > 0 Then
                     ItemList(ItemNo).Value = ItemList(ItemNo).Value * Value
                 Else
-                    ItemList(ItemNo).Value = ItemList(ItemNo).Value / Value
+                    ItemList(ItemNo).Value = ItemList(ItemNo).Value / -Value
                 End If
 
             ElseIf Num <= 833 Then
@@ -131,7 +131,7 @@ Partial Public Module Items
                 If Value > 0 Then
                     ItemList(ItemNo).Value = ItemList(ItemNo).Value * Value
                 Else
-                    ItemList(ItemNo).Value = ItemList(ItemNo).Value / Value
+                    ItemList(ItemNo).Value = ItemList(ItemNo).Value / -Value
                 End If
             Else
                 'One prefix and one suffix
@@ -225,12 +225,12 @@ Partial Public Module Items
                 AddSuffixInfo(ItemNo, PorS(Counter))
 
                 ' The two multipliers are added, not multiplied. Prefix 2 and suffix 3 scale the
-                ' price by 5, not 6.
+                ' price by 5, not 6; a sum of 0 leaves it as it is.
                 Value = Value + Suffix(FindItSuffix(PorS(Counter))).Multiplier
                 If Value > 0 Then
                     ItemList(ItemNo).Value = ItemList(ItemNo).Value * Value
-                Else
-                    ItemList(ItemNo).Value = ItemList(ItemNo).Value / Value
+                ElseIf Value < 0 Then
+                    ItemList(ItemNo).Value = ItemList(ItemNo).Value / -Value
                 End If
 
                 ' The floor of 1 is applied only when both affixes are given.

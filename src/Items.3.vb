@@ -7,10 +7,12 @@ Partial Public Module Items
     ''' </summary>
     Public Sub AddPrefixInfo(ByVal ItemNo As Short, ByVal PrefixName As String)
 
-        Dim Rnd As New Random
+        Dim Rnd As Random = ItRnd
         Dim Prex As Short
         Prex = FindItPrefix(PrefixName)
         Dim r As Short
+        ' The entry r is rolled from, whose MaxValue scales the price at the end.
+        Dim RollNo As Integer = Prex
         ' Each group is a separate If, not ElseIf, and matching is on the stored Title rather than
         ' on PrefixName. A title that sits in two lists would apply both bonuses, and the last
         ' Affects text written would win.
@@ -57,6 +59,7 @@ Partial Public Module Items
             ' This looks up a second prefix named by adding "d" to PrefixName, so "sharp" needs an
             ' entry "sharpd". It holds the damage range for this prefix.
             b2 = FindItPrefix(PrefixName & "d")
+            RollNo = b2
             r = Rnd.Next(Prefix(b2).MinValue, Prefix(b2).MaxValue + 1)
             ' The damage text replaces the to-hit text, so the to-hit roll is kept only in
             ' PercentToHit. From here on, r holds the damage roll.
@@ -140,7 +143,7 @@ Partial Public Module Items
         ' The price scales with where r falls against MaxValue. For example, with Min 100, Max
         ' 500, MaxValue 10 and r 5, the total added is 100 + 0.5 * 400 = 300. A negative r lowers
         ' this part of the price.
-        ItemList(ItemNo).Value = ItemList(ItemNo).Value + (r / Prefix(Prex).MaxValue) * (Prefix(Prex).Max - Prefix(Prex).Min)
+        ItemList(ItemNo).Value = ItemList(ItemNo).Value + (r / Prefix(RollNo).MaxValue) * (Prefix(Prex).Max - Prefix(Prex).Min)
     End Sub
 
 End Module

@@ -9,7 +9,7 @@ Partial Public Module Items
 	''' below are exact string compares, so each suffix title must match these spellings and case.
 	''' </summary>
 	Sub AddSuffixInfo(ByVal ItemNo As Short, ByVal SuffixName As String)
-		Dim RndItem As New System.Random
+		Dim RndItem As System.Random = ItRnd
 		Dim Now As Short
 		Dim Extra As Short
 		
@@ -103,7 +103,7 @@ Partial Public Module Items
 			If Extra > 0 Then
 				ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "-" & Extra & " Damage Taken"
 			Else
-				ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "+" & Extra & " Damage Taken"
+				ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "+" & -Extra & " Damage Taken"
 			End If
 			ItemAff(ItemList(ItemNo).MagNo).LessDmgTaken = Extra
 		End If
@@ -143,9 +143,9 @@ Partial Public Module Items
 		If Suffix(Now).Title = "fragility" Or Suffix(Now).Title = "brittleness" Or Suffix(Now).Title = "sturdiness" Or Suffix(Now).Title = "craftsmanship" Or Suffix(Now).Title = "structure" Or Suffix(Now).Title = "many" Or Suffix(Now).Title = "plenty" Or Suffix(Now).Title = "the ages" Then
 			Extra = RndItem.Next(Suffix(Now).MinValue, Suffix(Now).MaxValue + 1)
 			If Extra > 0 Then
-				ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "-" & Extra & "% Durability"
-			Else
 				ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "+" & Extra & "% Durability"
+			Else
+				ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & Extra & "% Durability"
 			End If
 			ItemAff(ItemList(ItemNo).MagNo).PercentDurability = Extra
 		End If

@@ -6,7 +6,7 @@ Partial Public Module Items
     ''' no text and no stat.
     ''' </summary>
     Public Function TnAddSuffixInfo(ByVal IVar As ItemVar, ByVal SuffixName As String) As ItemVar
-        Dim y As New Random
+        Dim y As Random = ItRnd
         Dim Count As Short
         Dim Number As Short
 
@@ -196,9 +196,9 @@ Partial Public Module Items
 
             Number = y.Next(Suffix(Count).MinValue, Suffix(Count).MaxValue + 1)
             If Number > 0 Then
-                IVar.Affects = IVar.Affects & "-" & Number & "% Durability"
-            Else
                 IVar.Affects = IVar.Affects & "+" & Number & "% Durability"
+            Else
+                IVar.Affects = IVar.Affects & Number & "% Durability"
             End If
             TnItemAff(IVar.MagNo).PercentDurability = Number
 

@@ -7,9 +7,7 @@ Partial Public Module Items
     ''' </summary>
     Public Sub GetItUnique(ByVal ItemNo As Short, ByVal iLvl As Byte, Optional ByVal ItType As String = "")
         Dim ITNum2 As Short
-        ' A Random created with no seed is seeded from the system tick count. Two calls made
-        ' within the same tick roll the same list pick and the same damage values.
-        Dim RndNo As New Random, IList As String()
+        Dim RndNo As Random = ItRnd, IList As String()
 
         ' IF IT IS NOT SPECIFIED WHICH ITEM TO GENERATE THEN...
         If ItType = "" Then
@@ -529,9 +527,7 @@ Partial Public Module Items
                 ItemAff(ItemList(ItemNo).MagNo).IncStr = 2
                 ItemList(ItemNo).Affects = "+10 Life +2 Str -10% Light Radius"
             Case "Stormshield"
-                ' LessDmgTaken is stored as -4 here, while most other items store a positive
-                ' amount.
-                ItemAff(ItemList(ItemNo).MagNo).LessDmgTaken = -4
+                ItemAff(ItemList(ItemNo).MagNo).LessDmgTaken = 4
                 ItemAff(ItemList(ItemNo).MagNo).IncStr = 10
                 ItemList(ItemNo).Affects = "-4 Dmg Taken +10 Str Fast Block"
             Case "Gleamsong"

@@ -48,7 +48,7 @@ Partial Public Module Items
 
         Dim i, j As Byte
         Dim TmpIVar As New ItemVar
-        Dim rndNo As New Random
+        Dim rndNo As Random = ItRnd
 
         AdriaIt.Clear()
 
@@ -112,7 +112,7 @@ Partial Public Module Items
 
     Public Function LoadShopItemDefaults(IVar As ItemVar) As ItemVar
         Dim j As Short
-        Dim rndNo As New Random
+        Dim rndNo As Random = ItRnd
 
         'Set Defaults
         For j = 0 To (ItType.Length - 1)
@@ -179,7 +179,7 @@ Partial Public Module Items
         Dim j As Short
         Dim TmpArr(0) As String
         Dim counter As Short
-        Dim rndNo As New Random
+        Dim rndNo As Random = ItRnd
         Dim RndVal As Short
         Dim ilvl As Byte
         Dim TmpMagic As String = ""
@@ -268,7 +268,7 @@ Partial Public Module Items
         Dim j As Short
         Dim TmpArr(0) As String
         Dim counter As Short
-        Dim rndNo As New Random
+        Dim rndNo As Random = ItRnd
         Dim RndVal As Short
         Dim ilvl As Byte
         Dim TmpMagic As String = ""
@@ -360,7 +360,7 @@ Partial Public Module Items
         Dim j As Short
         Dim TmpArr(0) As String
         Dim counter As Short
-        Dim rndNo As New Random
+        Dim rndNo As Random = ItRnd
         Dim RndVal As Short
         Dim ilvl As Byte
         Dim TmpMagic As String = ""
@@ -451,7 +451,7 @@ Partial Public Module Items
         Dim j As Short
         Dim TmpArr(0) As String
         Dim counter As Short
-        Dim rndNo As New Random
+        Dim rndNo As Random = ItRnd
         Dim RndVal As Short
         Dim ilvl As Byte
         Dim TmpMagic As String = ""

@@ -7,7 +7,7 @@ Partial Public Module Items
     ''' then affixes and price from TnGetItMagic.
     ''' </summary>
     Public Sub MakeWirtIt()
-        Dim r As New Random
+        Dim r As Random = ItRnd
         Dim s As String = ""
         Dim i, rnd As Short
         Dim ItVar As New ItemVar
@@ -82,6 +82,11 @@ Partial Public Module Items
             Next
             s = "J"
         End If
+        ' No type of the rolled class fits the shop level, so the class is rolled again.
+        If TempTypes(0) = "" Then
+            MakeWirtIt()
+            Exit Sub
+        End If
         ' Next excludes its upper bound, so every collected type can be picked.
         i = r.Next(0, TempTypes.Length)
         ItVar.ItType = TempTypes(i)
@@ -98,11 +103,12 @@ Partial Public Module Items
 
     ''' <summary>
     ''' Gives an item a prefix, a suffix or both, chosen by level and class letter, and scales its
-    ''' price by their multipliers. Only affixes with a positive multiplier are offered.
+    ''' price by their multipliers. Only affixes with a positive multiplier are offered. When no
+    ''' such affix up to the level lists the class letter, the item comes back without it.
     ''' </summary>
     Public Function TnGetItMagic(ByVal IVar As ItemVar, ByVal iLvl As Byte, ByVal IClass As String) As ItemVar
         Dim ix, rnd As Short
-        Dim r As New Random
+        Dim r As Random = ItRnd
         Dim Title() As String
         Dim Mu As SByte
         ' Potions take no affixes and keep their name and price.
@@ -155,7 +161,7 @@ Partial Public Module Items
                 Next
             End If
             If Title.Length = 1 And Title(0) = "" Then
-                ix = 0
+                Return IVar
             End If
             ix = r.Next(0, Title.Length)
             IVar.ItName = Title(ix) + " " + IVar.ItType
@@ -192,7 +198,7 @@ Partial Public Module Items
                 Next
             End If
             If Title.Length = 1 And Title(0) = "" Then
-                ix = 0
+                Return IVar
             End If
             ix = r.Next(0, Title.Length)
             IVar.ItName = IVar.ItType + " of " + Title(ix)
@@ -230,7 +236,7 @@ Partial Public Module Items
                 Next
             End If
             If Title.Length = 1 And Title(0) = "" Then
-                ix = 0
+                Return IVar
             End If
             ix = r.Next(0, Title.Length)
             IVar.ItName = Title(ix) + " " + IVar.ItType
@@ -264,7 +270,7 @@ Partial Public Module Items
                 Next
             End If
             If Title.Length = 1 And Title(0) = "" Then
-                ix = 0
+                Return IVar
             End If
             ix = r.Next(0, Title.Length)
             ' ItName already holds the prefixed name here, which gives "Prefix Type of Suffix".
@@ -370,7 +376,7 @@ Partial Public Module Items
     ''' value of 0 means nothing is equipped there.
     ''' </summary>
     Public Sub RemDurability(ByVal RemType As Char)
-        Dim r As New Random, RemForReal As Boolean = False
+        Dim r As Random = ItRnd, RemForReal As Boolean = False
         Select Case RemType
             Case "B" 'ToHit check remove durability
                 If DiabChar.CharVar.ItBody <> 0 And DiabChar.CharVar.ItHead <> 0 Then

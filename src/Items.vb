@@ -15,6 +15,9 @@ Partial Public Module Items
     Private Unique() As ItemType
     Private Prefix() As MagicItems
     Private Suffix() As MagicItems
+    ' One generator for every roll in this module. A Random made per call takes its seed from
+    ' the clock on the phone, so calls within one tick would all roll the same numbers.
+    Private ItRnd As New Random
 
     Public Sub LoadItemPics()
         Dim GrItArr() As String = Directory.GetFiles(Diablo.ImgLoc & "GrItems")
@@ -171,7 +174,7 @@ Partial Public Module Items
 
     Public Sub LoadItemDefaults(ByVal ItemNo As Short)
         Dim I As Short
-        Dim Ran As New Random
+        Dim Ran As Random = ItRnd
         ' ItemVar is a value type, since its array elements are used without New. TnItem is
         ' therefore a copy, and the last line writes it back.
         Dim TnItem As ItemVar = ItemList(ItemNo)
@@ -254,7 +257,7 @@ Partial Public Module Items
     Public Function GenerateMonItem(ByVal iLvl As Byte, Optional ByVal UniqueMon As Boolean = False) As Short
         Dim ItAllChoices() As String
         Dim I, Chance, LoChan, HiChan, NewItLoc, MagChance, LastInd As Short
-        Dim Ran As New Random
+        Dim Ran As Random = ItRnd
 
         LastInd = ItemList.Length
         ' Chance is on a 1-1000 scale. For normal monsters, 1-353 gives gold, 354-510 an item, and
@@ -326,7 +329,7 @@ Partial Public Module Items
         Dim ItAllChoices() As String
         Dim I, LoChan, LastInd As Short
         Dim Chance As Short
-        Dim Ran As New Random
+        Dim Ran As Random = ItRnd
         Dim MagChance, HiChan As Short
         Dim dLvlMod As Byte = dLvl
         Dim HasMagical As Integer
@@ -449,7 +452,7 @@ Partial Public Module Items
         Dim ItAllChoices() As String
         Dim I, LoChan, LastInd As Short
         Dim Chance, HiChan As Short
-        Dim Ran As New Random
+        Dim Ran As Random = ItRnd
         Dim dLvlMod As Byte = dLvl
         ' Books and scrolls look up to twice the depth, with no lower bound. Level 3 allows qlvl
         ' up to 6.

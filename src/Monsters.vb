@@ -416,6 +416,9 @@ Partial Public Module Monster
         MonList(MonHit).MonAction = 5
         MonList(MonHit).MonTimerTick = 0
     End Sub
+    ' GetMonHP's one generator: a Random made per call takes its seed from the clock on the
+    ' phone, so the level builder's monsters, made within one tick, would get equal hit points.
+    Private HPRnd As New Random
     ''' <summary>
     ''' Random.Next excludes its upper bound, so a.Next(4, 8) gives 4 to 7, and equal bounds give
     ''' exactly that value. Example: a.Next(85, 85) is always 85. Level and type pairs with no entry
@@ -425,7 +428,7 @@ Partial Public Module Monster
     Public Function GetMonHP(ByVal LevelNo As Byte, ByVal MonType As Byte) As Short
         Dim a As Random
 
-        a = New Random
+        a = HPRnd
         Select Case LevelNo
             Case 1
                 If MonType = 1 Then

@@ -219,6 +219,28 @@ Public Class DungeonTests
         Tap(mx, my)
         Assert.Equal(0, CInt(Map.MapList(mx, my).Treasure))
         Assert.True(InInventory(it))
+        ' Drops made magical: a cursed affix divides the price, leaving it above 0.
+        For i As Integer = 1 To 300
+            it = NewItem("Short Sword")
+            Items.ItemList(it).MagNo = Items.DefaultMagicItem(it)
+            Items.GetItMagic(it, 1, True)
+            If Items.ItemList(it).ItType = "Short Sword" Then Assert.True(Items.ItemList(it).Value > 0, Items.ItemList(it).ItName)
+        Next
+        ' "sharp" rolls its damage from "sharpd" and is priced within its own span, 50 to 160; a
+        ' sturdy suffix reads as more durability.
+        it = NewItem("Dagger")
+        Items.ItemList(it).MagNo = Items.DefaultMagicItem(it)
+        Items.ItemList(it).Value = 0
+        Items.AddPrefixInfo(it, "sharp")
+        Assert.InRange(Items.ItemList(it).Value, 50, 160)
+        Items.AddSuffixInfo(it, "sturdiness")
+        Assert.Matches("% Dmg\+\d+% Durability$", Items.ItemList(it).Affects)
+        ' An elixir, like a potion, takes no affix.
+        it = NewItem("Elixir of Strength")
+        Items.ItemList(it).MagNo = Items.DefaultMagicItem(it)
+        Items.GetItMagic(it, 9, False)
+        Assert.Equal("Elixir of Strength", Items.ItemList(it).ItName)
+        Assert.Equal("", Items.ItemList(it).Affects)
     End Sub
 
     <Fact>
@@ -366,6 +388,10 @@ Public Class DungeonTests
         DiabChar.CalcStats()
         Assert.Equal(0, CInt(DiabChar.CharVar.ResFire))
         Assert.Equal(0, CInt(DiabChar.CharVar.ResMagic))
+        ' Stormshield in the other hand takes 4 off each hit.
+        DiabChar.CharVar.ItHand2 = NewItem("Stormshield", True)
+        DiabChar.CalcStats()
+        Assert.Equal(4, CInt(DiabChar.CharVar.LessDmgTaken))
     End Sub
 
     <Fact>

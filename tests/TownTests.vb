@@ -314,6 +314,20 @@ Public Class TownTests
         Assert.Equal(0, CInt(DiaMain.GameVars.LevelNo))
         Assert.Equal(6, Items.GriswPrIt.Count)
         Assert.InRange(Items.GriswIt.Count, 11, 20)
+        ' A shop's "sharp" is priced within its own span, 50 to 160; durability suffixes read
+        ' with the sign of what they do.
+        Dim IVar As Items.ItemVar
+        IVar.ItType = "Dagger"
+        IVar = Items.TnDefaultMagicItem(Items.LoadShopItemDefaults(IVar))
+        IVar.Value = 0
+        IVar = Items.TnAddPrefixInfo(IVar, "sharp")
+        Assert.InRange(IVar.Value, 50, 160)
+        IVar.Affects = ""
+        IVar = Items.TnAddSuffixInfo(IVar, "sturdiness")
+        Assert.Matches("^\+\d+% Durability$", IVar.Affects)
+        IVar.Affects = ""
+        IVar = Items.TnAddSuffixInfo(IVar, "fragility")
+        Assert.Matches("^-\d+% Durability$", IVar.Affects)
     End Sub
 
     <Fact>
