@@ -48,6 +48,8 @@ Partial Public Module Monster
         Dim Mo As Byte
         For i = 0 To MonScrList.Count - 1
             m = MonScrList.Item(i).MonNo
+            ' A MonNo of -1 marks the end of the used entries.
+            If m = -1 Then Exit For
             If MonList(m).X = X And MonList(m).Y = Y And Not MonList(m).MonDead Then
                 Mo = CByte(m)
                 Exit For

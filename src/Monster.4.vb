@@ -138,6 +138,7 @@ Partial Public Module Monster
         ' The Byte index limits this list to 256 entries.
         For i As Byte = 0 To MonScrList.Count - 1
             Dim MonScr As Mon_Screen
+            If MonScrList(i).MonNo = -1 Then Exit For
             ' Mon_Screen is a structure and the list indexer returns a copy, so the entry is
             ' rebuilt and written back.
             MonScr.MonNo = MonScrList(i).MonNo

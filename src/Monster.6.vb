@@ -39,9 +39,9 @@ Partial Public Module Monster
         End If
 
         ' MonU is handled on its own because the end of this method can point MonU's lists at
-        ' Mon1's or Mon2's lists. In that case clearing MonU's lists also clears the monster lists
-        ' they share.
-        If MonU.MonAttack Is Nothing Then
+        ' Mon1's or Mon2's lists. In that case MonU gets new lists of its own, so that nothing
+        ' added to MonU's lists below lands in the monster lists.
+        If MonU.MonAttack Is Nothing OrElse MonU.MonAttack Is Mon1.MonAttack OrElse MonU.MonAttack Is Mon2.MonAttack Then
             MonU.MonAttack = New List(Of Image)
             MonU.MonWalk = New List(Of Image)
             MonU.MonDeath = New List(Of Image)
@@ -153,9 +153,11 @@ Partial Public Module Monster
         ' The stepped loop can stop short of the sheet's last frame, so frame MWalkFrames - 1 is
         ' appended. For example, with 10 frames and FrameSkip 2, the loop keeps 0, 2, 4, 6, 8,
         ' giving a count of 5. That differs from 9 / 2 = 4.5, so frame 9 is added. The offset is
-        ' taken in whichever sheet tmp holds at this point.
+        ' taken in whichever sheet tmp holds at this point, so past 104 frames it counts from the
+        ' start of W2.png.
         If Mon1.MonWalk.Count <> (Mon1.MWalkFrames - 1) / Diablo.FrameSkip Then
             CurFrame = Mon1.MWalkFrames - 1
+            If Mon1.MWalkFrames > 104 Then CurFrame -= 104
             Mon1.MonWalk.Add(GetPicSection(tmp, (CurFrame * (SWalkW * Diablo.ResType)), 0, SWalkW * Diablo.ResType, tmp.Height))
             If Mon1.MonName = "Corpse Captain" Then
                 Mon1.MonWalk(Mon1.MonWalk.Count - 1) = RedToWhite(CType(Mon1.MonWalk(Mon1.MonWalk.Count - 1), Bitmap))
@@ -165,6 +167,9 @@ Partial Public Module Monster
             End If
             If GameVars.LevelNo = 12 Then
                 Mon1.MonWalk(Mon1.MonWalk.Count - 1) = RedToBlack(CType(Mon1.MonWalk(Mon1.MonWalk.Count - 1), Bitmap), False)
+            End If
+            If Mon1.MonName = "Snow Witch" Then
+                Mon1.MonWalk(Mon1.MonWalk.Count - 1) = GoatRedToBlue(CType(Mon1.MonWalk(Mon1.MonWalk.Count - 1), Bitmap))
             End If
             If Mon1.MonName = "Horror Captain" Then
                 Mon1.MonWalk(Mon1.MonWalk.Count - 1) = RedToBlack(CType(Mon1.MonWalk(Mon1.MonWalk.Count - 1), Bitmap), False)
@@ -262,6 +267,9 @@ Partial Public Module Monster
                 End If
                 If Mon1.MonName = "Snow Witch" Then
                     Mon1.MonAttack(i / Diablo.FrameSkip) = GoatRedToBlue(CType(Mon1.MonAttack(i / Diablo.FrameSkip), Bitmap))
+                End If
+                If Mon1.MonName = "Horror Captain" Then
+                    Mon1.MonAttack(i / Diablo.FrameSkip) = RedToBlack(CType(Mon1.MonAttack(i / Diablo.FrameSkip), Bitmap), False)
                 End If
             Next i
             tmp.Dispose()
@@ -531,6 +539,8 @@ Partial Public Module Monster
         End If
 fixit:
         CurFrame = Mon2.MWalkFrames - 1
+        ' Past 104 frames tmp holds W2.png, whose frames are counted from 104.
+        If Mon2.MWalkFrames > 104 Then CurFrame -= 104
         Mon2.MonWalk.Add(GetPicSection(tmp, (CurFrame * (SR2 * Diablo.ResType)), 0, SR2 * Diablo.ResType, tmp.Height))
         If GameVars.LevelNo = 4 Then
             Mon2.MonWalk(Mon2.MonWalk.Count - 1) = RedToBlue(CType(Mon2.MonWalk(Mon2.MonWalk.Count - 1), Bitmap))
@@ -610,6 +620,7 @@ skipit:
             Next i2
         Else
             SAttW2 = tmp.Width / 104 / Diablo.ResType
+            AFA = 104
             For i2 = 0 To 103 Step Diablo.FrameSkip
                 Mon2.MonAttack.Add(GetPicSection(tmp, i2 * (SAttW2 * Diablo.ResType), 0, SAttW2 * Diablo.ResType, tmp.Height))
                 If GameVars.LevelNo = 4 Then
@@ -651,9 +662,10 @@ skipit:
             Next i2
         End If
 
-        ' The offset is CurFrame times the frame width, measured in whichever sheet tmp now holds.
+        ' The offset is CurFrame times the frame width, measured in whichever sheet tmp now holds:
+        ' with A2.png, the AFA frames of A.png come off first (AFA is 0 with one sheet).
         If Mon2.MonAttack.Count <> (Mon2.MAttFrames - 1) / Diablo.FrameSkip Then
-            CurFrame = Mon2.MAttFrames - 1
+            CurFrame = Mon2.MAttFrames - 1 - AFA
             Mon2.MonAttack.Add(GetPicSection(tmp, (CurFrame * (SAttW2 * Diablo.ResType)), 0, SAttW2 * Diablo.ResType, tmp.Height))
             If GameVars.LevelNo = 4 Then
                 Mon2.MonAttack(Mon2.MonAttack.Count - 1) = RedToBlue(CType(Mon2.MonAttack(Mon2.MonAttack.Count - 1), Bitmap))
@@ -995,8 +1007,8 @@ skipit:
                 Next i
             Else
                 ' These assignments share Mon1's lists rather than copying them. Anything done
-                ' later to MonU's lists, including the Clear at the top of the next call, happens
-                ' to Mon1's lists too.
+                ' to MonU's lists happens to Mon1's lists too, until the top of the next call
+                ' gives MonU lists of its own.
                 MonU.MonWalk = Mon1.MonWalk
                 MonU.MonAttack = Mon1.MonAttack
                 MonU.MonHit = Mon1.MonHit

@@ -115,9 +115,9 @@ Partial Public Module Monster
             If B1 > MonScrList.Count - 1 Then Exit For
             B2 = MonScrList(B1).MonNo
 
-            ' A MonNo of -1 marks the end of the used entries in MonScrList.
+            ' A MonNo of -1 marks the end of the used entries in MonScrList. The result stays as
+            ' the monsters before it left it.
             If B2 = -1 Then                                     'Exit loop if end of list
-                MonTimerUpdate = False
                 Exit For
             End If
 
@@ -261,7 +261,7 @@ Partial Public Module Monster
                         Else
                             MapList(MonList(B2).X, MonList(B2).Y).HasCorpse = MonList(B2).MonType 'This is a normal type
                         End If
-                    ElseIf MapList(MonList(B2).X, MonList(B2).Y).HasCorpse <> MonList(B2).MonType Then
+                    ElseIf MapList(MonList(B2).X, MonList(B2).Y).HasCorpse <> If(MonList(B2).MonType = 4, 2, MonList(B2).MonType) Then
                         'A different type of corpse is already there, set to multiple
                         MapList(MonList(B2).X, MonList(B2).Y).HasCorpse = 3
                     End If
@@ -449,7 +449,6 @@ MDone:
             B2 = MonScrList(B1).MonNo
 
             If B2 = -1 Then                                     'Exit loop if end of list
-                TownTimerUpdate = False
                 Exit For
             End If
 

@@ -402,7 +402,11 @@ Partial Public Module Monster
                 End If
             Loop
             ' The loop ends right after a placement, so tCell still holds the last regular
-            ' monster's cell. The unique monster, type 3 or 4, is created on that same cell.
+            ' monster's cell. The unique monster, type 3 or 4, gets a free cell of its own.
+            Do While monarray.Contains(tCell) OrElse Not WalkCell(tCell.x, tCell.y) OrElse ((tCell.x > GameVars.MapEntryX - 5) And (tCell.x < GameVars.MapEntryX + 5) And (tCell.y > GameVars.MapEntryY - 5) And (tCell.y < GameVars.MapEntryY + 5))
+                tCell.x = a.Next(0, 32)
+                tCell.y = a.Next(0, 32)
+            Loop
             If Not (LevelNo = 32) And Not (LevelNo = 15) Then CreateMonster(a.Next(3, 5), tCell.x, tCell.y)
 
             'Specifically for maze level in "The Chamber of Boneshade"

@@ -136,6 +136,18 @@ Public Class DungeonTests
         Magic.LoadCharMagRangedPics()
     End Sub
 
+    ''' <summary>Every frame of the level's two monster kinds shows its sheet at its centre, none the empty space past a sheet's edge.</summary>
+    Private Shared Sub FramesInsideTheirSheets()
+        For Each kind As String In {"Mon1", "Mon2"}
+            Dim m As Object = Field(kind)
+            For Each frames As List(Of Image) In {m.MonWalk, m.MonAttack, m.MonDeath, m.MonHit}
+                For Each fr As Bitmap In frames
+                    Assert.Equal(255, CInt(fr.GetPixel(fr.Width \ 2, fr.Height \ 2).A))
+                Next
+            Next
+        Next
+    End Sub
+
     ' ---- The jobs ----
 
     <Fact>
@@ -471,7 +483,7 @@ Public Class DungeonTests
     End Sub
 
     <Fact>
-    Public Sub CastAndUniqueAnimationsUseTheirWholeSheets()
+    Public Sub CastMonsterAndUniqueAnimationsUseTheirWholeSheets()
         Dungeon("w")
         Dim f As DiabloWM5.Diablo = Game.Form
         ' The cast frames cover all eight facings of the hero's magic sheet.
@@ -510,6 +522,25 @@ Public Class DungeonTests
         Dim first As Bitmap = walk(0), last As Bitmap = walk(walk.Count - 1)
         Assert.NotEqual(first.GetPixel(first.Width \ 2, first.Height \ 2), last.GetPixel(last.Width \ 2, last.Height \ 2))
         Monster.LoadMonPics()
+        ' Each kind's frames lie inside their sheets, the last one appended to an animation split
+        ' over two sheets too: level 1's walk of 192 frames here, level 6's walk and attack of 112
+        ' below.
+        FramesInsideTheirSheets()
+        ' With unique colours off the unique shares its kind's frames; a later load with them on
+        ' gives it copies of its own and leaves the kinds' frames as they were.
+        f.UniqueCells = False
+        Monster.LoadMonPics()
+        Dim counts As Integer() = {Field("Mon1").MonWalk.Count, Field("Mon2").MonWalk.Count}
+        f.UniqueCells = True
+        Monster.LoadMonPics()
+        Assert.Equal(counts, {Field("Mon1").MonWalk.Count, Field("Mon2").MonWalk.Count})
+        ' Level 6, by the town's shortcut to level 5.
+        Dungeon("w", 0, True)
+        PlaceHero(28, 18)
+        DiaMain.ExitLevel(1) : DiaMain.ExitLevel(1)
+        DiaMain.MainTimer.Enabled = False
+        Assert.Equal(6, CInt(DiaMain.GameVars.LevelNo))
+        FramesInsideTheirSheets()
     End Sub
 
     <Fact>
