@@ -965,7 +965,7 @@ Public Module DiabChar
     ''' several thresholds. A negative gain counts as 0. Once NextLevelXP returns 0, no more XP is
     ''' stored.
     ''' </summary>
-    Public Sub AddXP(ByVal XP As Short)
+    Public Sub AddXP(ByVal XP As Long)
         If XP < 0 Then XP = 0
         Dim NextLvlXP As Long = NextLevelXP()
         If NextLvlXP <> 0 Then

@@ -587,13 +587,13 @@ Partial Public Module Monster
                     ' XP scales by 10% per level of difference. Base 100 with monster level 6 and
                     ' character level 4 gives 120, and ten levels in the character's favour give
                     ' 0.
-                    DiabChar.AddXP(CShort(Mon1.XP * (1 + 0.1 * (Mon1.MonLevel - DiabChar.CharVar.Level))))
+                    DiabChar.AddXP(CLng(Mon1.XP * (1 + 0.1 * (Mon1.MonLevel - DiabChar.CharVar.Level))))
                     DiaMain.SoundPlay(Mon1.MonFolder & "\" & "d" & rand.Next(1, 3) & ".wav")
                 ElseIf MonList(Mo).MonType = 2 Then
-                    DiabChar.AddXP(CShort(Mon2.XP * (1 + 0.1 * (Mon2.MonLevel - DiabChar.CharVar.Level))))
+                    DiabChar.AddXP(CLng(Mon2.XP * (1 + 0.1 * (Mon2.MonLevel - DiabChar.CharVar.Level))))
                     DiaMain.SoundPlay(Mon2.MonFolder & "\" & "d" & rand.Next(1, 3) & ".wav")
                 Else
-                    DiabChar.AddXP(CShort(MonU.XP * (1 + 0.1 * (MonU.MonLevel - DiabChar.CharVar.Level))))
+                    DiabChar.AddXP(CLng(MonU.XP * (1 + 0.1 * (MonU.MonLevel - DiabChar.CharVar.Level))))
                     DiaMain.SoundPlay(MonU.MonFolder & "\" & "d" & rand.Next(1, 3) & ".wav")
                 End If
             ElseIf (MonList(Mo).MonType = 1 And Mon1.MonFolder = "Mage") Or (MonList(Mo).MonType = 2 And Mon2.MonFolder = "Mage") Then

@@ -330,6 +330,23 @@ Public Class DungeonTests
         Assert.False(DiaMain.MainTimer.Enabled)
         GameMenus.CloseMenus()
         DiaMain.MainTimer.Enabled = False
+        ' Diablo (31666 XP, level 30) killed by a hero far below his level: the scaled XP, well
+        ' past what a Short holds, is all added.
+        Dungeon("w", 0, True)
+        ' The town's shortcut to level 13, then on to level 16.
+        PlaceHero(1, 15)
+        For i As Integer = 1 To 4
+            DiaMain.ExitLevel(1)
+        Next
+        DiaMain.MainTimer.Enabled = False
+        Assert.Equal(16, CInt(DiaMain.GameVars.LevelNo))
+        d = FreeLine(1)
+        k = OneMonster(HeroX() + d.X, HeroY() + d.Y)
+        Mons()(k).CurrHP = 1
+        DiabChar.CharVar.CurrDex = 200 : DiabChar.CharVar.CurrHP = 30000
+        Tap(HeroX() + d.X, HeroY() + d.Y)
+        Assert.True(Ticks(Function() Mons()(k).MonDead))
+        Assert.True(DiabChar.CharVar.XP > 100000)
     End Sub
 
     <Fact>
