@@ -2033,12 +2033,12 @@ Public Sub LoadGameVars()
         i2 = InStr(i1 + 1, str, ",")
         GameVars.Map7No = str.Substring(i1, i2 - i1 - 1)
         ' A 0 here marks a save without this map. The map gets a fixed number, its base map file
-        ' is copied from the Save folder root, and its monster file is generated and copied back
-        ' there.
+        ' is copied from the Maps folder, and its monster file is generated and copied to the Save
+        ' folder root.
         If GameVars.Map7No = 0 Then
             Dim tLvl As Byte = GameVars.LevelNo
             GameVars.Map7No = 13
-            File.Copy(Diablo.MainLoc & "Save\" & "Map13.dia", Diablo.MainLoc & "Map13.dia", True)
+            File.Copy(Diablo.MainLoc & "Maps\" & "Map13.dia", Diablo.MainLoc & "Map13.dia", True)
             ' LevelNo is put back afterwards, whatever this call leaves in it.
             CreateMapMonsterList(7)
             File.Copy(Diablo.MainLoc & "Mon13.dia", Diablo.MainLoc & "Save\" & "Mon13.dia", True)
@@ -2050,7 +2050,7 @@ Public Sub LoadGameVars()
         If GameVars.Map8No = 0 Then
             Dim tLvl As Byte = GameVars.LevelNo
             GameVars.Map8No = 14
-            File.Copy(Diablo.MainLoc & "Save\" & "Map14.dia", Diablo.MainLoc & "Map14.dia", True)
+            File.Copy(Diablo.MainLoc & "Maps\" & "Map14.dia", Diablo.MainLoc & "Map14.dia", True)
             CreateMapMonsterList(8)
             File.Copy(Diablo.MainLoc & "Mon14.dia", Diablo.MainLoc & "Save\" & "Mon14.dia", True)
             GameVars.LevelNo = tLvl
@@ -2061,7 +2061,7 @@ Public Sub LoadGameVars()
         If GameVars.Map9No = 0 Then
             Dim tLvl As Byte = GameVars.LevelNo
             GameVars.Map9No = 21
-            File.Copy(Diablo.MainLoc & "Save\" & "Map21.dia", Diablo.MainLoc & "Map21.dia", True)
+            File.Copy(Diablo.MainLoc & "Maps\" & "Map21.dia", Diablo.MainLoc & "Map21.dia", True)
             CreateMapMonsterList(9)
             File.Copy(Diablo.MainLoc & "Mon21.dia", Diablo.MainLoc & "Save\" & "Mon21.dia", True)
             GameVars.LevelNo = tLvl
@@ -2072,7 +2072,7 @@ Public Sub LoadGameVars()
         If GameVars.Map10No = 0 Then
             Dim tLvl As Byte = GameVars.LevelNo
             GameVars.Map10No = 22
-            File.Copy(Diablo.MainLoc & "Save\" & "Map22.dia", Diablo.MainLoc & "Map22.dia", True)
+            File.Copy(Diablo.MainLoc & "Maps\" & "Map22.dia", Diablo.MainLoc & "Map22.dia", True)
             CreateMapMonsterList(10)
             File.Copy(Diablo.MainLoc & "Mon22.dia", Diablo.MainLoc & "Save\" & "Mon22.dia", True)
             GameVars.LevelNo = tLvl
@@ -2083,7 +2083,7 @@ Public Sub LoadGameVars()
         If GameVars.Map11No = 0 Then
             Dim tLvl As Byte = GameVars.LevelNo
             GameVars.Map11No = 23
-            File.Copy(Diablo.MainLoc & "Save\" & "Map23.dia", Diablo.MainLoc & "Map23.dia", True)
+            File.Copy(Diablo.MainLoc & "Maps\" & "Map23.dia", Diablo.MainLoc & "Map23.dia", True)
             CreateMapMonsterList(11)
             File.Copy(Diablo.MainLoc & "Mon23.dia", Diablo.MainLoc & "Save\" & "Mon23.dia", True)
             GameVars.LevelNo = tLvl
@@ -2094,7 +2094,7 @@ Public Sub LoadGameVars()
         If GameVars.Map12No = 0 Then
             Dim tLvl As Byte = GameVars.LevelNo
             GameVars.Map12No = 24
-            File.Copy(Diablo.MainLoc & "Save\" & "Map24.dia", Diablo.MainLoc & "Map24.dia", True)
+            File.Copy(Diablo.MainLoc & "Maps\" & "Map24.dia", Diablo.MainLoc & "Map24.dia", True)
             CreateMapMonsterList(12)
             File.Copy(Diablo.MainLoc & "Mon24.dia", Diablo.MainLoc & "Save\" & "Mon24.dia", True)
             GameVars.LevelNo = tLvl
@@ -2141,22 +2141,23 @@ Public Sub LoadGameVars()
         ' Map7No above, and the quests are rolled fresh.
         If InStr(i1 + 1, str, ",") = 0 Then
             i2 = Len(str)
-            GameVars.TPortalLvl = str.Substring(i1, i2 - i1)
+            ' A line that already ended at ButcherQuest has no TPortalLvl either, which stays 0.
+            If i2 > i1 Then GameVars.TPortalLvl = str.Substring(i1, i2 - i1)
             Dim tLvl As Byte = GameVars.LevelNo
             GameVars.Map13No = 31
-            File.Copy(Diablo.MainLoc & "Save\" & "Map31.dia", Diablo.MainLoc & "Map31.dia", True)
+            File.Copy(Diablo.MainLoc & "Maps\" & "Map31.dia", Diablo.MainLoc & "Map31.dia", True)
             CreateMapMonsterList(13)
             File.Copy(Diablo.MainLoc & "Mon31.dia", Diablo.MainLoc & "Save\" & "Mon31.dia", True)
             GameVars.Map14No = 32
-            File.Copy(Diablo.MainLoc & "Save\" & "Map32.dia", Diablo.MainLoc & "Map32.dia", True)
+            File.Copy(Diablo.MainLoc & "Maps\" & "Map32.dia", Diablo.MainLoc & "Map32.dia", True)
             CreateMapMonsterList(14)
             File.Copy(Diablo.MainLoc & "Mon32.dia", Diablo.MainLoc & "Save\" & "Mon32.dia", True)
             GameVars.Map15No = 33
-            File.Copy(Diablo.MainLoc & "Save\" & "Map33.dia", Diablo.MainLoc & "Map33.dia", True)
+            File.Copy(Diablo.MainLoc & "Maps\" & "Map33.dia", Diablo.MainLoc & "Map33.dia", True)
             CreateMapMonsterList(15)
             File.Copy(Diablo.MainLoc & "Mon33.dia", Diablo.MainLoc & "Save\" & "Mon33.dia", True)
             GameVars.Map16No = 34
-            File.Copy(Diablo.MainLoc & "Save\" & "Map34.dia", Diablo.MainLoc & "Map34.dia", True)
+            File.Copy(Diablo.MainLoc & "Maps\" & "Map34.dia", Diablo.MainLoc & "Map34.dia", True)
             CreateMapMonsterList(16)
             File.Copy(Diablo.MainLoc & "Mon34.dia", Diablo.MainLoc & "Save\" & "Mon34.dia", True)
             GameVars.LevelNo = tLvl

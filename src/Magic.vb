@@ -10,7 +10,7 @@ Partial Public Module Magic
         Dim SpellPic As Byte
         Dim SpellType As String '1st: type of spell damage: "lightning, fire, magic, summoning
         Dim SpellLvl As Byte
-        Dim Duration As Short 'milliseconds
+        Dim Duration As Integer 'milliseconds
         Dim Range As Byte
         Dim Speed As Short
         Dim Blockable As Boolean
@@ -322,7 +322,7 @@ Partial Public Module Magic
             Case "Firebolt"
                 Spells(1).SpellType = "Fire"
                 Spells(1).SpellLvl += 1
-                Spells(1).Duration = CShort(((Spells(2).SpellLvl / 2) + 6) / 20)
+                Spells(1).Duration = CShort(((Spells(1).SpellLvl / 2) + 6) / 20)
                 Spells(1).Range = 99
                 Spells(1).Speed = 16 + 2 * Spells(17).SpellLvl
                 Spells(1).Blockable = True
@@ -350,8 +350,8 @@ Partial Public Module Magic
                 Spells(4).Range = 99
                 Spells(4).Speed = 1
                 Spells(4).Blockable = False
-                Spells(4).ManaCost = CByte(8 + 2 * CharVar.Level - (3 * Spells(4).SpellLvl))
-                Spells(4).MinManaCost = CByte(8 + 2 * CharVar.Level - (3 * Spells(4).SpellLvl))
+                Spells(4).ManaCost = CByte(Math.Max(0, 8 + 2 * CharVar.Level - (3 * Spells(4).SpellLvl)))
+                Spells(4).MinManaCost = CByte(Math.Max(0, 8 + 2 * CharVar.Level - (3 * Spells(4).SpellLvl)))
 
             Case "Inferno"
                 Spells(6).SpellType = "Fire"
@@ -364,9 +364,8 @@ Partial Public Module Magic
             Case "Fire Wall"
                 Spells(8).SpellType = "Fire"
                 Spells(8).SpellLvl += 1
-                ' Duration is a Short, so it holds at most 32767 ms. Levels 1 to 3 give 16000,
-                ' 24000 and 32000. Level 4 gives 40000, and CShort throws OverflowException.
-                Spells(8).Duration = CShort((8 + (8 * Spells(8).SpellLvl)) * 1000)
+                ' Levels 1 to 4 give 16000, 24000, 32000 and 40000 ms.
+                Spells(8).Duration = CInt((8 + (8 * Spells(8).SpellLvl)) * 1000)
                 Spells(8).Range = 99
                 Spells(8).Speed = 16 + 2 * Spells(17).SpellLvl
                 Spells(8).Blockable = False
@@ -480,10 +479,10 @@ Partial Public Module Magic
         Dim ManaCost As Byte = Spells(ActiveSpell).ManaCost
         ' Cost drops by ManaSLvlDec for each spell level above 1. It is then scaled by class and
         ' floored at MinManaCost. Firebolt at level 3 for prefix "s": 6 - 0.5 * 2 = 5, then 5 *
-        ' 0.5 = 2.5, which CByte rounds half to even to 2, and the floor lifts it to 3. A value
-        ' that rounds below 0 or above 255 makes CByte throw OverflowException.
+        ' 0.5 = 2.5, which CByte rounds half to even to 2, and the floor lifts it to 3. A level
+        ' reduction larger than the cost leaves 0, which the floor lifts to MinManaCost.
         ' WriteActiveSpellData repeats this calculation, and the two must stay in step.
-        ManaCost = CByte(ManaCost - Spells(ActiveSpell).ManaSLvlDec * (Spells(ActiveSpell).SpellLvl - 1))
+        ManaCost = CByte(Math.Max(0, ManaCost - Spells(ActiveSpell).ManaSLvlDec * (Spells(ActiveSpell).SpellLvl - 1)))
 
         If CharVar.CharPrefix = "r" Then
             ManaCost = CByte(ManaCost * 0.75)
@@ -635,7 +634,7 @@ Partial Public Module Magic
         Dim ManaCost As Byte = Spells(ActiveSpell).ManaCost
         ' This must match the cost calculation in CastSpell so the shown mana equals what a cast
         ' deducts.
-        ManaCost = CByte(ManaCost - Spells(ActiveSpell).ManaSLvlDec * (Spells(ActiveSpell).SpellLvl - 1))
+        ManaCost = CByte(Math.Max(0, ManaCost - Spells(ActiveSpell).ManaSLvlDec * (Spells(ActiveSpell).SpellLvl - 1)))
 
         If CharVar.CharPrefix = "r" Then
             ManaCost = CByte(ManaCost * 0.75)
@@ -742,7 +741,7 @@ Partial Public Module Magic
                 GetSpellMax = CShort(1 + (CharVar.CurrMag / 4))
             Case 3 ' holy bolt
                 GetSpellMax = CShort(18 + CharVar.Level)
-            Case 4 ' healing
+            Case 4, 5 ' healing, heal other
                 Dim Multi As Double
                 If CharVar.CharPrefix = "w" Then
                     Multi = 2.0
@@ -754,7 +753,6 @@ Partial Public Module Magic
 
                 GetSpellMax = CShort(Multi * (10 + 4 * CharVar.Level + 6 * Spells(SpellType).SpellLvl))
 
-            Case 5 ' heal other
             Case 6 ' Inferno
                 GetSpellMax = CShort(6 + (3 * CharVar.Level / 2))
 
@@ -915,7 +913,7 @@ Exit_Sub:
             Spells(i).SpellLvl = CByte(sData.Substring(CharIndex, CommaIndex - CharIndex - 1))
             CharIndex = CommaIndex
             CommaIndex = CShort(InStr(CharIndex + 1, sData, ",", CompareMethod.Binary))
-            Spells(i).Duration = CShort(sData.Substring(CharIndex, CommaIndex - CharIndex - 1))
+            Spells(i).Duration = CInt(sData.Substring(CharIndex, CommaIndex - CharIndex - 1))
             CharIndex = CommaIndex
             CommaIndex = CShort(InStr(CharIndex + 1, sData, ",", CompareMethod.Binary))
             Spells(i).Range = CByte(sData.Substring(CharIndex, CommaIndex - CharIndex - 1))

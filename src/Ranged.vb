@@ -17,7 +17,7 @@ Public Module Ranged
         Public MoveSpeed As Short
         Public MissPic As Byte
         Public MissDead As Boolean
-        Public MissTimer As Short
+        Public MissTimer As Integer
         Public RBounds As Map.RedrawBounds
     End Structure
 
@@ -65,7 +65,7 @@ Public Module Ranged
             'start with mana cost
             MCost = Spells(ActiveSpell).ManaCost
             'dec the mana cost for spell level
-            MCost = MCost - Spells(ActiveSpell).ManaSLvlDec * (Spells(ActiveSpell).SpellLvl - 1)
+            MCost = Math.Max(0, MCost - Spells(ActiveSpell).ManaSLvlDec * (Spells(ActiveSpell).SpellLvl - 1))
 
             'semi warriors use 3/4 mama, warriors 1/2 mana
             If CharVar.CharPrefix = "r" Then
@@ -129,7 +129,7 @@ Public Module Ranged
                 For i As Integer = 2 To Math.Round(4 + Spells(2).SpellLvl / 2)
                     ReDim Preserve RList(RList.Length)
 
-                    RList(RList.Length - 1).ActX = PCellLoc.X
+                    RList(RList.Length - 1).ActX = PCellLoc.X - Diablo.wid / 2
                     RList(RList.Length - 1).ActY = PCellLoc.Y - Diablo.hei / 2
                     RList(RList.Length - 1).MissType = RangedType
                     RList(RList.Length - 1).FiredBy = FiredBy
@@ -814,13 +814,13 @@ Public Module Ranged
                 mX = dd.X
                 mY = dd.Y - 1
             Else
-                mX = Nothing
-                mY = Nothing
+                mX = Short.MinValue
+                mY = Short.MinValue
             End If
         End If
 
         'no monster was found at or around the target cell
-        If mX = Nothing And mY = Nothing Then Exit Sub
+        If mX = Short.MinValue And mY = Short.MinValue Then Exit Sub
 
         mc = Monster.FindMonsterScr(GameVars.ScrLhsX + mX, GameVars.ScrTopY + mY)
 

@@ -261,6 +261,8 @@ Public Class DungeonTests
             Dungeon(cls)
             If cls = "s" Then
                 LearnAndChoose(1)
+                ' At level 15 its level reduction (7) passes its cost (6): it costs its floor, 3.
+                Magic.Spells(1).SpellLvl = 15
                 Game.Form.SpellOnly = True
             End If
             ' The monster stands one cell along a map axis, a slope of 1:2 on the screen.
@@ -374,6 +376,8 @@ Public Class DungeonTests
         Dungeon("s")
         ' Telekinesis (no missile art) in spell-only mode takes an item three cells away.
         LearnAndChoose(9)
+        ' At level 9 its level reduction (16) passes its cost (15): it costs its floor, 8.
+        Magic.Spells(9).SpellLvl = 9
         Game.Form.SpellOnly = True
         Dim d As Point = FreeLine(3)
         Dim ix As Integer = HeroX() + 3 * d.X, iy As Integer = HeroY() + 3 * d.Y
@@ -383,7 +387,7 @@ Public Class DungeonTests
         Tap(ix, iy)
         Assert.True(Ticks(Function() Map.MapList(ix, iy).Treasure = 0, 300))
         Assert.True(InInventory(it))
-        Assert.True(DiabChar.CharVar.CurrMana < mana)
+        Assert.Equal(mana - 8, CInt(DiabChar.CharVar.CurrMana))
         ' The spell book clears ActiveSpell for a spell not learned; spell-only mode stays on, and a
         ' tap on a monster is then a plain attack.
         Magic.ActiveSpell = -1
@@ -570,6 +574,12 @@ Public Class DungeonTests
             Dim l As Ranged.RangedList() = CType(RList.GetValue(Nothing), Ranged.RangedList())
             Assert.Equal(shot.Item3, CInt(l(l.Length - 1).MissPic))
         Next
+        ' Charged Bolt's extra bolts start where its first one does.
+        LearnAndChoose(2)
+        Ranged.FireRanged("c", 2, DiaMain.GameVars.CharX, DiaMain.GameVars.CharY, CShort(p.x + 60), p.y)
+        Dim bolts As Ranged.RangedList() = CType(RList.GetValue(Nothing), Ranged.RangedList()).Where(Function(b) b.SpellNum = 2).ToArray()
+        Assert.True(bolts.Length > 1)
+        Assert.All(bolts, Sub(b) Assert.Equal({bolts(0).ActX, bolts(0).ActY}, {b.ActX, b.ActY}))
     End Sub
 
     <Fact>

@@ -178,6 +178,11 @@ Public Class PanelTests
         Assert.True(CharVar.CurrHP > 1)
         Assert.Equal(str + 1, CharVar.BaseStr)
         Assert.Equal(1, CInt(Spells(1).SpellLvl))
+        ' A fourth Fire Wall book lasts 40 s; a level 1 hero's fourth Healing book costs nothing.
+        Spells(8).SpellLvl = 3 : Spells(4).SpellLvl = 3
+        GameMenus.UseItem(NewItem("Book of Fire Wall"))
+        GameMenus.UseItem(NewItem("Book of Healing"))
+        Assert.Equal({40000, 0}, {Spells(8).Duration, CInt(Spells(4).ManaCost)})
         Tap(Cell(1, 3))                        ' identified by the scroll, and lifted
         Assert.True(ItemList(ring).Identified)
         GameMenus.CloseMenus()                 ' a held item falls to the map
@@ -240,6 +245,7 @@ Public Class PanelTests
         Magic.AddSpell("Firebolt")
         Magic.AddSpell("Healing")
         Magic.AddSpell("Lightning")
+        Spells(10).SpellLvl = 12               ' its level reduction passes its cost
         ActiveSpell = -1
         Tap(BookBtn)
         Tap(New Point(10, 40))                 ' page 1, second row: Firebolt

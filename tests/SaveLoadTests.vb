@@ -147,6 +147,12 @@ Public Class SaveLoadTests
         Assert.Equal("Potion of Healing", Items.ItemList(DiabChar.CharVar.InvCells(0, 0)).ItType)
         Assert.Equal(Frames, {DiabChar.CharVar.CAttFrames, DiabChar.CharVar.CStandFrames, DiabChar.CharVar.CharAttSpeed})
         Assert.Equal(3, CInt(Magic.Spells(1).SpellLvl))
+        ' An older line, ending at ButcherQuest, is read as the form reads GV.dia after the copy:
+        ' no portal, and levels 13 to 16 from the map templates 31 to 34.
+        Dim GV As String = Game.Form.MainLoc & "GV.dia"
+        File.WriteAllText(GV, String.Join(",", File.ReadAllText(GV).Split(","c).Take(27)))
+        DiaMain.LoadGameVars()
+        Assert.Equal({0, 31, 32, 33, 34}, {CInt(DiaMain.GameVars.TPortalLvl), CInt(DiaMain.GameVars.Map13No), CInt(DiaMain.GameVars.Map14No), CInt(DiaMain.GameVars.Map15No), CInt(DiaMain.GameVars.Map16No)})
     End Sub
 
     <Fact>
@@ -162,11 +168,19 @@ Public Class SaveLoadTests
         f.StatusZeroClick(MenuX, 320, 1)
         Assert.Equal(1, CInt(f.Status))
 
+        ' Before any save there may be no Save folder: the list is empty.
         f = NewRun()
-        f.StatusZeroClick(MenuX, LoadY, 0)
-        Assert.Equal(5, CInt(f.Status))
-        f.StatusFiveClick(320, 450)
-        Assert.Equal(0, CInt(f.Status))
+        Dim Saves As String = f.MainLoc.Replace("\"c, "/"c) & "Save"
+        Directory.Move(Saves, Saves & ".kept")
+        Try
+            f.StatusZeroClick(MenuX, LoadY, 0)
+            Assert.Equal(5, CInt(f.Status))
+            f.StatusFiveClick(320, 450)
+            Assert.Equal(0, CInt(f.Status))
+        Finally
+            If Directory.Exists(Saves) Then Directory.Delete(Saves)
+            Directory.Move(Saves & ".kept", Saves)
+        End Try
     End Sub
 
     <Fact>
@@ -198,7 +212,7 @@ Public Class SaveLoadTests
     Public Sub ConfigLinesAreAppliedAtStart()
         Dim Config As String = Game.Form.MainLoc & "config.txt"
         Dim Shipped As String = File.ReadAllText(Config)
-        ' Load leaves its reader of config.txt open until the collector closes it.
+        ' A reader of config.txt still open in this process is closed by the collector.
         Dim Collect As Action = Sub()
                                     GC.Collect() : GC.WaitForPendingFinalizers()
                                 End Sub

@@ -98,6 +98,7 @@ Partial Public Class Diablo
                 LineCounter = LineCounter + 1
 
             End While
+            ReadingFile.Close()
 
             ' With a config file the data folder is the executable's folder. Without one it falls
             ' back to "Storage Card\Diablo\".
@@ -430,8 +431,9 @@ Partial Public Class Diablo
                 PDiablo.Drawing.DrGr.DrawString("SELECT A CHARACTER", New Font("Arial", 9, FontStyle.Regular), New SolidBrush(Color.Gold), 80 * ResType, 47 * ResType)
                 Dim CharName As String = ""
                 ' Each subdirectory of Save is listed as one saved character, in GetDirectories
-                ' order.
+                ' order. A missing Save folder is made first, so the list is then empty.
                 Dim StorageDir As New DirectoryInfo(MainLoc + "Save")
+                StorageDir.Create()
                 Dim SavedGames As Byte = 0
                 Dim El As DirectoryInfo
                 For Each El In StorageDir.GetDirectories()
