@@ -212,7 +212,7 @@ Public Class SaveLoadTests
     Public Sub ConfigLinesAreAppliedAtStart()
         Dim Config As String = Game.Form.MainLoc & "config.txt"
         Dim Shipped As String = File.ReadAllText(Config)
-        ' A reader of config.txt still open in this process is closed by the collector.
+        ' Load closes its reader of config.txt; the collector closes any other still open.
         Dim Collect As Action = Sub()
                                     GC.Collect() : GC.WaitForPendingFinalizers()
                                 End Sub
