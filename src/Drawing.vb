@@ -12,6 +12,11 @@ Public Module Drawing
 
     Public Declare Function BitBlt Lib "coredll.dll" (ByVal hdc As IntPtr, ByVal nXDest As Integer, ByVal nYDest As Integer, ByVal nWidth As Integer, ByVal nHeight As Integer, ByVal hdcSrc As IntPtr, ByVal nXSrc As Integer, ByVal nYSrc As Integer, ByVal dwRop As Integer) As Boolean
     ''' <summary>
+    ''' Copies the source rectangle to the destination and leaves out every pixel of
+    ''' TransparentColor, given as 0x00BBGGRR.
+    ''' </summary>
+    Public Declare Function TransparentImage Lib "coredll.dll" (ByVal hdcDest As IntPtr, ByVal DstX As Integer, ByVal DstY As Integer, ByVal DstCx As Integer, ByVal DstCy As Integer, ByVal hSrc As IntPtr, ByVal SrcX As Integer, ByVal SrcY As Integer, ByVal SrcCx As Integer, ByVal SrcCy As Integer, ByVal TransparentColor As Integer) As Boolean
+    ''' <summary>
     ''' These are BitBlt raster codes. SRCCOPY copies the source, and PATINVERT combines the
     ''' destination with the current brush by XOR.
     ''' </summary>
@@ -124,11 +129,13 @@ Public Module Drawing
 
     ''' <summary>
     ''' X and Y are doubled at ResType 2, but FSize is not. A new Font and SolidBrush are created on
-    ''' every call.
+    ''' every call and disposed after drawing.
     ''' </summary>
     Public Sub WriteGametext(ByVal WriteText As String, ByVal X As Short, ByVal Y As Short, ByVal FSize As Byte, ByVal FontColor As Color)
         If Diablo.ResType = 2 Then X = X * 2 : Y = Y * 2
-        DrGr.DrawString(WriteText, New Font("Arial", FSize, FontStyle.Regular), New SolidBrush(FontColor), X, Y)
+        Using TextFont As New Font("Arial", FSize, FontStyle.Regular), TextBrush As New SolidBrush(FontColor)
+            DrGr.DrawString(WriteText, TextFont, TextBrush, X, Y)
+        End Using
     End Sub
 
 
@@ -190,6 +197,24 @@ Public Module Drawing
 
 
     ''' <summary>
+    ''' Copies the locked rows out to GrabBytes, or back in when ToBitmap is True, as Width * 3
+    ''' bytes a row with no gap, so the recolour loops can step by 3 through every row. Locked
+    ''' 24bpp rows are padded to a multiple of four bytes: a width of 5 gives 15 bytes of pixels in
+    ''' a stride of 16.
+    ''' </summary>
+    Private Sub CopyRows(ByVal bmpData As Imaging.BitmapData, ByVal GrabBytes() As Byte, ByVal ToBitmap As Boolean)
+        Dim RowLen As Integer = bmpData.Width * 3
+        For y As Integer = 0 To bmpData.Height - 1
+            Dim RowPtr As New IntPtr(bmpData.Scan0.ToInt64 + y * bmpData.Stride)
+            If ToBitmap Then
+                Marshal.Copy(GrabBytes, y * RowLen, RowPtr, RowLen)
+            Else
+                Marshal.Copy(RowPtr, GrabBytes, y * RowLen, RowLen)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
     ''' RGBValue picks the mode. 4 greys out mid tones, and 0 flattens each pixel to its strongest
     ''' channel. 1 or 2 add Intensity to the green or red channel, clamped to 0..255, so a negative
     ''' Intensity darkens. The bitmap is changed in place and returned.
@@ -211,7 +236,7 @@ Public Module Drawing
 
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
 
@@ -221,10 +246,12 @@ Public Module Drawing
                 Blu = GrabBytes(r)
                 Grn = GrabBytes(r + 1)
                 Red = GrabBytes(r + 2)
-                ' Dark pixels (all channels under 120) and near-white pixels (all over 240) keep
-                ' their colour. Every other pixel becomes the flat grey 209, 209, 209.
+                ' Dark pixels (all channels under 120), near-white pixels (all over 240) and the
+                ' band around the transparency key keep their colour. Every other pixel becomes
+                ' the flat grey 209, 209, 209.
                 If Red < 120 And Grn < 120 And Blu < 120 Then
                 ElseIf Red > 240 And Grn > 240 And Blu > 240 Then
+                ElseIf Red >= 200 And Red <= 206 And Grn >= 204 And Grn <= 208 And Blu >= 232 And Blu <= 240 Then
                 Else
                     GrabBytes(r) = 209
                     GrabBytes(r + 1) = 209
@@ -233,8 +260,8 @@ Public Module Drawing
             Next
         Else
             ' In these modes b points at the chosen channel, so b - RGBValue is the blue byte of
-            ' the same pixel.
-            For b = RGBValue To GrabBytes.Length - 3 Step 3
+            ' the same pixel, and the last pixel's channel is at bytCnt - 3 + RGBValue.
+            For b = RGBValue To bytCnt - 3 + RGBValue Step 3
                 Blu = GrabBytes(b - RGBValue)
                 Grn = GrabBytes(b - RGBValue + 1)
                 Red = GrabBytes(b - RGBValue + 2)
@@ -272,7 +299,7 @@ Public Module Drawing
 Skip:
             Next
         End If
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
 
         Return bmp
@@ -295,7 +322,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
 
@@ -317,7 +344,7 @@ Skip:
 Skip:
         Next
 
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
 
         Return bmp
@@ -340,7 +367,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
 
@@ -370,7 +397,7 @@ Skip:
 Skip:
         Next
 
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
 
         Return bmp
@@ -378,8 +405,8 @@ Skip:
 
 
     ''' <summary>
-    ''' Exact greys under 110 become black, and greys from 110 up are raised by 110, so 120 becomes
-    ''' 230.
+    ''' Exact greys under 110 become black, and greys from 110 up are raised by 110, capped at 255,
+    ''' so 120 becomes 230 and 200 becomes 255.
     ''' </summary>
     Public Function BlackToGray(ByVal bmp As Bitmap, Optional ByVal Goat As Boolean = False) As Image
 
@@ -393,7 +420,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
 
@@ -408,6 +435,8 @@ Skip:
                 If Not (Grn = 0 And Blu = 0) Then
                     If Red < 110 Then
                         Red = 0
+                    ElseIf Red >= 145 Then
+                        Red = 255
                     Else
                         Red += 110
                     End If
@@ -422,7 +451,7 @@ Skip:
 Skip:
         Next
 
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
 
         Return bmp
@@ -445,7 +474,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
 
@@ -468,7 +497,7 @@ Skip:
 Skip:
         Next
 
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
 
         Return bmp
@@ -490,7 +519,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
 
@@ -516,7 +545,7 @@ Skip:
 Skip:
         Next
 
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
 
         Return bmp
@@ -538,7 +567,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
 
@@ -562,7 +591,7 @@ Skip:
 Skip:
         Next
 
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
 
         Return bmp
@@ -583,7 +612,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
 
@@ -604,7 +633,7 @@ Skip:
 Skip:
         Next
 
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
 
         Return bmp
@@ -622,7 +651,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
 
@@ -642,7 +671,7 @@ Skip:
 Skip:
         Next
 
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
 
         Return bmp
@@ -664,7 +693,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
 
@@ -694,7 +723,7 @@ Skip:
 Skip:
         Next
 
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
 
         Return bmp
@@ -716,7 +745,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
 
@@ -743,7 +772,7 @@ Skip:
 Skip:
         Next
 
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
 
         Return bmp
@@ -765,7 +794,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
         For b = 0 To GrabBytes.Length - 3 Step 3
@@ -784,7 +813,7 @@ Skip:
 Skip:
         Next
 
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
 
         Return bmp
@@ -806,7 +835,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
         For b = 0 To GrabBytes.Length - 3 Step 3
@@ -832,7 +861,7 @@ Skip:
 Skip:
         Next
 
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
 
         Return bmp
@@ -854,7 +883,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
         For b = 0 To GrabBytes.Length - 3 Step 3
@@ -877,7 +906,7 @@ Skip:
 Skip:
         Next
 
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
 
         Return bmp
@@ -898,7 +927,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
         For b = 0 To GrabBytes.Length - 3 Step 3
@@ -917,7 +946,7 @@ Skip:
 Skip:
         Next
 
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
 
         Return bmp
@@ -938,7 +967,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
         For b = 0 To GrabBytes.Length - 3 Step 3
@@ -957,7 +986,7 @@ Skip:
 Skip:
         Next
 
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
 
         Return bmp
@@ -979,7 +1008,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim b As Integer
         For b = 0 To GrabBytes.Length - 3 Step 3
@@ -991,7 +1020,7 @@ Skip:
             GrabBytes(b + 2) = Red
 Skip:
         Next
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
         Return bmp
     End Function
@@ -1012,7 +1041,7 @@ Skip:
         Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
-        Marshal.Copy(ptr, GrabBytes, 0, bytCnt)
+        CopyRows(bmpData, GrabBytes, False)
 
         Dim FormPercent As Double = ShadeLvl / 100
 
@@ -1034,7 +1063,7 @@ Skip:
             GrabBytes(b + 2) = Red
 Skip:
         Next
-        Marshal.Copy(GrabBytes, 0, ptr, bytCnt)
+        CopyRows(bmpData, GrabBytes, True)
         bmp.UnlockBits(bmpData)
         Return bmp
     End Function
@@ -1042,7 +1071,12 @@ Skip:
     Public Sub DrawTransparent(ByVal g As Graphics, ByVal Region As Rectangle, ByVal myBitmap As Bitmap, ByVal x As Short, ByVal y As Short)
         Dim srcGraph As Graphics = Graphics.FromImage(myBitmap)
         ' Region sets the source rectangle and the size. x and y are not doubled at ResType 2.
-        BitBlt(g.GetHdc, x, y, Region.Width, Region.Height, srcGraph.GetHdc, Region.X, Region.Y, PATINVERT)
+        ' Pixels of the key colour 202, 206, 234 (&HEACECA as 0x00BBGGRR) are left undrawn, as in
+        ' DrawOverlay. Both device contexts are released, so both graphics can draw again.
+        Dim hdc As IntPtr = g.GetHdc, srcHdc As IntPtr = srcGraph.GetHdc
+        TransparentImage(hdc, x, y, Region.Width, Region.Height, srcHdc, Region.X, Region.Y, Region.Width, Region.Height, &HEACECA)
+        g.ReleaseHdc(hdc)
+        srcGraph.ReleaseHdc(srcHdc)
         srcGraph.Dispose()
     End Sub
 
@@ -1052,7 +1086,10 @@ Skip:
     ''' </summary>
     Private Sub BltDrawImage(ByVal DiabImg As Image, ByVal x As Short, ByVal y As Short)
         Dim srcGraph As Graphics = Graphics.FromImage(DiabImg)
-        BitBlt(DrGr.GetHdc, x, y, DiabImg.Width, DiabImg.Height, srcGraph.GetHdc, 0, 0, SRCCOPY)
+        Dim hdc As IntPtr = DrGr.GetHdc, srcHdc As IntPtr = srcGraph.GetHdc
+        BitBlt(hdc, x, y, DiabImg.Width, DiabImg.Height, srcHdc, 0, 0, SRCCOPY)
+        DrGr.ReleaseHdc(hdc)
+        srcGraph.ReleaseHdc(srcHdc)
 
         srcGraph.Dispose()
     End Sub
@@ -1065,7 +1102,10 @@ Skip:
         Dim allBits As New Bitmap(rect.Width, rect.Height)
         ' Get its Graphics.
         Dim g_all As Graphics = Graphics.FromImage(allBits)
-        BitBlt(g_all.GetHdc, 0, 0, rect.Width, rect.Height, gx.GetHdc, rect.Left, rect.Top, SRCCOPY)
+        Dim hdc As IntPtr = g_all.GetHdc, srcHdc As IntPtr = gx.GetHdc
+        BitBlt(hdc, 0, 0, rect.Width, rect.Height, srcHdc, rect.Left, rect.Top, SRCCOPY)
+        g_all.ReleaseHdc(hdc)
+        gx.ReleaseHdc(srcHdc)
         g_all.Dispose()
         Return allBits
     End Function

@@ -1411,7 +1411,8 @@ Public Module GameMenus
             If SelectedItem <> 0 Then
                 If SellItem Then
                     ' Selling turns a quarter of the value into a new gold entry, which is placed
-                    ' through AddToInv. Example: Value 250 gives CInt(62.5) = 62, because halves
+                    ' through AddToInv, or dropped at the hero's feet when neither a pile nor the
+                    ' grid has room for it. Example: Value 250 gives CInt(62.5) = 62, because halves
                     ' round to even. The sold entry is then blanked (Count 0, empty ItType) and
                     ' never removed from ItemList. It was held, so no cells need clearing.
                     item.ItType = "Gold"
@@ -1419,7 +1420,7 @@ Public Module GameMenus
                     item.Count = CInt(ItemList(SelectedItem).Value / 4)
                     ReDim Preserve ItemList(ItemList.Length)
                     ItemList(ItemList.Length - 1) = item
-                    AddToInv(CShort(ItemList.Length - 1))
+                    If Not AddToInv(CShort(ItemList.Length - 1)) Then AddTreasure(CByte(GameVars.ScrLhsX + GameVars.CharX), CByte(GameVars.ScrTopY + GameVars.CharY), CShort(ItemList.Length - 1))
                     ItemList(SelectedItem).Count = 0
                     ItemList(SelectedItem).ItType = ""
                     DrawMenus()

@@ -523,8 +523,9 @@ Public Module Map
     ''' <summary>
     ''' Builds one bitmap by drawing each comma-separated picture number in order, with later
     ''' numbers over earlier ones. Every layer uses the same light value. The caller owns the
-    ''' returned bitmap. A PicNo of Nothing gives a clone of picture 3 in the town and of picture 33
-    ''' on other levels.
+    ''' returned bitmap. A PicNo of Nothing, or the empty one of a cell with no picture such as
+    ''' CellBg 12, gives a clone of picture 3 in the town and of the tileset's filler, the picture
+    ''' GetMapSquare gives cells past the map edge, on other levels.
     ''' </summary>
     Public Function GetMapBackGround(ByVal DrX As Byte, ByVal DrY As Byte) As Image
         Dim CellPic As Image
@@ -534,7 +535,7 @@ Public Module Map
         Dim Shad As Byte
 
         Shad = GetLightRadValue(DrX, DrY)
-        If FirstNo IsNot Nothing Then
+        If FirstNo <> "" Then
             ' InStr positions are 1-based, so FirstPos is both the last comma's position and the
             ' 0-based index just after it. For "11,10" the comma is at 3, giving Substring(0, 2) =
             ' "11"; the tail is then Substring(3, 2) = "10".
@@ -550,7 +551,7 @@ Public Module Map
             If GameVars.LevelNo = 0 Then
                 CellPic = PicSquares(3).Clone
             Else
-                CellPic = PicSquares(33).Clone
+                CellPic = PicSquares(CInt(GetMapSquare(-1, -1).PicNo)).Clone
             End If
         End If
         Return CellPic
@@ -1867,7 +1868,9 @@ Public Module Map
     ''' Advances the animated objects listed in SarcObj and stops at the x = -1 sentinel. Objects 13
     ''' and 14 step to the next frame. Object 15 is removed and its cell becomes CellBg 13 with
     ''' picture 34. Objects 16 to 18 loop 16, 17, 18, 16. A listed cell whose object is already 0
-    ''' matches no branch and is skipped.
+    ''' matches no branch and is skipped. A new frame is drawn at the screen position that shows
+    ''' the cell: map offsets mx, my from ScrLhsX, ScrTopY give DrX = (mx + my + 1) / 2 and DrY =
+    ''' (my - mx + 1) / 2, rounded down, the inverse of DrawCellObjects' mapping.
     ''' </summary>
     Public Sub UpdateContainer()
         Dim cx, cy As Short
@@ -1881,7 +1884,7 @@ Public Module Map
             If MapList(cx, cy).HasObject = 13 Or MapList(cx, cy).HasObject = 14 Then
                 MapList(cx, cy).HasObject += 1
                 Dim MainGr As Graphics = Graphics.FromImage(MainTop)
-                DrawCellObjects(MainGr, cx - GameVars.ScrLhsX, cy - GameVars.ScrTopY)
+                DrawCellObjects(MainGr, Math.Floor((cx - GameVars.ScrLhsX + cy - GameVars.ScrTopY + 1) / 2), Math.Floor((cy - GameVars.ScrTopY - cx + GameVars.ScrLhsX + 1) / 2))
                 MainGr.Dispose()
             ElseIf MapList(cx, cy).HasObject = 15 Then
                 MapList(cx, cy).HasObject = 0
@@ -1897,7 +1900,7 @@ Public Module Map
                     MapList(cx, cy).HasObject += 1
                 End If
                 Dim MainGr As Graphics = Graphics.FromImage(MainTop)
-                DrawCellObjects(MainGr, cx - GameVars.ScrLhsX, cy - GameVars.ScrTopY)
+                DrawCellObjects(MainGr, Math.Floor((cx - GameVars.ScrLhsX + cy - GameVars.ScrTopY + 1) / 2), Math.Floor((cy - GameVars.ScrTopY - cx + GameVars.ScrLhsX + 1) / 2))
                 MainGr.Dispose()
             End If
         Next
@@ -2360,7 +2363,9 @@ Public Module Map
         ' maximums of GetMapBackGroundString for the others.
         If GameVars.LevelNo = 0 Then
             ColourStr = "Town"
-            ReDim PicSquares(93)
+            If LoadPicSquares Then
+                ReDim PicSquares(93)
+            End If
         ElseIf GameVars.LevelNo <= 4 Or GameVars.LevelNo = 30 Or GameVars.LevelNo = 31 Or GameVars.LevelNo = 33 Or GameVars.LevelNo = 34 Then
             ColourStr = "Crypt"
             If LoadPicSquares Then

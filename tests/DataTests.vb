@@ -117,6 +117,8 @@ Public Class DataTests
             Assert.Equal("1000", LoadTemplate(30 + i, Side(i) & ".dia", Work(i) & ".dia"))
         Next
         Assert.Equal("0", LoadTemplate(0, "Town.dia", "Town.dia").Substring(0, 1))
+        ' Loaded without its pictures, the town draws with those it already has.
+        DiaMain.DrawMain(1)
     End Sub
 
     Private Function LoadTemplate(ByVal Level As Byte, ByVal Template As String, ByVal WorkName As String) As String

@@ -207,6 +207,22 @@ Public Class DungeonTests
             Assert.Equal(Obj + 1, CInt(Map.MapList(cx, cy).HasObject))
             Assert.NotEqual(0, CInt(Map.MapList(cx, cy).Treasure))
         Next
+        ' A sarcophagus (CellBg 11) opens, and its next frame is drawn on its own cell.
+        Map.MapList(cx, cy).Treasure = 0
+        Map.MapList(cx, cy).HasObject = 0
+        Map.MapList(cx, cy).CellBg = 11
+        Map.SarcObj = {New DiaMain.CellLoc With {.x = CShort(cx), .y = CShort(cy)}}
+        Tap(cx, cy)
+        Assert.Equal(13, CInt(Map.MapList(cx, cy).HasObject))
+        Dim sx As Integer = cx - DiaMain.GameVars.ScrLhsX, sy As Integer = cy - DiaMain.GameVars.ScrTopY
+        Dim px As Integer = (sx + sy) * (Game.Form.wid \ 2), py As Integer = (sy - sx) * (Game.Form.hei \ 2)
+        Using g As Graphics = Graphics.FromImage(Map.MainTop)
+            g.FillRectangle(Brushes.Magenta, px - 4, py - 4, 8, 8)
+        End Using
+        DiaMain.OnMainTimer(Nothing, Nothing)
+        Assert.Equal(14, CInt(Map.MapList(cx, cy).HasObject))
+        Dim frame As New Bitmap((Game.Form.ImgLoc & "Objects\Obj013.gif").Replace("\"c, "/"c))
+        Assert.Equal(frame.GetPixel(frame.Width \ 2, frame.Height \ 2), CType(Map.MainTop, Bitmap).GetPixel(px, py))
     End Sub
 
     <Fact>
@@ -308,6 +324,20 @@ Public Class DungeonTests
         Assert.Equal(5, CInt(Mons()(k).MonAction))
         Assert.Equal(mx, CInt(Mons()(k).X)) : Assert.Equal(my, CInt(Mons()(k).Y))
         Assert.True(Ticks(Function() Mons()(k).MonAction <> 5, 300))
+        ' The curse's grey, as the cursed monster is drawn, reaches every row of a frame whose
+        ' rows are padded: 5 pixels give 15 bytes in a row of 16.
+        Dim frame As New Bitmap(5, 3, Imaging.PixelFormat.Format24bppRgb)
+        For x As Integer = 0 To 4
+            For y As Integer = 0 To 2
+                frame.SetPixel(x, y, Color.FromArgb(30, 80, 200))
+            Next
+        Next
+        Drawing.UpdateMonsterColour(frame, 0, -90)
+        For x As Integer = 0 To 4
+            For y As Integer = 0 To 2
+                Assert.Equal(Color.FromArgb(200, 200, 200).ToArgb(), frame.GetPixel(x, y).ToArgb())
+            Next
+        Next
     End Sub
 
     <Fact>
@@ -443,6 +473,10 @@ Public Class DungeonTests
         Assert.True(Ticks(Function() HeroX() = qx And HeroY() = qy, 300))
         Ticks(Function() False, 50)
         Assert.Equal(5, CInt(DiaMain.GameVars.LevelNo))
+        ' A cell with no picture of its own (CellBg 12) draws as the catacomb's filler.
+        Map.MapList(HeroX() + 2, HeroY()).CellBg = 12
+        Map.MapList(HeroX() + 2, HeroY()).PicNo = Map.GetMapBackGroundString(CByte(HeroX() + 2), CByte(HeroY()))
+        DiaMain.DrawMain(1)
     End Sub
 
     <Fact>
@@ -542,6 +576,13 @@ Public Class DungeonTests
         Dim walk As List(Of Image) = Field("MonU").MonWalk
         Dim first As Bitmap = walk(0), last As Bitmap = walk(walk.Count - 1)
         Assert.NotEqual(first.GetPixel(first.Width \ 2, first.Height \ 2), last.GetPixel(last.Width \ 2, last.Height \ 2))
+        ' Level 12's unique tint raises greys by 110, and white stays white.
+        Dim grey As New Bitmap(2, 1, Imaging.PixelFormat.Format24bppRgb)
+        grey.SetPixel(0, 0, Color.FromArgb(120, 120, 120))
+        grey.SetPixel(1, 0, Color.White)
+        Drawing.BlackToGray(grey, False)
+        Assert.Equal(Color.FromArgb(230, 230, 230).ToArgb(), grey.GetPixel(0, 0).ToArgb())
+        Assert.Equal(Color.White.ToArgb(), grey.GetPixel(1, 0).ToArgb())
         Monster.LoadMonPics()
         ' Each kind's frames lie inside their sheets, the last one appended to an animation split
         ' over two sheets too: level 1's walk of 192 frames here, level 6's walk and attack of 112

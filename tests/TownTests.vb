@@ -251,6 +251,36 @@ Public Class TownTests
         TapInv(20, 50)
         Assert.Equal(Sword, DiabChar.CharVar.ItHand1)
         GameMenus.CloseMenus()
+        ' Sold with no room for its gold, the pile full and every cell taken: the gold falls at
+        ' the hero's feet.
+        For Each c As Short In DiabChar.CharVar.InvCells
+            If c > 0 AndAlso Items.ItemList(c).ItType = "Gold" Then Items.ItemList(c).Count = 5000
+        Next
+        For i As Integer = 0 To 9
+            For j As Integer = 0 To 3
+                If DiabChar.CharVar.InvCells(i, j) = 0 Then
+                    ReDim Preserve Items.ItemList(Items.ItemList.Length)
+                    Items.ItemList(Items.ItemList.Length - 1).ItType = "Ring"
+                    Items.LoadItemDefaults(CShort(Items.ItemList.Length - 1))
+                    DiabChar.CharVar.InvCells(i, j) = CShort(Items.ItemList.Length - 1)
+                End If
+            Next
+        Next
+        Dim Gold As Long = GameMenus.CalcGold(), Pay As Integer = CInt(Items.ItemList(Sword).Value / 4)
+        TapCell(11, 23)
+        TapBox(90)
+        TapInv(20, 50)
+        TapInv(20, 18)
+        Assert.Equal(0, CInt(DiabChar.CharVar.ItHand1))
+        Assert.Equal(Gold, GameMenus.CalcGold())
+        Dim Dropped As Short = CShort(Items.ItemList.Length - 1)
+        Assert.Equal(Pay, Items.ItemList(Dropped).Count)
+        Dim OnGround As Boolean = False
+        For Each c As Map.MapCell In Map.MapList
+            OnGround = OnGround Or c.Treasure = Dropped
+        Next
+        Assert.True(OnGround)
+        GameMenus.CloseMenus()
     End Sub
 
     <Fact>
