@@ -338,6 +338,11 @@ Public Class DungeonTests
                 Assert.Equal(Color.FromArgb(200, 200, 200).ToArgb(), frame.GetPixel(x, y).ToArgb())
             Next
         Next
+        ' The mid-tone grey (mode 4) leaves the transparency key as it is.
+        frame.SetPixel(4, 2, Color.FromArgb(202, 206, 234))
+        Drawing.UpdateMonsterColour(frame, 4, 0)
+        Assert.Equal(Color.FromArgb(202, 206, 234).ToArgb(), frame.GetPixel(4, 2).ToArgb())
+        Assert.Equal(Color.FromArgb(209, 209, 209).ToArgb(), frame.GetPixel(0, 0).ToArgb())
     End Sub
 
     <Fact>
