@@ -231,9 +231,6 @@ Public Module Drawing
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
 
-        Dim ptr As IntPtr = bmpData.Scan0
-
-
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -319,7 +316,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -364,7 +360,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -417,7 +412,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -471,7 +465,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -516,7 +509,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -564,7 +556,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -609,7 +600,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -648,7 +638,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -690,7 +679,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -742,7 +730,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -791,7 +778,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -832,7 +818,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -880,7 +865,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -924,7 +908,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -964,7 +947,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -1005,7 +987,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)
@@ -1038,7 +1019,6 @@ Skip:
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
         Dim bmpData As Imaging.BitmapData = bmp.LockBits(lockBitmap, Imaging.ImageLockMode.ReadWrite, myPixelFormat)
-        Dim ptr As IntPtr = bmpData.Scan0
         Dim bytCnt As Integer = bmp.Width * bmp.Height * 3
         Dim GrabBytes(bytCnt) As Byte
         CopyRows(bmpData, GrabBytes, False)

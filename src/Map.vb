@@ -1874,6 +1874,7 @@ Public Module Map
     ''' </summary>
     Public Sub UpdateContainer()
         Dim cx, cy As Short
+        Dim DrX, DrY As Short
         ' This is reset on every call; only a removed sarcophagus sets it, because then the
         ' background picture changes, not just an object frame.
         ObjRedraw = False
@@ -1881,10 +1882,12 @@ Public Module Map
             cx = SarcObj(i).x
             cy = SarcObj(i).y
             If cx = -1 Then Exit Sub
+            DrX = Math.Floor((cx - GameVars.ScrLhsX + cy - GameVars.ScrTopY + 1) / 2)
+            DrY = Math.Floor((cy - GameVars.ScrTopY - cx + GameVars.ScrLhsX + 1) / 2)
             If MapList(cx, cy).HasObject = 13 Or MapList(cx, cy).HasObject = 14 Then
                 MapList(cx, cy).HasObject += 1
                 Dim MainGr As Graphics = Graphics.FromImage(MainTop)
-                DrawCellObjects(MainGr, Math.Floor((cx - GameVars.ScrLhsX + cy - GameVars.ScrTopY + 1) / 2), Math.Floor((cy - GameVars.ScrTopY - cx + GameVars.ScrLhsX + 1) / 2))
+                DrawCellObjects(MainGr, DrX, DrY)
                 MainGr.Dispose()
             ElseIf MapList(cx, cy).HasObject = 15 Then
                 MapList(cx, cy).HasObject = 0
@@ -1900,7 +1903,7 @@ Public Module Map
                     MapList(cx, cy).HasObject += 1
                 End If
                 Dim MainGr As Graphics = Graphics.FromImage(MainTop)
-                DrawCellObjects(MainGr, Math.Floor((cx - GameVars.ScrLhsX + cy - GameVars.ScrTopY + 1) / 2), Math.Floor((cy - GameVars.ScrTopY - cx + GameVars.ScrLhsX + 1) / 2))
+                DrawCellObjects(MainGr, DrX, DrY)
                 MainGr.Dispose()
             End If
         Next
