@@ -1,4 +1,3 @@
-Imports DiabloWM5.PDiablo
 Namespace Global.DiabloWM5
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class Diablo

@@ -195,7 +195,6 @@ Partial Public Class Diablo
     ''' PDiablo.Drawing.
     ''' </summary>
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
-        Dim DispRct As Rectangle
         Dim OutlineRct As Rectangle
         If Status = 0 Then
             e.Graphics.DrawImage(Background, 0, 0)
@@ -268,7 +267,7 @@ Partial Public Class Diablo
         Microsoft.WindowsCE.Forms.SystemSettings.ScreenOrientation = Microsoft.WindowsCE.Forms.ScreenOrientation.Angle90
     End Sub
 
-    Private Sub EoB_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub Diablo_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         If Not e.KeyCode = Keys.Up And Not e.KeyCode = Keys.Down Then
             If e.KeyCode = Keys.Left Then
                 If Status = 3 Then
@@ -514,7 +513,6 @@ Partial Public Class Diablo
         End If
     End Sub
     Public Sub StatusThreeClick(ByVal x As Short, ByVal y As Short)
-        Dim DispRct As Rectangle
         If x >= 100 * ResType And x < 164 * ResType And y >= 115 * ResType And y < 133 * ResType Then 'Done
             PDiablo.DiabChar.CharVar.CharName = PName.Text
 
@@ -540,7 +538,6 @@ Partial Public Class Diablo
     End Sub
 
     Public Sub StatusFiveClick(ByVal x As Short, y As Short)
-        Dim DefRect As Rectangle
         Dim LNo As Byte
         ' The CANCEL region is tested first, so it wins over the list area below it. Once a game
         ' is loaded the title picture is gone, and CANCEL returns to the in-game options.
