@@ -1,6 +1,4 @@
 Imports System.IO
-Imports System.Drawing
-Imports System.Drawing.Imaging
 
 Partial Public Module Magic
 
@@ -555,13 +553,13 @@ Partial Public Module Magic
                 DiaMain.DrawMain(1)
             ElseIf GetMapSquare(TmpCX, TmpCY).CellBg = 11 Then
                 SoundPlay("obj\sarc.wav")
-                MapList(TmpCX, TmpCY).HasObject = CShort(13)
+                MapList(TmpCX, TmpCY).HasObject = 13
                 AddTreasure(TmpCX, TmpCY, Items.GenerateContainerItem(CByte(DiaMain.GameVars.LevelNo * 2), "Sarc", TmpCX, TmpCY))
                 DiaMain.DrawMain(1)
 
             ElseIf GetMapSquare(TmpCX, TmpCY).HasObject = 1 Or GetMapSquare(TmpCX, TmpCY).HasObject = 3 Or GetMapSquare(TmpCX, TmpCY).HasObject = 5 Then
                 SoundPlay("obj\chest.wav")
-                MapList(TmpCX, TmpCY).HasObject += CShort(1)
+                MapList(TmpCX, TmpCY).HasObject += 1
                 Dim Rnd As New Random
                 ' Random.Next excludes its upper bound, so the roll is 1 to 1000.
                 Dim ChestItems As Byte = Items.GetChestItemCount(CShort(Rnd.Next(1, 1001)), TmpCX, TmpCY)
@@ -575,13 +573,13 @@ Partial Public Module Magic
 
             ElseIf GetMapSquare(TmpCX, TmpCY).HasObject = 9 Then
                 SoundPlay("obj\flipbook.wav")
-                MapList(TmpCX, TmpCY).HasObject += CShort(1)
+                MapList(TmpCX, TmpCY).HasObject += 1
                 AddTreasure(TmpCX, TmpCY, Items.GenerateBookItem(DiaMain.GameVars.LevelNo, "Shelf"))
                 DiaMain.DrawMain(1)
 
             ElseIf GetMapSquare(TmpCX, TmpCY).HasObject = 11 Then
                 SoundPlay("obj\flipscrl.wav")
-                MapList(TmpCX, TmpCY).HasObject += CShort(1)
+                MapList(TmpCX, TmpCY).HasObject += 1
                 AddTreasure(TmpCX, TmpCY, Items.GenerateBookItem(DiaMain.GameVars.LevelNo, "Stand"))
                 DiaMain.DrawMain(1)
 
@@ -662,7 +660,7 @@ Partial Public Module Magic
                 GetSpellMin = CShort(1 + Spells(1).SpellLvl + (CharVar.CurrMag / 8))
 
             Case 2 ' charged bolt
-                GetSpellMin = CShort(1)
+                GetSpellMin = 1
 
             Case 3 ' holy bolt
                 GetSpellMin = CShort(9 + CharVar.Level)
@@ -681,7 +679,7 @@ Partial Public Module Magic
                 GetSpellMin = CShort(Multi * (1 + CharVar.Level + Spells(SpellType).SpellLvl))
 
             Case 6 ' inferno
-                GetSpellMin = CShort(3)
+                GetSpellMin = 3
 
             Case 7
             Case 8 ' Fire Wall
@@ -690,7 +688,7 @@ Partial Public Module Magic
             Case 9 ' Telekinesis
 
             Case 10 ' Lightning
-                GetSpellMin = CShort(4)
+                GetSpellMin = 4
 
             Case 11 'town portal
             Case 12 'flash
