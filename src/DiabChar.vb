@@ -87,13 +87,13 @@ Public Module DiabChar
     Public Sub DrawChar()
         'Facing 0 is south-west, then clockwise: SW, W, NW, N, NE, E, SE, S (GameConsts.FaceSW to FaceS)
         Dim PicNo As Byte
-        Dim YadjmentQ As SByte = 0
-        Dim XadjmentQ As SByte = 0
-        XadjmentQ = CharMoveOffset("x") 'as char is always in centre of screen - need this to compensate for movement from center to centre
-        YadjmentQ = CharMoveOffset("y")
+        Dim YOffset As SByte = 0
+        Dim XOffset As SByte = 0
+        XOffset = CharMoveOffset("x") 'as char is always in centre of screen - need this to compensate for movement from center to centre
+        YOffset = CharMoveOffset("y")
         'picture piece coords RELATIVE to start of screen edge
-        Dim Xcoord As Short = ((GameVars.CharY + GameVars.CharX) - 1) * (Diablo.wid / 2) + XadjmentQ
-        Dim Ycoord As Short = ((GameVars.CharY - GameVars.CharX) - 1) * (Diablo.hei / 2) + YadjmentQ
+        Dim Xcoord As Short = ((GameVars.CharY + GameVars.CharX) - 1) * (Diablo.wid / 2) + XOffset
+        Dim Ycoord As Short = ((GameVars.CharY - GameVars.CharX) - 1) * (Diablo.hei / 2) + YOffset
         If CharAction = 1 Then 'standing
             ' Each animation list stores the frames of all eight facings back to back, and only
             ' every FrameSkip-th frame is loaded. Facing f therefore starts at f * framesPerFacing
@@ -307,21 +307,21 @@ Public Module DiabChar
             GameVars.DestY = GameVars.CharY
             CharAction = 1
         ElseIf IncX = -1 And IncY = 1 Then
-            CalcDir = 0
+            CalcDir = GameConsts.FaceSW
         ElseIf IncX = -1 And IncY = 0 Then
-            CalcDir = 1
+            CalcDir = GameConsts.FaceW
         ElseIf IncX = -1 And IncY = -1 Then
-            CalcDir = 2
+            CalcDir = GameConsts.FaceNW
         ElseIf IncX = 0 And IncY = -1 Then
-            CalcDir = 3
+            CalcDir = GameConsts.FaceN
         ElseIf IncX = 1 And IncY = -1 Then
-            CalcDir = 4
+            CalcDir = GameConsts.FaceNE
         ElseIf IncX = 1 And IncY = 0 Then
-            CalcDir = 5
+            CalcDir = GameConsts.FaceE
         ElseIf IncX = 1 And IncY = 1 Then
-            CalcDir = 6
+            CalcDir = GameConsts.FaceSE
         ElseIf IncX = 0 And IncY = 1 Then
-            CalcDir = 7
+            CalcDir = GameConsts.FaceS
         End If
         Return CalcDir
     End Function
@@ -353,21 +353,21 @@ Public Module DiabChar
             GameVars.DestY = GameVars.CharY
             CharAction = 1
         ElseIf IncX = -1 And IncY = 1 Then
-            CalcDir = 0
+            CalcDir = GameConsts.FaceSW
         ElseIf IncX = -1 And IncY = 0 Then
-            CalcDir = 1
+            CalcDir = GameConsts.FaceW
         ElseIf IncX = -1 And IncY = -1 Then
-            CalcDir = 2
+            CalcDir = GameConsts.FaceNW
         ElseIf IncX = 0 And IncY = -1 Then
-            CalcDir = 3
+            CalcDir = GameConsts.FaceN
         ElseIf IncX = 1 And IncY = -1 Then
-            CalcDir = 4
+            CalcDir = GameConsts.FaceNE
         ElseIf IncX = 1 And IncY = 0 Then
-            CalcDir = 5
+            CalcDir = GameConsts.FaceE
         ElseIf IncX = 1 And IncY = 1 Then
-            CalcDir = 6
+            CalcDir = GameConsts.FaceSE
         ElseIf IncX = 0 And IncY = 1 Then
-            CalcDir = 7
+            CalcDir = GameConsts.FaceS
         End If
         Return CalcDir
     End Function
@@ -381,12 +381,12 @@ Public Module DiabChar
         ' Facing must be set before the Select below. GetMoveDir may already have switched
         ' CharAction to standing, and in that case no step is taken.
         GameVars.Facing = GetMoveDir()
-        Dim ban As ScrBoundary
+        Dim Edge As ScrBoundary
         If CharAction = 2 Then
             Select Case GameVars.Facing
-                Case 0 'north-west
-                    ban = GetBoundary(GameVars.CharX - 1, GameVars.CharY + 1)
-                    If ban.Bottom = 1 Then
+                Case GameConsts.FaceSW
+                    Edge = GetBoundary(GameVars.CharX - 1, GameVars.CharY + 1)
+                    If Edge.Bottom = 1 Then
                         GameVars.ScrLhsX = GameVars.ScrLhsX - 1
                         GameVars.ScrTopY = GameVars.ScrTopY + 1
                         ' DestX and DestY are screen-relative, so after a scroll they move
@@ -402,9 +402,9 @@ Public Module DiabChar
                         GameVars.CharY = GameVars.CharY + 1
                         Monster.UpdateLoS()
                     End If
-                Case 1 'west
-                    ban = GetBoundary(GameVars.CharX - 1, GameVars.CharY)
-                    If ban.Bottom = 1 Or ban.Left = 1 Then
+                Case GameConsts.FaceW
+                    Edge = GetBoundary(GameVars.CharX - 1, GameVars.CharY)
+                    If Edge.Bottom = 1 Or Edge.Left = 1 Then
                         GameVars.ScrLhsX = GameVars.ScrLhsX - 1
                         DiaMain.DrawMain(1)
                         If Diablo.ContWalk = 0 Then
@@ -414,9 +414,9 @@ Public Module DiabChar
                         GameVars.CharX = GameVars.CharX - 1
                         Monster.UpdateLoS()
                     End If
-                Case 2 'south-west1
-                    ban = GetBoundary(GameVars.CharX - 1, GameVars.CharY - 1)
-                    If ban.Left = 1 Then
+                Case GameConsts.FaceNW
+                    Edge = GetBoundary(GameVars.CharX - 1, GameVars.CharY - 1)
+                    If Edge.Left = 1 Then
                         GameVars.ScrLhsX = GameVars.ScrLhsX - 1
                         GameVars.ScrTopY = GameVars.ScrTopY - 1
                         If Diablo.ContWalk = 0 Then
@@ -429,9 +429,9 @@ Public Module DiabChar
                         GameVars.CharY = GameVars.CharY - 1
                         Monster.UpdateLoS()
                     End If
-                Case 3 'south
-                    ban = GetBoundary(GameVars.CharX, GameVars.CharY - 1)
-                    If ban.Left = 1 Or ban.Top = 1 Then
+                Case GameConsts.FaceN
+                    Edge = GetBoundary(GameVars.CharX, GameVars.CharY - 1)
+                    If Edge.Left = 1 Or Edge.Top = 1 Then
                         GameVars.ScrTopY = GameVars.ScrTopY - 1
                         If Diablo.ContWalk = 0 Then
                             GameVars.DestY = GameVars.DestY + 1
@@ -441,9 +441,9 @@ Public Module DiabChar
                         GameVars.CharY = GameVars.CharY - 1
                         Monster.UpdateLoS()
                     End If
-                Case 4 'south-east1
-                    ban = GetBoundary(GameVars.CharX + 1, GameVars.CharY - 1)
-                    If ban.Top = 1 Then
+                Case GameConsts.FaceNE
+                    Edge = GetBoundary(GameVars.CharX + 1, GameVars.CharY - 1)
+                    If Edge.Top = 1 Then
                         GameVars.ScrLhsX = GameVars.ScrLhsX + 1
                         GameVars.ScrTopY = GameVars.ScrTopY - 1
                         If Diablo.ContWalk = 0 Then
@@ -456,9 +456,9 @@ Public Module DiabChar
                         GameVars.CharY = GameVars.CharY - 1
                         Monster.UpdateLoS()
                     End If
-                Case 5 'south-east2
-                    ban = GetBoundary(GameVars.CharX + 1, GameVars.CharY)
-                    If ban.Top = 1 Or ban.Right = 1 Then
+                Case GameConsts.FaceE
+                    Edge = GetBoundary(GameVars.CharX + 1, GameVars.CharY)
+                    If Edge.Top = 1 Or Edge.Right = 1 Then
                         GameVars.ScrLhsX = GameVars.ScrLhsX + 1
                         If Diablo.ContWalk = 0 Then
                             GameVars.DestX = GameVars.DestX - 1
@@ -468,9 +468,9 @@ Public Module DiabChar
                         GameVars.CharX = GameVars.CharX + 1
                         Monster.UpdateLoS()
                     End If
-                Case 6 'north east1
-                    ban = GetBoundary(GameVars.CharX + 1, GameVars.CharY + 1)
-                    If ban.Right = 1 Then
+                Case GameConsts.FaceSE
+                    Edge = GetBoundary(GameVars.CharX + 1, GameVars.CharY + 1)
+                    If Edge.Right = 1 Then
                         GameVars.ScrLhsX = GameVars.ScrLhsX + 1
                         GameVars.ScrTopY = GameVars.ScrTopY + 1
                         If Diablo.ContWalk = 0 Then
@@ -483,9 +483,9 @@ Public Module DiabChar
                         GameVars.CharY = GameVars.CharY + 1
                         Monster.UpdateLoS()
                     End If
-                Case 7 'north
-                    ban = GetBoundary(GameVars.CharX, GameVars.CharY + 1)
-                    If ban.Bottom = 1 Or ban.Right = 1 Then
+                Case GameConsts.FaceS
+                    Edge = GetBoundary(GameVars.CharX, GameVars.CharY + 1)
+                    If Edge.Bottom = 1 Or Edge.Right = 1 Then
                         GameVars.ScrTopY = GameVars.ScrTopY + 1
                         If Diablo.ContWalk = 0 Then
                             GameVars.DestY = GameVars.DestY - 1
@@ -895,7 +895,6 @@ Public Module DiabChar
         CharVar.PercentStealMana = 0
         CharVar.FireDam = 0
         CharVar.LightningDam = 0
-        Dim ItCtr As Integer = Items.ItemAff.Length
         ' At this point the Curr values equal the Base values. Skipping therefore also skips the
         ' class HP and mana adjustment below, which would add zero anyway.
         If Items.ItemAff.Length = 1 And Items.ItemAff(0).ItemListLocation = 0 Then Exit Sub
