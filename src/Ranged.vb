@@ -120,12 +120,12 @@ Public Module Ranged
             DrawMainBottom(False)
 
             If RList(c).SpellNum = 2 Then
-                ' For firebolt, MissPic packs direction and frame as direction *
+                ' For charged bolt, MissPic packs direction and frame as direction *
                 ' ActSpellPics.Length + frame. With 8 frames, direction 3 starts at 24.
                 RList(c).MissPic = GetMissilePic(c) * ActSpellPics.Length
 
                 Dim r As New Random
-                'setup multiple firebolt
+                'setup multiple charged bolts
                 For i As Integer = 2 To Math.Round(4 + Spells(2).SpellLvl / 2)
                     ReDim Preserve RList(RList.Length)
 
@@ -257,14 +257,14 @@ Public Module Ranged
         End If
     End Function
 
-    Private TempRSpeed As Short = Nothing
+    Private RangedTick As Short = Nothing
     Public Function MoveRanged() As Boolean
-        TempRSpeed += Diablo.TimerInt
+        RangedTick += Diablo.TimerInt
 
         ' Missiles advance at most once per 50 ms of accumulated TimerInt; between steps the call
         ' returns without changing anything. Assigning Nothing resets the counter to 0.
-        If TempRSpeed >= 50 Then
-            TempRSpeed = Nothing
+        If RangedTick >= 50 Then
+            RangedTick = Nothing
         Else
             Exit Function
         End If
@@ -288,7 +288,7 @@ Public Module Ranged
                 typ = RList(c).MissPic
 
                 If RList(c).SpellNum = 2 Then
-                    'if firebolt then handle differently
+                    'if charged bolt then handle differently
                     If typ Mod ActSpellPics.Length = ActSpellPics.Length - 1 Then
                         typ \= ActSpellPics.Length
                         SingleMoveTerm = True
@@ -385,15 +385,15 @@ Public Module Ranged
     'removes any missles in the rangedlist that have hit
     Public Sub ResetRangedList()
         Dim c As Short
-        Dim exi As Boolean
+        Dim AnyAlive As Boolean
 
         For c = 0 To RList.Length - 1
             If RList(c).MissDead = False Then
-                exi = True
+                AnyAlive = True
             End If
         Next
 
-        If exi = False Then
+        If AnyAlive = False Then
             ReDim RList(0)
             RList(0).ActX = -1
         End If
@@ -487,7 +487,7 @@ Public Module Ranged
         Dim CellHit As Boolean
 
         If RList(c).SpellNum = 2 Then
-            'use the fbvar for firbolt
+            'the charged bolt's frame within its direction
             typ = typ Mod ActSpellPics.Length
         ElseIf RList(c).SpellNum = 12 Then
             ' Flash runs its own area hit every tick it is alive and skips the wall test below.
@@ -736,22 +736,20 @@ Public Module Ranged
 
     'flash the monsters arround you
     Public Sub FlashHit(ByVal c As Short)
-        Dim ch As Boolean
-
         Dim dMissleCell As DiaMain.CellLoc
         dMissleCell = DiaMain.ClickCell(RList(c).ActX + ActSpellPics(0).Width / 2, RList(c).ActY + ActSpellPics(0).Height / 2)
 
         ' Hits the centre cell and all 8 neighbours with spell 12. The results are ignored, so
         ' flash never dies from a hit.
-        ch = Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X, GameVars.ScrTopY + dMissleCell.Y, 12)
-        ch = Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X + 1, GameVars.ScrTopY + dMissleCell.Y - 1, 12)
-        ch = Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X + 1, GameVars.ScrTopY + dMissleCell.Y, 12)
-        ch = Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X + 1, GameVars.ScrTopY + dMissleCell.Y + 1, 12)
-        ch = Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X - 1, GameVars.ScrTopY + dMissleCell.Y - 1, 12)
-        ch = Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X - 1, GameVars.ScrTopY + dMissleCell.Y, 12)
-        ch = Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X - 1, GameVars.ScrTopY + dMissleCell.Y + 1, 12)
-        ch = Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X, GameVars.ScrTopY + dMissleCell.Y + 1, 12)
-        ch = Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X, GameVars.ScrTopY + dMissleCell.Y - 1, 12)
+        Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X, GameVars.ScrTopY + dMissleCell.Y, 12)
+        Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X + 1, GameVars.ScrTopY + dMissleCell.Y - 1, 12)
+        Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X + 1, GameVars.ScrTopY + dMissleCell.Y, 12)
+        Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X + 1, GameVars.ScrTopY + dMissleCell.Y + 1, 12)
+        Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X - 1, GameVars.ScrTopY + dMissleCell.Y - 1, 12)
+        Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X - 1, GameVars.ScrTopY + dMissleCell.Y, 12)
+        Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X - 1, GameVars.ScrTopY + dMissleCell.Y + 1, 12)
+        Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X, GameVars.ScrTopY + dMissleCell.Y + 1, 12)
+        Monster.HitMon(GameVars.ScrLhsX + dMissleCell.X, GameVars.ScrTopY + dMissleCell.Y - 1, 12)
     End Sub
 
     'stone curse
@@ -759,7 +757,6 @@ Public Module Ranged
         ' Stone curse has no flying missile: its entry is dead at once, and only the monster
         ' lookup below runs.
         RList(c).MissDead = True
-        Dim mc As Short
         Dim dd As DiaMain.CellLoc
         'get the monster at the destx and the desty
         dd = DiaMain.ClickCell(RList(c).DestX, RList(c).DestY)
@@ -822,8 +819,6 @@ Public Module Ranged
         'no monster was found at or around the target cell
         If mX = Short.MinValue And mY = Short.MinValue Then Exit Sub
 
-        mc = Monster.FindMonsterScr(GameVars.ScrLhsX + mX, GameVars.ScrTopY + mY)
-
-        Monster.StoneMon(mc)
+        Monster.StoneMon(Monster.FindMonsterScr(GameVars.ScrLhsX + mX, GameVars.ScrTopY + mY))
     End Sub
 End Module
