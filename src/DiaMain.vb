@@ -618,20 +618,20 @@ Public Sub TalkClick(ByVal x As Integer, ByVal y As Integer)
                 ' Paging row, five items per page, wrapping to page 0. Example: 12 items shows
                 ' pages 0, 1 and 2, then at page 2, 2 * 5 + 5 = 15 > 12, so it goes back to 0.
                 If y > 110 * Diablo.ResType And y < 120 * Diablo.ResType Then
-                    Dim p As Byte
+                    Dim ItCount As Byte
                     Select Case TalkAction
                         Case 1
-                            p = AdriaIt.Count
+                            ItCount = AdriaIt.Count
                         Case 2
-                            p = GriswIt.Count
+                            ItCount = GriswIt.Count
                         Case 3
-                            p = GriswPrIt.Count
+                            ItCount = GriswPrIt.Count
                         Case 4
-                            p = PepinIt.Count
+                            ItCount = PepinIt.Count
                         Case 5
-                            p = 1
+                            ItCount = 1
                     End Select
-                    If TalkCounter * 5 + 5 > p Then
+                    If TalkCounter * 5 + 5 > ItCount Then
                         TalkCounter = 0
                     Else
                         TalkCounter = TalkCounter + 1
@@ -860,31 +860,31 @@ Public Sub TalkClick(ByVal x As Integer, ByVal y As Integer)
                 ElseIf y > 66 * Diablo.ResType And y < 132 * Diablo.ResType Then
                     ' Rows are 11 unscaled pixels high and start at y 66. Example: ResType 2, y
                     ' 160 gives 80 - 66 = 14, and (14 - 14 Mod 11) / 11 = 1, the second row.
-                    Dim tg As Byte = ((y / Diablo.ResType) - 66 - ((y / Diablo.ResType) - 66) Mod 11) / 11
+                    Dim Row As Byte = ((y / Diablo.ResType) - 66 - ((y / Diablo.ResType) - 66) Mod 11) / 11
                     Select Case PerTalk
                         Case 0
-                            TalkString = GetQuestGossTalkString(tg)
+                            TalkString = GetQuestGossTalkString(Row)
                             SoundPlay("Town\Ogden\Goss" & TalkString & ".wav")
                         Case 1
-                            TalkString = GetQuestGossTalkString(tg)
+                            TalkString = GetQuestGossTalkString(Row)
                             SoundPlay("Town\Gillian\Goss" & TalkString & ".wav")
                         Case 2
-                            TalkString = GetQuestGossTalkString(tg)
+                            TalkString = GetQuestGossTalkString(Row)
                             SoundPlay("Town\Griswald\Goss" & TalkString & ".wav")
                         Case 3
-                            TalkString = GetQuestGossTalkString(tg)
+                            TalkString = GetQuestGossTalkString(Row)
                             SoundPlay("Town\Cain\Goss" & TalkString & ".wav")
                         Case 4
-                            TalkString = GetQuestGossTalkString(tg)
+                            TalkString = GetQuestGossTalkString(Row)
                             SoundPlay("Town\Pepin\Goss" & TalkString & ".wav")
                         Case 5
-                            TalkString = GetQuestGossTalkString(tg)
+                            TalkString = GetQuestGossTalkString(Row)
                             SoundPlay("Town\Farnham\Goss" & TalkString & ".wav")
                         Case 6
-                            TalkString = GetQuestGossTalkString(tg)
+                            TalkString = GetQuestGossTalkString(Row)
                             SoundPlay("Town\Adria\Goss" & TalkString & ".wav")
                         Case 7
-                            TalkString = GetQuestGossTalkString(tg)
+                            TalkString = GetQuestGossTalkString(Row)
                             SoundPlay("Town\Wirt\Goss" & TalkString & ".wav")
                     End Select
                     LoadTalkString()
@@ -1110,11 +1110,11 @@ End Sub
 ''' </summary>
 Public Function GetQuestGossTalkString(ByVal target As Byte) As Byte
     Dim i As Byte = 0
-    Dim ii As Byte
+    Dim LineNo As Byte
     If GameVars.ButcherQuest = 2 Then
         If i = target Then
-            ' Only the row that matches target sets ii. Every active quest still advances i.
-            ii = 78 + PerTalk
+            ' Only the row that matches target sets LineNo. Every active quest still advances i.
+            LineNo = 78 + PerTalk
         End If
         i = i + 1
     End If
@@ -1122,43 +1122,43 @@ Public Function GetQuestGossTalkString(ByVal target As Byte) As Byte
     ' default.
     If GameVars.OgdenQuest = 2 Then
         If i = target Then
-            ii = 110 + PerTalk
+            LineNo = 110 + PerTalk
         End If
         i = i + 1
     End If
     If GameVars.LeoricQuest = 2 Then
         If i = target Then
-            ii = 97 + PerTalk
+            LineNo = 97 + PerTalk
         End If
         i = i + 1
     End If
     If GameVars.WaterQuest = 2 Then
         If i = target Then
-            ii = 87 + PerTalk
+            LineNo = 87 + PerTalk
         End If
         i = i + 1
     End If
     If GameVars.RockQuest = 3 Or GameVars.RockQuest = 4 Then
         If i = target Then
-            ii = 123 + PerTalk
+            LineNo = 123 + PerTalk
         End If
         i = i + 1
     End If
     If GameVars.ValorQuest = 2 Or GameVars.ValorQuest = 3 Then
         If i = target Then
-            ii = 133 + PerTalk
+            LineNo = 133 + PerTalk
         End If
         i = i + 1
     End If
     If GameVars.BlindQuest = 2 Or GameVars.BlindQuest = 3 Then
         If i = target Then
-            ii = 142 + PerTalk
+            LineNo = 142 + PerTalk
         End If
         i = i + 1
     End If
     If GameVars.MushroomQuest > 2 And GameVars.MushroomQuest < 10 Then
         If i = target Then
-            ii = 162 + PerTalk
+            LineNo = 162 + PerTalk
         End If
         i = i + 1
     End If
@@ -1173,7 +1173,7 @@ Public Function GetQuestGossTalkString(ByVal target As Byte) As Byte
     End If
     If GameVars.BoneQuest = 2 Or GameVars.BoneQuest = 3 Then
         If i = target Then
-            ii = 151 + PerTalk
+            LineNo = 151 + PerTalk
         End If
         i = i + 1
     End If
@@ -1183,7 +1183,7 @@ Public Function GetQuestGossTalkString(ByVal target As Byte) As Byte
     If GameVars.DiabloQuest = 2 Then
         i = i + 1
     End If
-    Return ii
+    Return LineNo
 End Function
 
 ''' <summary>
@@ -1715,7 +1715,7 @@ End Sub
 ''' </summary>
 Public Sub QuestGen()
     Dim r As New Random
-    Dim itest As Short
+    Dim Roll As Short
     ' Values 1–100, and 50–100 is 51 of them, so Leoric is picked 51% of the time. Exactly one of
     ' Leoric and Water is active, which the Else branches in the file routines depend on.
     If r.Next(1, 101) >= 50 Then
@@ -1727,8 +1727,8 @@ Public Sub QuestGen()
     End If
 
     ' The Butcher is always in. Gharbad and Ogden are each picked half the time, on 1–1000.
-    itest = r.Next(1, 1001)
-    If itest <= 500 Then
+    Roll = r.Next(1, 1001)
+    If Roll <= 500 Then
         GameVars.ButcherQuest = 1
         GameVars.GharbadQuest = 1
         GameVars.OgdenQuest = 0
@@ -1740,12 +1740,12 @@ Public Sub QuestGen()
 
     ' Next(1, 1000) gives 1–999. Each outcome leaves out exactly one of the three quests, in
     ' shares of 334, 333 and 332.
-    itest = r.Next(1, 1000)
-    If itest <= 334 Then
+    Roll = r.Next(1, 1000)
+    If Roll <= 334 Then
         GameVars.RockQuest = 1
         GameVars.ValorQuest = 1
         GameVars.BlindQuest = 0
-    ElseIf itest <= 667 Then
+    ElseIf Roll <= 667 Then
         GameVars.RockQuest = 1
         GameVars.ValorQuest = 0
         GameVars.BlindQuest = 1
@@ -1756,12 +1756,12 @@ Public Sub QuestGen()
     End If
 
     ' Same split as above, for Zhar, Mushroom and Anvil.
-    itest = r.Next(1, 1000)
-    If itest <= 334 Then
+    Roll = r.Next(1, 1000)
+    If Roll <= 334 Then
         GameVars.ZharQuest = 1
         GameVars.MushroomQuest = 1
         GameVars.AnvilQuest = 0
-    ElseIf itest <= 667 Then
+    ElseIf Roll <= 667 Then
         GameVars.ZharQuest = 1
         GameVars.MushroomQuest = 0
         GameVars.AnvilQuest = 1
@@ -1790,7 +1790,7 @@ End Sub
 ''' Writes GV.dia as a single line with no trailing comma. The False argument replaces the file.
 ''' </summary>
 Public Sub SaveGameVars()
-    Dim sr As New StreamWriter(Diablo.MainLoc & "GV.dia", False)
+    Dim sw As New StreamWriter(Diablo.MainLoc & "GV.dia", False)
     ' The field order must match LoadGameVars exactly. It also tells the older, shorter formats
     ' apart by where the line ends.
     Dim str As String = GameVars.LevelNo & ","
@@ -1845,8 +1845,8 @@ Public Sub SaveGameVars()
     str = str & GameVars.BoneQuest & ","
     str = str & GameVars.LazarusQuest & ","
     str = str & GameVars.DiabloQuest
-    sr.Write(str)
-    sr.Close()
+    sw.Write(str)
+    sw.Close()
 End Sub
 
 ''' <summary>
@@ -1855,8 +1855,8 @@ End Sub
 Public Sub SaveAllFiles()
     ' A missing Char.dia in the save folder is taken as a first save, and the folder is created.
     If Not File.Exists(Diablo.MainLoc & "Save\" & CharVar.CharName & "\" & "Char.dia") Then
-        Dim x As New DirectoryInfo(Diablo.MainLoc & "Save")
-        x.CreateSubdirectory(CharVar.CharName)
+        Dim SaveDir As New DirectoryInfo(Diablo.MainLoc & "Save")
+        SaveDir.CreateSubdirectory(CharVar.CharName)
     End If
     File.Copy(Diablo.MainLoc & "Item.dia", Diablo.MainLoc & "Save\" & CharVar.CharName & "\" & "Item.dia", True)
     File.Copy(Diablo.MainLoc & "MgAff.dia", Diablo.MainLoc & "Save\" & CharVar.CharName & "\" & "MgAff.dia", True)
