@@ -1192,12 +1192,12 @@ End Function
 ''' leaves the result at (0, 0).
 ''' </summary>
 Public Function ClickCell(ByVal x As Short, ByVal y As Short) As CellLoc
-    Dim p0, p1, p2 As Byte
-    ' p1 is the 1-based column and p2 the 1-based row, or 0 when x or y lies outside the grid.
+    Dim p0, Col, Row As Byte
+    ' Col and Row are the 1-based column and row, or 0 when x or y lies outside the grid.
     p0 = 1
     Do
         If x >= (p0 - 1) * (Diablo.wid / 2) And x < p0 * (Diablo.wid / 2) Then
-            p1 = p0
+            Col = p0
             Exit Do
         End If
         p0 = p0 + 1
@@ -1205,7 +1205,7 @@ Public Function ClickCell(ByVal x As Short, ByVal y As Short) As CellLoc
     p0 = 1
     Do
         If y >= (p0 - 1) * (Diablo.hei / 2) And y < p0 * (Diablo.hei / 2) Then
-            p2 = p0
+            Row = p0
             Exit Do
         End If
         p0 = p0 + 1
@@ -1213,26 +1213,26 @@ Public Function ClickCell(ByVal x As Short, ByVal y As Short) As CellLoc
     p0 = 0
     ' These loops only locate (x, y) inside its rectangle. The offsets used are i - left edge and
     ' i2 - top edge.
-    Dim i1 As Short = (p2 - 1) * (Diablo.hei / 2)
-    For i2 As Short = i1 To p2 * (Diablo.hei / 2) - 1
-        Dim i0 As Short = (p1 - 1) * (Diablo.wid / 2)
-        For i As Short = i0 To p1 * (Diablo.wid / 2) - 1
+    Dim i1 As Short = (Row - 1) * (Diablo.hei / 2)
+    For i2 As Short = i1 To Row * (Diablo.hei / 2) - 1
+        Dim i0 As Short = (Col - 1) * (Diablo.wid / 2)
+        For i As Short = i0 To Col * (Diablo.wid / 2) - 1
             If i = x And i2 = y Then
                 ' A diagonal splits each rectangle and falls 1 pixel for every 2 across. When
                 ' column and row parity match, it runs down-left from the top-right corner.
                 ' Otherwise it runs down-right from the top-left.
-                If p1 Mod 2 = 1 And p2 Mod 2 = 1 Or p1 Mod 2 = 0 And p2 Mod 2 = 0 Then
+                If Col Mod 2 = 1 And Row Mod 2 = 1 Or Col Mod 2 = 0 And Row Mod 2 = 0 Then
                     ' True means the pixel lies left of the diagonal.
-                    If (i - (p1 - 1) * (Diablo.wid / 2)) <= (Diablo.wid / 2 - (i2 - (p2 - 1) * (Diablo.hei / 2)) * 2) - 1 Then
-                        ClickCell = GetClickCell(p1, p2, True, True)
+                    If (i - (Col - 1) * (Diablo.wid / 2)) <= (Diablo.wid / 2 - (i2 - (Row - 1) * (Diablo.hei / 2)) * 2) - 1 Then
+                        ClickCell = GetClickCell(Col, Row, True, True)
                     Else
-                        ClickCell = GetClickCell(p1, p2, False, True)
+                        ClickCell = GetClickCell(Col, Row, False, True)
                     End If
                 Else
-                    If (i - (p1 - 1) * (Diablo.wid / 2)) <= ((i2 - (p2 - 1) * (Diablo.hei / 2)) * 2) + 1 Then
-                        ClickCell = GetClickCell(p1, p2, True, False)
+                    If (i - (Col - 1) * (Diablo.wid / 2)) <= ((i2 - (Row - 1) * (Diablo.hei / 2)) * 2) + 1 Then
+                        ClickCell = GetClickCell(Col, Row, True, False)
                     Else
-                        ClickCell = GetClickCell(p1, p2, False, False)
+                        ClickCell = GetClickCell(Col, Row, False, False)
                     End If
                 End If
                 p0 = 1
