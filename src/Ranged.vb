@@ -650,58 +650,58 @@ Public Module Ranged
         Dim o As Byte
 
         'x and y mod for the pictures
-        Dim typ1, typ2 As Double
+        Dim StepX, StepY As Double
         Dim hi As Short = Nothing, wi As Short = Nothing
 
         typ = RList(c).MissPic
         If typ = 0 Then
-            typ1 = 0
-            typ2 = -1 / 4
+            StepX = 0
+            StepY = -1 / 4
         ElseIf typ = 1 Then
-            typ1 = 1 / 4
-            typ2 = -1 / 4
+            StepX = 1 / 4
+            StepY = -1 / 4
         ElseIf typ = 2 Then
-            typ1 = 1 / 2
-            typ2 = -1 / 4
+            StepX = 1 / 2
+            StepY = -1 / 4
         ElseIf typ = 3 Then
-            typ1 = 1 / 2
-            typ2 = -1 / 8
+            StepX = 1 / 2
+            StepY = -1 / 8
         ElseIf typ = 4 Then
-            typ1 = 1 / 2
-            typ2 = 0
+            StepX = 1 / 2
+            StepY = 0
         ElseIf typ = 5 Then
-            typ1 = 1 / 2
-            typ2 = 1 / 8
+            StepX = 1 / 2
+            StepY = 1 / 8
         ElseIf typ = 6 Then
-            typ1 = 1 / 2
-            typ2 = 1 / 4
+            StepX = 1 / 2
+            StepY = 1 / 4
         ElseIf typ = 7 Then
-            typ1 = 1 / 4
-            typ2 = 1 / 4
+            StepX = 1 / 4
+            StepY = 1 / 4
         ElseIf typ = 8 Then
-            typ1 = 0
-            typ2 = 1 / 4
+            StepX = 0
+            StepY = 1 / 4
         ElseIf typ = 9 Then
-            typ1 = -1 / 4
-            typ2 = 1 / 4
+            StepX = -1 / 4
+            StepY = 1 / 4
         ElseIf typ = 10 Then
-            typ1 = -1 / 2
-            typ2 = 1 / 4
+            StepX = -1 / 2
+            StepY = 1 / 4
         ElseIf typ = 11 Then
-            typ1 = -1 / 2
-            typ2 = 1 / 8
+            StepX = -1 / 2
+            StepY = 1 / 8
         ElseIf typ = 12 Then
-            typ1 = -1 / 2
-            typ2 = 0
+            StepX = -1 / 2
+            StepY = 0
         ElseIf typ = 13 Then
-            typ1 = -1 / 2
-            typ2 = -1 / 8
+            StepX = -1 / 2
+            StepY = -1 / 8
         ElseIf typ = 14 Then
-            typ1 = -1 / 2
-            typ2 = -1 / 4
+            StepX = -1 / 2
+            StepY = -1 / 4
         ElseIf typ = 15 Then
-            typ1 = -1 / 4
-            typ2 = -1 / 4
+            StepX = -1 / 4
+            StepY = -1 / 4
         End If
 
         If typ > Spells(RList(c).SpellNum).SpellFrames Then
@@ -716,22 +716,22 @@ Public Module Ranged
         ' Draws MissTimer + 1 segments, at most 5. For example, typ 2 with wi = 40 places segments
         ' at x offsets 0, 20, 40, 60 and 80.
         For o = 0 To RList(c).MissTimer
-            Drawing.DrawOverlay(Drawing.DrGr, New Rectangle(0, 0, wi, hi), ActSpellPics(typ), (RList(c).ActX + o * typ1 * wi) / Diablo.ResType, (RList(c).ActY + o * typ2 * hi) / Diablo.ResType)
+            Drawing.DrawOverlay(Drawing.DrGr, New Rectangle(0, 0, wi, hi), ActSpellPics(typ), (RList(c).ActX + o * StepX * wi) / Diablo.ResType, (RList(c).ActY + o * StepY * hi) / Diablo.ResType)
         Next
 
         'set the rangedbg for redraw
-        If typ1 <= 0 Then
-            RList(c).RBounds.XL = RList(c).ActX + typ1 * wi * 4
+        If StepX <= 0 Then
+            RList(c).RBounds.XL = RList(c).ActX + StepX * wi * 4
         Else
             RList(c).RBounds.XL = RList(c).ActX
         End If
-        RList(c).RBounds.XR = wi + Math.Abs(typ1 * wi * 4)
-        If typ2 <= 0 Then
-            RList(c).RBounds.YT = RList(c).ActY + typ2 * hi * 4
+        RList(c).RBounds.XR = wi + Math.Abs(StepX * wi * 4)
+        If StepY <= 0 Then
+            RList(c).RBounds.YT = RList(c).ActY + StepY * hi * 4
         Else
             RList(c).RBounds.YT = RList(c).ActY
         End If
-        RList(c).RBounds.YB = hi + Math.Abs(typ2 * hi * 4)
+        RList(c).RBounds.YB = hi + Math.Abs(StepY * hi * 4)
     End Sub
 
     'flash the monsters arround you
@@ -757,15 +757,15 @@ Public Module Ranged
         ' Stone curse has no flying missile: its entry is dead at once, and only the monster
         ' lookup below runs.
         RList(c).MissDead = True
-        Dim dd As DiaMain.CellLoc
+        Dim Target As DiaMain.CellLoc
         'get the monster at the destx and the desty
-        dd = DiaMain.ClickCell(RList(c).DestX, RList(c).DestY)
+        Target = DiaMain.ClickCell(RList(c).DestX, RList(c).DestY)
 
         Dim ofsX, ofsY, mX, mY As Short
 
-        If Map.GetMapSquare(GameVars.ScrLhsX + dd.X, GameVars.ScrTopY + dd.Y).HasMonster Then
-            mX = dd.X
-            mY = dd.Y
+        If Map.GetMapSquare(GameVars.ScrLhsX + Target.X, GameVars.ScrTopY + Target.Y).HasMonster Then
+            mX = Target.X
+            mY = Target.Y
         Else
             'get the ofset
             If GameVars.CharX < RList(c).DestX Then
@@ -783,33 +783,33 @@ Public Module Ranged
                 ofsY = 0
             End If
 
-            If Map.GetMapSquare(GameVars.ScrLhsX + dd.X + ofsX, GameVars.ScrTopY + dd.Y + ofsY).HasMonster Then
-                mX = dd.X + ofsX
-                mY = dd.Y + ofsY
-            ElseIf Map.GetMapSquare(GameVars.ScrLhsX + dd.X + 1, GameVars.ScrTopY + dd.Y + 1).HasMonster Then
-                mX = dd.X + 1
-                mY = dd.Y + 1
-            ElseIf Map.GetMapSquare(GameVars.ScrLhsX + dd.X + 1, GameVars.ScrTopY + dd.Y).HasMonster Then
-                mX = dd.X + 1
-                mY = dd.Y
-            ElseIf Map.GetMapSquare(GameVars.ScrLhsX + dd.X + 1, GameVars.ScrTopY + dd.Y - 1).HasMonster Then
-                mX = dd.X + 1
-                mY = dd.Y - 1
-            ElseIf Map.GetMapSquare(GameVars.ScrLhsX + dd.X - 1, GameVars.ScrTopY + dd.Y + 1).HasMonster Then
-                mX = dd.X - 1
-                mY = dd.Y + 1
-            ElseIf Map.GetMapSquare(GameVars.ScrLhsX + dd.X - 1, GameVars.ScrTopY + dd.Y).HasMonster Then
-                mX = dd.X - 1
-                mY = dd.Y
-            ElseIf Map.GetMapSquare(GameVars.ScrLhsX + dd.X - 1, GameVars.ScrTopY + dd.Y - 1).HasMonster Then
-                mX = dd.X - 1
-                mY = dd.Y - 1
-            ElseIf Map.GetMapSquare(GameVars.ScrLhsX + dd.X, GameVars.ScrTopY + dd.Y + 1).HasMonster Then
-                mX = dd.X
-                mY = dd.Y + 1
-            ElseIf Map.GetMapSquare(GameVars.ScrLhsX + dd.X, GameVars.ScrTopY + dd.Y - 1).HasMonster Then
-                mX = dd.X
-                mY = dd.Y - 1
+            If Map.GetMapSquare(GameVars.ScrLhsX + Target.X + ofsX, GameVars.ScrTopY + Target.Y + ofsY).HasMonster Then
+                mX = Target.X + ofsX
+                mY = Target.Y + ofsY
+            ElseIf Map.GetMapSquare(GameVars.ScrLhsX + Target.X + 1, GameVars.ScrTopY + Target.Y + 1).HasMonster Then
+                mX = Target.X + 1
+                mY = Target.Y + 1
+            ElseIf Map.GetMapSquare(GameVars.ScrLhsX + Target.X + 1, GameVars.ScrTopY + Target.Y).HasMonster Then
+                mX = Target.X + 1
+                mY = Target.Y
+            ElseIf Map.GetMapSquare(GameVars.ScrLhsX + Target.X + 1, GameVars.ScrTopY + Target.Y - 1).HasMonster Then
+                mX = Target.X + 1
+                mY = Target.Y - 1
+            ElseIf Map.GetMapSquare(GameVars.ScrLhsX + Target.X - 1, GameVars.ScrTopY + Target.Y + 1).HasMonster Then
+                mX = Target.X - 1
+                mY = Target.Y + 1
+            ElseIf Map.GetMapSquare(GameVars.ScrLhsX + Target.X - 1, GameVars.ScrTopY + Target.Y).HasMonster Then
+                mX = Target.X - 1
+                mY = Target.Y
+            ElseIf Map.GetMapSquare(GameVars.ScrLhsX + Target.X - 1, GameVars.ScrTopY + Target.Y - 1).HasMonster Then
+                mX = Target.X - 1
+                mY = Target.Y - 1
+            ElseIf Map.GetMapSquare(GameVars.ScrLhsX + Target.X, GameVars.ScrTopY + Target.Y + 1).HasMonster Then
+                mX = Target.X
+                mY = Target.Y + 1
+            ElseIf Map.GetMapSquare(GameVars.ScrLhsX + Target.X, GameVars.ScrTopY + Target.Y - 1).HasMonster Then
+                mX = Target.X
+                mY = Target.Y - 1
             Else
                 mX = Short.MinValue
                 mY = Short.MinValue
