@@ -117,14 +117,12 @@ Public Module Drawing
     Public Function GetPicSection(ByVal Pic As Image, ByVal PicX As Short, ByVal PicY As Short, ByVal Width As Short, ByVal Height As Short) As Image
         Dim Region As New Rectangle(PicX, PicY, Width, Height)
 
-        Dim c As Image
         Dim NewImg As Image = New Bitmap(Width, Height)
         Dim g As Graphics = Graphics.FromImage(NewImg)
         g.DrawImage(Pic, 0, 0, Region, GraphicsUnit.Pixel)
-        c = NewImg
         g.Dispose()
 
-        Return c
+        Return NewImg
     End Function
 
     ''' <summary>
@@ -143,7 +141,7 @@ Public Module Drawing
     ''' Adds Intensity to one channel of every pixel in place, the key colour included, and returns
     ''' the same bitmap.
     ''' </summary>
-    Private Function LockUnlockBits(ByVal bmp As Bitmap, ByVal RGBValue As Integer, ByVal Intensity As Integer) As Image
+    Private Function AddToChannel(ByVal bmp As Bitmap, ByVal RGBValue As Integer, ByVal Intensity As Integer) As Image
 
         Dim myPixelFormat As Imaging.PixelFormat = Imaging.PixelFormat.Format24bppRgb
         Dim lockBitmap As New Rectangle(0, 0, bmp.Width, bmp.Height)
@@ -191,7 +189,7 @@ Public Module Drawing
         ' Offset 2 is red, so every pixel of the frame buffer gets 115 more red, capped at 255:
         ' 100 becomes 215 and 200 becomes 255. Call this after drawing and before DrawToScreen for
         ' the tint to show in that frame.
-        DrScr = LockUnlockBits(DrScr, 2, 115)
+        DrScr = AddToChannel(DrScr, 2, 115)
 
     End Sub
 
