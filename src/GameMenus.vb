@@ -1162,15 +1162,15 @@ Public Module GameMenus
                         ' rewritten to point at the ItemAff entry.
                         Dim Aff As Items.ItemAffects = TnItemAff(IVar.MagNo)
                         Aff.ItemListLocation = CShort(ItemList.Length - 1)
-                        Dim x5 As Short
+                        Dim AffNo As Short
                         If ItemAff.Length = 0 And ItemAff(0).ItemListLocation = 0 Then
-                            x5 = 0
+                            AffNo = 0
                         Else
-                            x5 = CShort(ItemAff.Length)
-                            ReDim Preserve ItemAff(x5)
+                            AffNo = CShort(ItemAff.Length)
+                            ReDim Preserve ItemAff(AffNo)
                         End If
-                        ItemAff(x5) = Aff
-                        ItemList(ItemList.Length - 1).MagNo = x5
+                        ItemAff(AffNo) = Aff
+                        ItemList(ItemList.Length - 1).MagNo = AffNo
                     End If
 
                     Return True
@@ -1600,8 +1600,8 @@ Public Module GameMenus
         Dim Y2 As Byte
 
         ' Get size of item
-        Dim W As Byte = FindItType(ItemNo).InvHei
-        Dim H As Byte = FindItType(ItemNo).InvWid
+        Dim H As Byte = FindItType(ItemNo).InvHei
+        Dim W As Byte = FindItType(ItemNo).InvWid
 
         For Y2 = 0 To 3
             For X2 = 0 To 9
@@ -1610,8 +1610,8 @@ Public Module GameMenus
                 ' ItemList entry is kept.
                 If CharVar.InvCells(X2, Y2) = ItemNo Then
                     ' delete item
-                    For X1 = 0 To H - 1
-                        For Y1 = 0 To W - 1
+                    For X1 = 0 To W - 1
+                        For Y1 = 0 To H - 1
                             CharVar.InvCells(X2 + X1, Y2 + Y1) = 0
                         Next
                     Next
@@ -1637,11 +1637,11 @@ Public Module GameMenus
                     ItemNo = CharVar.InvCells(X2, Y2)
 
                     ' Get size of item
-                    Dim W As Byte = FindItType(ItemNo).InvHei
-                    Dim H As Byte = FindItType(ItemNo).InvWid
+                    Dim H As Byte = FindItType(ItemNo).InvHei
+                    Dim W As Byte = FindItType(ItemNo).InvWid
 
-                    For X1 = 0 To H - 1
-                        For Y1 = 0 To W - 1
+                    For X1 = 0 To W - 1
+                        For Y1 = 0 To H - 1
                             CharVar.InvCells(X2 + X1, Y2 + Y1) = 0
                         Next
                     Next
@@ -1658,9 +1658,8 @@ Public Module GameMenus
     ''' </summary>
     Public Function AddToInvCell(ByVal ItemNo As Short, ByVal InvX As Byte, ByVal InvY As Byte) As Boolean
         ' Adds an item to the inventory of a certain cell, if empty
-        Dim x5 As Byte
+        Dim X1 As Byte
         Dim Y1 As Byte
-        Dim X2 As Byte
 
         ' If item is gold add to gold
         If ItemList(ItemNo).ItType = "Gold" Then
@@ -1678,22 +1677,22 @@ Public Module GameMenus
         ' Each of the H rows is tested across the W columns, as far as the grid reaches, and row
         ' InvY rightward for W columns. Cells are written only when both pass; otherwise the grid
         ' is left untouched.
-        For X2 = 0 To H - 1
-            If InvY + X2 > 3 Then
+        For Y1 = 0 To H - 1
+            If InvY + Y1 > 3 Then
                 ok = False
                 Exit For
             End If
-            For x5 = 0 To CByte(Math.Min(W - 1, 9 - InvX))
-                If CharVar.InvCells(CByte(InvX + x5), CByte(InvY + X2)) <> 0 Then ok = False
+            For X1 = 0 To CByte(Math.Min(W - 1, 9 - InvX))
+                If CharVar.InvCells(InvX + X1, InvY + Y1) <> 0 Then ok = False
             Next
         Next
 
         ' Check if no problems fitting into space horizontally
-        For x5 = 0 To W - 1
-            If InvX + x5 > 9 Then
+        For X1 = 0 To W - 1
+            If InvX + X1 > 9 Then
                 xfit = False
                 Exit For
-            ElseIf CharVar.InvCells(CByte(InvX + x5), InvY) <> 0 Then
+            ElseIf CharVar.InvCells(InvX + X1, InvY) <> 0 Then
                 xfit = False
                 Exit For
             End If
@@ -1701,9 +1700,9 @@ Public Module GameMenus
 
         If ok And xfit Then
             ' Item will fit, add to inv
-            For x5 = 0 To W - 1
+            For X1 = 0 To W - 1
                 For Y1 = 0 To H - 1
-                    CharVar.InvCells(CByte(InvX + x5), CByte(InvY + Y1)) = CShort(-1 * ItemNo)
+                    CharVar.InvCells(InvX + X1, InvY + Y1) = CShort(-1 * ItemNo)
                 Next
             Next
             CharVar.InvCells(InvX, InvY) = ItemNo
