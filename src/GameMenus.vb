@@ -292,8 +292,8 @@ Public Module GameMenus
     ''' </summary>
     Public Sub UpperClick(ByVal X As Short, ByVal Y As Short)
         ' Checks if a button on the char, inv and spllbook screens has been pressed and acts accordingly
-        Dim OrgX As Short
-        Dim OrgY As Short
+        Dim OldHP As Short
+        Dim OldMana As Short
         Dim Clicked As Boolean = False
 
         ' CShort rounds halves to even: with ResType 2, X = 5 gives 2 and X = 7 gives 4.
@@ -372,11 +372,11 @@ Public Module GameMenus
                 Clicked = False
 
                 ' Check if a vit increase has been put into effect. If it has, then adjust current hp and mana accordingly
-                OrgX = CharVar.BaseHP
-                OrgY = CharVar.BaseMana
+                OldHP = CharVar.BaseHP
+                OldMana = CharVar.BaseMana
                 CalcHPMana()
-                CharVar.CurrHP += CharVar.BaseHP - OrgX
-                CharVar.CurrMana += CharVar.BaseMana - OrgY
+                CharVar.CurrHP += CharVar.BaseHP - OldHP
+                CharVar.CurrMana += CharVar.BaseMana - OldMana
 
                 ' Recalculate character's stats
                 CalcStats()
@@ -1534,7 +1534,7 @@ Public Module GameMenus
     ''' </summary>
     Public Sub InvItClick(ByVal ItemNo As Short, ByVal InvX As Byte, ByVal InvY As Byte)
         ' Refers to a mouse click on an inventory cell on the inventory screen
-        Dim bool As Boolean
+        Dim Placed As Boolean
         Dim changed As Boolean = False 'If SelectedItem is placed in pack, redraw screens.
         ' Negative cells belong to an item whose anchor is elsewhere. Flipping the sign gives its
         ' ItemList index, so clicking any covered cell acts on the whole item.
@@ -1551,34 +1551,34 @@ Public Module GameMenus
                 RemoveFromInv(ItemNo) ' Remove from pack
                 changed = True
             Else
-                Dim ItemNo2 As Short = SelectedItem
+                Dim HeldItem As Short = SelectedItem
                 Dim Cells(,) As Short = CType(CharVar.InvCells.Clone(), Short(,))
                 SelectedItem = ItemNo
                 ' A gold pile is never lifted by a swap. Only held gold can go there, merging
                 ' through AddToInvCell, and if the pile reaches 5000 the rest stays held. Example:
                 ' a pile of 4500 and 800 held gives a pile of 5000 with 300 still held.
                 If ItemList(ItemNo).ItType = "Gold" Then 'If item already in pack is gold
-                    bool = AddToInvCell(ItemNo2, InvX, InvY) 'Try to add the selected item to the same position
-                    If bool Then SelectedItem = Nothing 'Item has already been added to inven if true.
+                    Placed = AddToInvCell(HeldItem, InvX, InvY) 'Try to add the selected item to the same position
+                    If Placed Then SelectedItem = Nothing 'Item has already been added to inven if true.
                 Else
                     ' The clicked item leaves the grid first so the held item can take its place.
                     ' The held item is anchored at the clicked cell, not at the old anchor.
                     RemoveFromInv(ItemNo)
-                    bool = AddToInvCell(ItemNo2, InvX, InvY) ' Try to add the selected item to the same position
+                    Placed = AddToInvCell(HeldItem, InvX, InvY) ' Try to add the selected item to the same position
                 End If
                 ' Placement failed, so the grid is put back as it was and the original item is held
                 ' again.
-                If bool = False Then 'If inventory hasn't got space, put selected item back into inventory.
+                If Placed = False Then 'If inventory hasn't got space, put selected item back into inventory.
                     CharVar.InvCells = Cells
-                    SelectedItem = ItemNo2
+                    SelectedItem = HeldItem
                 Else
                     changed = True 'Item put down.
-                    PlayInvSound(ItemNo2) 'Play the right sound
+                    PlayInvSound(HeldItem) 'Play the right sound
                 End If
             End If
         ElseIf Not SelectedItem = Nothing Then 'No pack item here, but item selected
-            bool = AddToInvCell(SelectedItem, InvX, InvY) 'So add selected item
-            If bool = True Then
+            Placed = AddToInvCell(SelectedItem, InvX, InvY) 'So add selected item
+            If Placed = True Then
                 PlayInvSound(SelectedItem)
                 SelectedItem = Nothing 'Selected item is displaced in packet so no item is selected
                 changed = True 'Screen redraw needed.
@@ -2074,25 +2074,25 @@ Public Module GameMenus
     ''' </summary>
     Public Function UseItem(ByVal ItemNo As Short) As Short
         ' Use the selected item
-        Dim half As Double
+        Dim ClassScale As Double
         Dim rnd As New Random
 
 
         ' Check if healing or mana pot
         If ItemList(ItemNo).ItType = "Healing Potion" Or ItemList(ItemNo).ItType = "Potion of Healing" Or ItemList(ItemNo).ItType = "Scroll of Healing" Then
             ' Healing scales by class (warrior 2, rogue 1.5, sorcerer 1), and mana uses the
-            ' reverse. half stays 0 for any other prefix. Random.Next excludes its upper bound,
-            ' hence the + 1. Example: a warrior with MaxHP 80 rolls Next(20, 61), so 20 to 60,
-            ' then clamps to MaxHP.
+            ' reverse. ClassScale stays 0 for any other prefix. Random.Next excludes its upper
+            ' bound, hence the + 1. Example: a warrior with MaxHP 80 rolls Next(20, 61), so 20 to
+            ' 60, then clamps to MaxHP.
             If CharVar.CharPrefix = "w" Then
-                half = 2
+                ClassScale = 2
             ElseIf CharVar.CharPrefix = "r" Then
-                half = 1.5
+                ClassScale = 1.5
             ElseIf CharVar.CharPrefix = "s" Then
-                half = 1
+                ClassScale = 1
             End If
 
-            CharVar.CurrHP += CShort(rnd.Next(CInt(half * (CharVar.MaxHP / 8)), CInt(half * ((3 * (CharVar.MaxHP / 8))) + 1)))
+            CharVar.CurrHP += CShort(rnd.Next(CInt(ClassScale * (CharVar.MaxHP / 8)), CInt(ClassScale * ((3 * (CharVar.MaxHP / 8))) + 1)))
             If CharVar.CurrHP > CharVar.MaxHP Then CharVar.CurrHP = CharVar.MaxHP
             UseItem = Nothing
             ' Replace Health flask in bottom of screeen
@@ -2100,13 +2100,13 @@ Public Module GameMenus
         ElseIf ItemList(ItemNo).ItType = "Mana Potion" Or ItemList(ItemNo).ItType = "Potion of Mana" Then
             ' Mana potion
             If CharVar.CharPrefix = "w" Then
-                half = 1
+                ClassScale = 1
             ElseIf CharVar.CharPrefix = "r" Then
-                half = 1.5
+                ClassScale = 1.5
             ElseIf CharVar.CharPrefix = "s" Then
-                half = 2
+                ClassScale = 2
             End If
-            CharVar.CurrMana += CShort(rnd.Next(CInt(half * (CharVar.MaxMana / 8)), CInt(half * ((3 * (CharVar.MaxMana / 8))) + 1)))
+            CharVar.CurrMana += CShort(rnd.Next(CInt(ClassScale * (CharVar.MaxMana / 8)), CInt(ClassScale * ((3 * (CharVar.MaxMana / 8))) + 1)))
 
             If CharVar.CurrMana > CharVar.MaxMana Then CharVar.CurrMana = CharVar.MaxMana
             UseItem = Nothing
@@ -2115,24 +2115,24 @@ Public Module GameMenus
         ElseIf ItemList(ItemNo).ItType = "Potion of Rejuvenation" Then
             ' Potion of rejuvenation
             If CharVar.CharPrefix = "w" Then
-                half = 2
+                ClassScale = 2
             ElseIf CharVar.CharPrefix = "r" Then
-                half = 1.5
+                ClassScale = 1.5
             ElseIf CharVar.CharPrefix = "s" Then
-                half = 1
+                ClassScale = 1
             End If
 
-            CharVar.CurrHP += CShort(rnd.Next(CInt(half * (CharVar.MaxHP / 8)), CInt(half * ((3 * (CharVar.MaxHP / 8))) + 1)))
+            CharVar.CurrHP += CShort(rnd.Next(CInt(ClassScale * (CharVar.MaxHP / 8)), CInt(ClassScale * ((3 * (CharVar.MaxHP / 8))) + 1)))
             If CharVar.CurrHP > CharVar.MaxHP Then CharVar.CurrHP = CharVar.MaxHP
 
             If CharVar.CharPrefix = "w" Then
-                half = 1
+                ClassScale = 1
             ElseIf CharVar.CharPrefix = "r" Then
-                half = 1.5
+                ClassScale = 1.5
             ElseIf CharVar.CharPrefix = "s" Then
-                half = 2
+                ClassScale = 2
             End If
-            CharVar.CurrMana += CShort(rnd.Next(CInt(half * (CharVar.MaxMana / 8)), CInt(half * ((3 * (CharVar.MaxMana / 8))) + 1)))
+            CharVar.CurrMana += CShort(rnd.Next(CInt(ClassScale * (CharVar.MaxMana / 8)), CInt(ClassScale * ((3 * (CharVar.MaxMana / 8))) + 1)))
 
             If CharVar.CurrMana > CharVar.MaxMana Then CharVar.CurrMana = CharVar.MaxMana
             UseItem = Nothing
