@@ -1889,7 +1889,6 @@ Public Module GameMenus
 
     Public Sub WriteItemInfo(ByVal ItemNo As Short)
         ' Writes item info like name, damage, AC etc.
-        Dim ym As Integer
         Dim BoxTop As Short
         Dim ItTempVar As Items.ItemVar
         Dim ItemClass As String
@@ -1906,8 +1905,7 @@ Public Module GameMenus
         End If
 
         ' create black box background
-        ym = 150 * Diablo.ResType
-        DrGr.FillRectangle(New SolidBrush(Color.Black), New Rectangle(ym, 195 * Diablo.ResType, 60 * Diablo.ResType, 24 * Diablo.ResType))
+        DrGr.FillRectangle(New SolidBrush(Color.Black), New Rectangle(150 * Diablo.ResType, 195 * Diablo.ResType, 60 * Diablo.ResType, 24 * Diablo.ResType))
 
         BoxTop = 195
         'Write item name centered on 161,'boxtop'
@@ -1979,10 +1977,7 @@ Public Module GameMenus
 
     Public Sub PlayInvSound(ByVal ItemNo As Short)
         ' Play the right sound according to the weapon put down
-        Dim ItType As String = ItemList(ItemNo).ItType
-        Dim itClass As String
-        itClass = FindItType(ItemNo).ItemClass
-        PlayBuyInvSound(ItType, itClass)
+        PlayBuyInvSound(ItemList(ItemNo).ItType, FindItType(ItemNo).ItemClass)
     End Sub
 
     Public Sub PlayBuyInvSound(ByVal IType As String, ByVal ItemClass As String)
