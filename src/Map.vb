@@ -560,9 +560,9 @@ Public Module Map
     ''' Works out a cell's picture string from its own CellBg and its eight neighbours. The names
     ''' follow the array indexes: Below and Above are x + 1 and x - 1, Right and Left are y + 1 and
     ''' y - 1. A neighbour off the map keeps the SByte default 0, which is also the CellBg
-    ''' GetMapSquare reports for cells out of range. The literal 31 equals MapLen. Every number
-    ''' returned in a section must be below the PicSquares size Load_Map sets for that tileset: 35
-    ''' for crypt, 21 for catacomb, 39 for cave and 28 for hell.
+    ''' GetMapSquare reports for cells out of range. Every number returned in a section must be
+    ''' below the PicSquares size Load_Map sets for that tileset: 35 for crypt, 21 for catacomb, 39
+    ''' for cave and 28 for hell.
     ''' </summary>
     Public Function GetMapBackGroundString(ByVal DrX As Byte, ByVal DrY As Byte) As String
         Dim BgAbove, BgBelow, BgLeft, BgRight As SByte
@@ -570,15 +570,15 @@ Public Module Map
         Dim CellBg As SByte = GetMapSquare(DrX, DrY).CellBg
         Dim ReturnSt As String = ""
 
-        If DrX < 31 Then BgBelow = GetMapSquare(DrX + 1, DrY).CellBg
+        If DrX < MapLen Then BgBelow = GetMapSquare(DrX + 1, DrY).CellBg
         If DrX > 0 Then BgAbove = GetMapSquare(DrX - 1, DrY).CellBg
-        If DrY < 31 Then BgRight = GetMapSquare(DrX, DrY + 1).CellBg
+        If DrY < MapLen Then BgRight = GetMapSquare(DrX, DrY + 1).CellBg
         If DrY > 0 Then BgLeft = GetMapSquare(DrX, DrY - 1).CellBg
 
-        If DrX < 31 And DrY < 31 Then BgBelowRight = GetMapSquare(DrX + 1, DrY + 1).CellBg
+        If DrX < MapLen And DrY < MapLen Then BgBelowRight = GetMapSquare(DrX + 1, DrY + 1).CellBg
         If DrX > 0 And DrY > 0 Then BgAboveLeft = GetMapSquare(DrX - 1, DrY - 1).CellBg
-        If DrX < 31 And DrY > 0 Then BgBelowLeft = GetMapSquare(DrX + 1, DrY - 1).CellBg
-        If DrX > 0 And DrY < 31 Then BgAboveRight = GetMapSquare(DrX - 1, DrY + 1).CellBg
+        If DrX < MapLen And DrY > 0 Then BgBelowLeft = GetMapSquare(DrX + 1, DrY - 1).CellBg
+        If DrX > 0 And DrY < MapLen Then BgAboveRight = GetMapSquare(DrX - 1, DrY + 1).CellBg
 
         'CRYPT SECTION
         If GameVars.LevelNo <= 4 Or GameVars.LevelNo = 30 Or GameVars.LevelNo = 31 Or GameVars.LevelNo = 33 Or GameVars.LevelNo = 34 Then
