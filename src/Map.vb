@@ -1515,14 +1515,14 @@ Public Module Map
 
     End Sub
     ''' <summary>
-    ''' With no image yet, a new bitmap the size of picture c is made and filled with the colour
-    ''' (202, 206, 234) before the first layer. Later layers draw onto the image passed in, so the
-    ''' composite takes its size from the first number in the list.
+    ''' With no image yet, a new bitmap the size of picture PicNo is made and filled with the
+    ''' colour (202, 206, 234) before the first layer. Later layers draw onto the image passed in,
+    ''' so the composite takes its size from the first number in the list.
     ''' </summary>
-    Public Function NewPicOrOverlay(ByVal ImgPic As Image, ByVal c As Byte, ByVal ShadVal As Byte)
+    Public Function NewPicOrOverlay(ByVal ImgPic As Image, ByVal PicNo As Byte, ByVal ShadVal As Byte)
         Dim NewPic As Boolean = False
         If ImgPic Is Nothing Then
-            ImgPic = New Bitmap(PicSquares(c).Width, PicSquares(c).Height)
+            ImgPic = New Bitmap(PicSquares(PicNo).Width, PicSquares(PicNo).Height)
             NewPic = True
         End If
         Dim NewGr As Graphics = Graphics.FromImage(ImgPic)
@@ -1530,9 +1530,9 @@ Public Module Map
             NewGr.FillRectangle(New SolidBrush(Color.FromArgb(202, 206, 234)), New Rectangle(0, 0, ImgPic.Width, ImgPic.Height))
         End If
         If ShadVal = 100 Then
-            DrawOverlay(NewGr, (New Rectangle(0, 0, ImgPic.Width, ImgPic.Height)), PicSquares(c), 0, 0)
+            DrawOverlay(NewGr, (New Rectangle(0, 0, ImgPic.Width, ImgPic.Height)), PicSquares(PicNo), 0, 0)
         Else
-            DrawOverlay(NewGr, (New Rectangle(0, 0, ImgPic.Width, ImgPic.Height)), ShadeSquares(GetShadPic(c, ShadVal)), 0, 0)
+            DrawOverlay(NewGr, (New Rectangle(0, 0, ImgPic.Width, ImgPic.Height)), ShadeSquares(GetShadPic(PicNo, ShadVal)), 0, 0)
         End If
         NewGr.Dispose()
         NewGr = Nothing
