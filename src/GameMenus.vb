@@ -313,7 +313,7 @@ Public Module GameMenus
         ElseIf CharScrOpen And CharVar.DisbPoints > 0 Then
             ' Clicked on Char Screen
             ' Check if user clicked on 'Add skillpoint' buttons
-            If CBool(X >= 69 And X < 89) And (CBool(Y >= 69 And Y < 81)) Then
+            If (X >= 69 And X < 89) And (Y >= 69 And Y < 81) Then
                 ' Strength
                 If CharVar.CharPrefix = "w" And CharVar.BaseStr >= 250 Then
                     Clicked = False
@@ -326,7 +326,7 @@ Public Module GameMenus
                     CharVar.CurrStr += 1
                     Clicked = True
                 End If
-            ElseIf CBool(X >= 69 And X < 89) And (CBool(Y >= 83 And Y < 95)) Then
+            ElseIf (X >= 69 And X < 89) And (Y >= 83 And Y < 95) Then
                 ' Magic
                 If CharVar.CharPrefix = "w" And CharVar.BaseMag >= 50 Then
                     Clicked = False
@@ -339,7 +339,7 @@ Public Module GameMenus
                     CharVar.CurrMag += 1
                     Clicked = True
                 End If
-            ElseIf CBool(X >= 69 And X < 89) And (CBool(Y >= 97 And Y < 109)) Then
+            ElseIf (X >= 69 And X < 89) And (Y >= 97 And Y < 109) Then
                 ' Dexterity
                 If CharVar.CharPrefix = "w" And CharVar.BaseDex >= 60 Then
                     Clicked = False
@@ -352,7 +352,7 @@ Public Module GameMenus
                     CharVar.CurrDex += 1
                     Clicked = True
                 End If
-            ElseIf CBool(X >= 69 And X < 89) And (CBool(Y >= 111 And Y < 123)) Then
+            ElseIf (X >= 69 And X < 89) And (Y >= 111 And Y < 123) Then
                 ' Vitality
                 If CharVar.CharPrefix = "w" And CharVar.BaseVit >= 100 Then
                     Clicked = False
@@ -392,43 +392,43 @@ Public Module GameMenus
         ElseIf Not CharScrOpen Then
             ' Clicked on SpellBook
             ' Check for 'page flip' buttons
-            If CBool(X >= 4 And X < 41) And CBool(Y >= 161 And Y < 174) Then
+            If (X >= 4 And X < 41) And (Y >= 161 And Y < 174) Then
                 ' Page 1
                 SpellBookPage = 1
                 Clicked = True
-            ElseIf CBool(X >= 42 And X < 79) And CBool(Y >= 161 And Y < 174) Then
+            ElseIf (X >= 42 And X < 79) And (Y >= 161 And Y < 174) Then
                 ' Page 2
                 SpellBookPage = 2
                 Clicked = True
-            ElseIf CBool(X >= 80 And X < 117) And CBool(Y >= 161 And Y < 174) Then
+            ElseIf (X >= 80 And X < 117) And (Y >= 161 And Y < 174) Then
                 ' Page 3
                 SpellBookPage = 3
                 Clicked = True
-            ElseIf CBool(X >= 118 And X < 155) And CBool(Y >= 161 And Y < 174) Then
+            ElseIf (X >= 118 And X < 155) And (Y >= 161 And Y < 174) Then
                 ' Page 4
                 SpellBookPage = 4
                 Clicked = True
-            ElseIf CBool(X >= 5 And X < 24) Then
+            ElseIf X >= 5 And X < 24 Then
                 ' Spell X
-                If CBool(Y >= 9 And Y < 29) Then
+                If Y >= 9 And Y < 29 Then
                     ' Check for spell buttons
                     ActiveSpell = CSByte(7 * (SpellBookPage - 1))
-                ElseIf CBool(Y >= 31 And Y < 51) Then
+                ElseIf Y >= 31 And Y < 51 Then
                     ' Spell X
                     ActiveSpell = CSByte(1 + (7 * (SpellBookPage - 1)))
-                ElseIf CBool(Y >= 52 And Y < 72) Then
+                ElseIf Y >= 52 And Y < 72 Then
                     ' Spell X
                     ActiveSpell = CSByte(2 + (7 * (SpellBookPage - 1)))
-                ElseIf CBool(Y >= 74 And Y < 94) Then
+                ElseIf Y >= 74 And Y < 94 Then
                     ' Spell X
                     ActiveSpell = CSByte(3 + (7 * (SpellBookPage - 1)))
-                ElseIf CBool(Y >= 95 And Y < 115) Then
+                ElseIf Y >= 95 And Y < 115 Then
                     ' Spell X
                     ActiveSpell = CSByte(4 + (7 * (SpellBookPage - 1)))
-                ElseIf CBool(Y >= 117 And Y < 137) Then
+                ElseIf Y >= 117 And Y < 137 Then
                     ' Spell X
                     ActiveSpell = CSByte(5 + (7 * (SpellBookPage - 1)))
-                ElseIf CBool(Y >= 138 And Y < 158) Then
+                ElseIf Y >= 138 And Y < 158 Then
                     ' Spell X
                     ActiveSpell = CSByte(6 + (7 * (SpellBookPage - 1)))
                 End If
@@ -1333,7 +1333,7 @@ Public Module GameMenus
         ' The codes in the following if statements check which slot is clicked on and call 
         ' ItemClick with relevant info (if pointer clicked in inventory so NoTwoHanded
         ' is False)
-        If CBool(X >= 67 And X < 95) And CBool(Y >= 2 And Y < 30) Then
+        If (X >= 67 And X < 95) And (Y >= 2 And Y < 30) Then
             'Head
             If IdentifyIt Then
                 ItemList(CharVar.ItHead).Identified = True
@@ -1341,7 +1341,7 @@ Public Module GameMenus
             Else
                 CharVar.ItHead = ItemClick(CharVar.ItHead, "H", 0)
             End If
-        ElseIf CBool(X >= 104 And X < 116) And CBool(Y >= 17 And Y < 31) Then
+        ElseIf (X >= 104 And X < 116) And (Y >= 17 And Y < 31) Then
             'Neck
             If IdentifyIt Then
                 ItemList(CharVar.ItNeck).Identified = True
@@ -1349,7 +1349,7 @@ Public Module GameMenus
             Else
                 CharVar.ItNeck = ItemClick(CharVar.ItNeck, "N", 0)
             End If
-        ElseIf CBool(X >= 67 And X < 95) And CBool(Y >= 38 And Y < 80) Then
+        ElseIf (X >= 67 And X < 95) And (Y >= 38 And Y < 80) Then
             'Body
             If IdentifyIt Then
                 ItemList(CharVar.ItBody).Identified = True
@@ -1359,7 +1359,7 @@ Public Module GameMenus
                 ' The picture prefixes are recomputed after every body or hand click.
                 CharVar.CharArmPrefix = GetPrefix("A")
             End If
-        ElseIf CBool(X >= 10 And X < 37) And CBool(Y >= 38 And Y < 80) Then
+        ElseIf (X >= 10 And X < 37) And (Y >= 38 And Y < 80) Then
             'Hand1
             If IdentifyIt Then
                 ItemList(CharVar.ItHand1).Identified = True
@@ -1368,7 +1368,7 @@ Public Module GameMenus
                 CharVar.ItHand1 = ItemClick(CharVar.ItHand1, "W", 1) '1 Means don't allow to place two-handed weapon (other than shields and quivers).
                 CharVar.CharWeapPrefix = GetPrefix("W")
             End If
-        ElseIf CBool(X >= 125 And X < 153) And CBool(Y >= 38 And Y < 80) Then
+        ElseIf (X >= 125 And X < 153) And (Y >= 38 And Y < 80) Then
             'Hand 2 or two-handed weapons
             If IdentifyIt Then
                 If FindItType(CharVar.ItHand1).TwoHanded Then
@@ -1387,7 +1387,7 @@ Public Module GameMenus
                 End If
                 CharVar.CharWeapPrefix = GetPrefix("W")
             End If
-        ElseIf CBool(X >= 24 And X < 37) And CBool(Y >= 89 And Y < 103) Then
+        ElseIf (X >= 24 And X < 37) And (Y >= 89 And Y < 103) Then
             'Ring1
             If IdentifyIt Then
                 ItemList(CharVar.ItRing1).Identified = True
@@ -1395,7 +1395,7 @@ Public Module GameMenus
             Else
                 CharVar.ItRing1 = ItemClick(CharVar.ItRing1, "R", 0)
             End If
-        ElseIf CBool(X >= 124 And X < 137) And CBool(Y >= 89 And Y < 103) Then
+        ElseIf (X >= 124 And X < 137) And (Y >= 89 And Y < 103) Then
             'Ring2
             If IdentifyIt Then
                 ItemList(CharVar.ItRing2).Identified = True
@@ -1404,7 +1404,7 @@ Public Module GameMenus
                 CharVar.ItRing2 = ItemClick(CharVar.ItRing2, "R", 0)
             End If
 
-        ElseIf CBool(X >= 8 And X < 37) And CBool(Y >= 10 And Y < 26) Then
+        ElseIf (X >= 8 And X < 37) And (Y >= 10 And Y < 26) Then
             'Drop if not selling
             'Sell active
             Dim item As Items.ItemVar
@@ -1441,7 +1441,7 @@ Public Module GameMenus
                     SelectedItem = 0
                 End If
             End If
-        ElseIf CBool(X >= 124 And X < 153) And CBool(Y >= 10 And Y < 26) Then
+        ElseIf (X >= 124 And X < 153) And (Y >= 10 And Y < 26) Then
             'Use
             If SelectedItem <> 0 Then
                 SelectedItem = UseItem(SelectedItem)
@@ -1454,7 +1454,7 @@ Public Module GameMenus
                 For i = 0 To 9
                     ' Cell i spans 15 pixels starting at 8 + 15 * i, and row j spans 112 + 14 * j
                     ' to 125 + 14 * j. Example: i = 3 covers X 53 to 67.
-                    If CBool(X >= (8 + (i * 14) + (1 * i)) And X < (8 + ((i + 1) * 14) + (1 * (i + 1)))) And CBool(Y >= (111 + (j * 14) + (1 * 1)) And Y < (111 + ((j + 1) * 14) + (1 * 1))) Then
+                    If (X >= (8 + (i * 14) + (1 * i)) And X < (8 + ((i + 1) * 14) + (1 * (i + 1)))) And (Y >= (111 + (j * 14) + (1 * 1)) And Y < (111 + ((j + 1) * 14) + (1 * 1))) Then
                         InvItClick(CharVar.InvCells(i, j), i, j)
                     End If
                 Next i
