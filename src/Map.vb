@@ -527,14 +527,14 @@ Public Module Map
     ''' CellBg 12, gives a clone of picture 3 in the town and of the tileset's filler, the picture
     ''' GetMapSquare gives cells past the map edge, on other levels.
     ''' </summary>
-    Public Function GetMapBackGround(ByVal DrX As Byte, ByVal DrY As Byte) As Image
+    Public Function GetMapBackGround(ByVal x As Byte, ByVal y As Byte) As Image
         Dim CellPic As Image
-        Dim FirstNo As String = GetMapSquare(DrX, DrY).PicNo
+        Dim FirstNo As String = GetMapSquare(x, y).PicNo
         Dim FirstPos As Short = 0
         Dim NextPos As Short = 0
         Dim Shad As Byte
 
-        Shad = GetLightRadValue(DrX, DrY)
+        Shad = GetLightRadValue(x, y)
         If FirstNo <> "" Then
             ' InStr positions are 1-based, so FirstPos is both the last comma's position and the
             ' 0-based index just after it. For "11,10" the comma is at 3, giving Substring(0, 2) =
@@ -564,21 +564,21 @@ Public Module Map
     ''' below the PicSquares size Load_Map sets for that tileset: 35 for crypt, 21 for catacomb, 39
     ''' for cave and 28 for hell.
     ''' </summary>
-    Public Function GetMapBackGroundString(ByVal DrX As Byte, ByVal DrY As Byte) As String
+    Public Function GetMapBackGroundString(ByVal x As Byte, ByVal y As Byte) As String
         Dim BgAbove, BgBelow, BgLeft, BgRight As SByte
         Dim BgAboveRight, BgBelowRight, BgAboveLeft, BgBelowLeft As SByte
-        Dim CellBg As SByte = GetMapSquare(DrX, DrY).CellBg
+        Dim CellBg As SByte = GetMapSquare(x, y).CellBg
         Dim ReturnSt As String = ""
 
-        If DrX < MapLen Then BgBelow = GetMapSquare(DrX + 1, DrY).CellBg
-        If DrX > 0 Then BgAbove = GetMapSquare(DrX - 1, DrY).CellBg
-        If DrY < MapLen Then BgRight = GetMapSquare(DrX, DrY + 1).CellBg
-        If DrY > 0 Then BgLeft = GetMapSquare(DrX, DrY - 1).CellBg
+        If x < MapLen Then BgBelow = GetMapSquare(x + 1, y).CellBg
+        If x > 0 Then BgAbove = GetMapSquare(x - 1, y).CellBg
+        If y < MapLen Then BgRight = GetMapSquare(x, y + 1).CellBg
+        If y > 0 Then BgLeft = GetMapSquare(x, y - 1).CellBg
 
-        If DrX < MapLen And DrY < MapLen Then BgBelowRight = GetMapSquare(DrX + 1, DrY + 1).CellBg
-        If DrX > 0 And DrY > 0 Then BgAboveLeft = GetMapSquare(DrX - 1, DrY - 1).CellBg
-        If DrX < MapLen And DrY > 0 Then BgBelowLeft = GetMapSquare(DrX + 1, DrY - 1).CellBg
-        If DrX > 0 And DrY < MapLen Then BgAboveRight = GetMapSquare(DrX - 1, DrY + 1).CellBg
+        If x < MapLen And y < MapLen Then BgBelowRight = GetMapSquare(x + 1, y + 1).CellBg
+        If x > 0 And y > 0 Then BgAboveLeft = GetMapSquare(x - 1, y - 1).CellBg
+        If x < MapLen And y > 0 Then BgBelowLeft = GetMapSquare(x + 1, y - 1).CellBg
+        If x > 0 And y < MapLen Then BgAboveRight = GetMapSquare(x - 1, y + 1).CellBg
 
         'CRYPT SECTION
         If GameVars.LevelNo <= 4 Or GameVars.LevelNo = 30 Or GameVars.LevelNo = 31 Or GameVars.LevelNo = 33 Or GameVars.LevelNo = 34 Then
