@@ -2086,7 +2086,7 @@ Public Module Map
     Public Sub Load_Map(ByVal LoadPicSquares As Boolean)
         'Instead of storing all the background pictures for each square I store the background values
         'and the treasure numbers, then work out the picture numbers from those.
-        Dim ColourStr As String = ""
+        Dim MapLine As String = ""
         Dim ctx, cty As Short
         Dim CNo As Byte
 
@@ -2142,39 +2142,39 @@ Public Module Map
                 ' in the same order, so the two must change together. A missing line or a missing
                 ' field makes the Substring calls below throw, and a value too large for the
                 ' field's type (Byte for CellBg, Short for the rest) makes the conversion throw.
-                ColourStr = Tstream.ReadLine()
+                MapLine = Tstream.ReadLine()
                 ctx = 0
                 ' InStr is 1-based and Substring is 0-based, so a comma found at InStr position p
                 ' ends the field at index p - 2, and the next field starts at index p. For
                 ' "2,0,False,0,7" the first comma is at 2, giving Substring(0, 1) = "2"; the next
                 ' search starts at position 3 and finds the comma at 4, giving Substring(2, 1) =
                 ' "0".
-                cty = InStr(ctx + 1, ColourStr, ",")
-                MapList(i, j).CellBg = CByte(ColourStr.Substring(ctx, cty - ctx - 1))
+                cty = InStr(ctx + 1, MapLine, ",")
+                MapList(i, j).CellBg = CByte(MapLine.Substring(ctx, cty - ctx - 1))
                 ctx = cty
-                cty = InStr(ctx + 1, ColourStr, ",")
-                MapList(i, j).Treasure = CShort(ColourStr.Substring(ctx, cty - ctx - 1))
+                cty = InStr(ctx + 1, MapLine, ",")
+                MapList(i, j).Treasure = CShort(MapLine.Substring(ctx, cty - ctx - 1))
                 ctx = cty
-                cty = InStr(ctx + 1, ColourStr, ",")
-                If ColourStr.Substring(ctx, cty - ctx - 1) = "0" Then
+                cty = InStr(ctx + 1, MapLine, ",")
+                If MapLine.Substring(ctx, cty - ctx - 1) = "0" Then
                     MapList(i, j).HasMonster = False
-                ElseIf ColourStr.Substring(ctx, cty - ctx - 1) = "1" Then
+                ElseIf MapLine.Substring(ctx, cty - ctx - 1) = "1" Then
                     MapList(i, j).HasMonster = True
                 Else
                     ' SaveMap writes HasMonster by concatenating a Boolean, which gives the text
                     ' "True" or "False". This branch turns that text back into a Boolean through
                     ' implicit conversion. Any text other than "0", "1", "True" or "False" throws
                     ' here.
-                    MapList(i, j).HasMonster = ColourStr.Substring(ctx, cty - ctx - 1)
+                    MapList(i, j).HasMonster = MapLine.Substring(ctx, cty - ctx - 1)
                 End If
                 ctx = cty
-                cty = InStr(ctx + 1, ColourStr, ",")
-                MapList(i, j).HasCorpse = CShort(ColourStr.Substring(ctx, cty - ctx - 1))
+                cty = InStr(ctx + 1, MapLine, ",")
+                MapList(i, j).HasCorpse = CShort(MapLine.Substring(ctx, cty - ctx - 1))
                 ctx = cty
-                cty = Len(ColourStr)
+                cty = Len(MapLine)
                 ' The last field runs to the end of the line, so its length comes from Len rather
                 ' than from another comma.
-                MapList(i, j).HasObject = CShort(ColourStr.Substring(ctx, cty - ctx))
+                MapList(i, j).HasObject = CShort(MapLine.Substring(ctx, cty - ctx))
                 ' Only the first level range (LevelNo 4 or below, which includes the town) records
                 ' CellBg 11 cells. The first hit overwrites the sentinel entry, and each later hit
                 ' grows the array by one.
@@ -2361,31 +2361,31 @@ Public Module Map
             GameVars.AnvilQuest = 2
         End If
 
-        ' ColourStr is reused here as the tileset folder name. Each array size must cover the
+        ' MapLine is reused here as the tileset folder name. Each array size must cover the
         ' highest picture number used by that tileset: 93 for the town layout, and the per-section
         ' maximums of GetMapBackGroundString for the others.
         If GameVars.LevelNo = 0 Then
-            ColourStr = "Town"
+            MapLine = "Town"
             If LoadPicSquares Then
                 ReDim PicSquares(93)
             End If
         ElseIf GameVars.LevelNo <= 4 Or GameVars.LevelNo = 30 Or GameVars.LevelNo = 31 Or GameVars.LevelNo = 33 Or GameVars.LevelNo = 34 Then
-            ColourStr = "Crypt"
+            MapLine = "Crypt"
             If LoadPicSquares Then
                 ReDim PicSquares(35)
             End If
         ElseIf GameVars.LevelNo <= 8 Or GameVars.LevelNo = 35 Or GameVars.LevelNo = 36 Or GameVars.LevelNo = 37 Or GameVars.LevelNo = 38 Then
-            ColourStr = "Catacomb"
+            MapLine = "Catacomb"
             If LoadPicSquares Then
                 ReDim PicSquares(21)
             End If
         ElseIf GameVars.LevelNo <= 12 Or GameVars.LevelNo = 32 Then
-            ColourStr = "Cave"
+            MapLine = "Cave"
             If LoadPicSquares Then
                 ReDim PicSquares(39)
             End If
         ElseIf GameVars.LevelNo <= 16 Then
-            ColourStr = "Hell"
+            MapLine = "Hell"
             If LoadPicSquares Then
                 ReDim PicSquares(28)
             End If
@@ -2396,9 +2396,9 @@ Public Module Map
                     ' A file name is the folder's first two letters plus a three-digit index, for
                     ' example Crypt\Cr007.gif or Cave\Ca012.gif. An index above 99 would give four
                     ' digits.
-                    PicSquares(CNo) = DiabGetImage(ColourStr & "\" & ColourStr.Substring(0, 2) & "00" & CNo & ".gif")
+                    PicSquares(CNo) = DiabGetImage(MapLine & "\" & MapLine.Substring(0, 2) & "00" & CNo & ".gif")
                 Else
-                    PicSquares(CNo) = DiabGetImage(ColourStr & "\" & ColourStr.Substring(0, 2) & "0" & CNo & ".gif")
+                    PicSquares(CNo) = DiabGetImage(MapLine & "\" & MapLine.Substring(0, 2) & "0" & CNo & ".gif")
                 End If
             Next
             ' The shaded copies are clones of PicSquares, so they must be built after the loop
@@ -2441,17 +2441,17 @@ Public Module Map
             Saver = New System.IO.StreamWriter(Diablo.MainLoc & "Map" & GetMapNo() & ".dia")
         End If
 
-        Dim ColourStr As String
+        Dim MapLine As String
 
         For j As Byte = 0 To MapLen
             For i As Byte = 0 To MapLen
                 ' The field order here must match the parse in Load_Map.
-                ColourStr = MapList(i, j).CellBg
-                ColourStr &= "," & MapList(i, j).Treasure
-                ColourStr &= "," & MapList(i, j).HasMonster
-                ColourStr &= "," & MapList(i, j).HasCorpse
-                ColourStr &= "," & MapList(i, j).HasObject
-                Saver.Write(ColourStr & vbNewLine)
+                MapLine = MapList(i, j).CellBg
+                MapLine &= "," & MapList(i, j).Treasure
+                MapLine &= "," & MapList(i, j).HasMonster
+                MapLine &= "," & MapList(i, j).HasCorpse
+                MapLine &= "," & MapList(i, j).HasObject
+                Saver.Write(MapLine & vbNewLine)
             Next
         Next
 
