@@ -1,8 +1,5 @@
 Option Strict On
 Option Explicit On 
-#Region " Defines "
-Imports System.convert, System.IO, System.Math, System.Threading, System.Collections, System.Globalization
-#End Region
 Partial Public Module Items
 
 #Region " Tn Add Item Affects "

@@ -1,11 +1,3 @@
-Imports DiabloWM5.PColour
-Imports DiabloWM5.PGraphics
-Imports DiabloWM5.PBasescreen
-Imports System.Threading.Thread
-Imports DiabloWM5.PUtility
-Imports DiabloWM5.PGUI
-Imports System.IO
-
 Partial Public Module Items
     ''' <summary>
     ''' Loads the base item types and then the unique items, appending each unique to ItType so both

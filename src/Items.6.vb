@@ -1,4 +1,3 @@
-Imports System.Math
 Partial Public Module Items
     ''' <summary>
     ''' Rolls one bonus for the named suffix, appends its text to Affects, stores it in TnItemAff at
