@@ -55,12 +55,12 @@ Partial Public Module Items
                 ItemList(ItemNo).Affects = r & "% To Hit"
             End If
             ItemAff(ItemList(ItemNo).MagNo).PercentToHit = r
-            Dim b2 As Integer
+            Dim DmgPrex As Integer
             ' This looks up a second prefix named by adding "d" to PrefixName, so "sharp" needs an
             ' entry "sharpd". It holds the damage range for this prefix.
-            b2 = FindItPrefix(PrefixName & "d")
-            RollNo = b2
-            r = Rnd.Next(Prefix(b2).MinValue, Prefix(b2).MaxValue + 1)
+            DmgPrex = FindItPrefix(PrefixName & "d")
+            RollNo = DmgPrex
+            r = Rnd.Next(Prefix(DmgPrex).MinValue, Prefix(DmgPrex).MaxValue + 1)
             ' The damage text replaces the to-hit text, so the to-hit roll is kept only in
             ' PercentToHit. From here on, r holds the damage roll.
             If r > 0 Then

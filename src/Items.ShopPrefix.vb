@@ -4,21 +4,21 @@ Partial Public Module Items
 
 #Region " Tn Add Item Affects "
     Public Function TnAddPrefixInfo(ByVal IVar As ItemVar, ByVal PrefixName As String) As ItemVar
-        Dim GoodNo As Short = 0
+        Dim Prex As Short = 0
         Dim RandItm As System.Random = ItRnd
-        GoodNo = FindItPrefix(PrefixName)
+        Prex = FindItPrefix(PrefixName)
         Dim LVar As Short = 0
         ' The entry LVar is rolled from, whose MaxValue scales the value at the end.
-        Dim RollNo As Integer = GoodNo
+        Dim RollNo As Integer = Prex
         ' Titles are matched by exact string. A title found in no list leaves the stats and
         ' Affects untouched.
-        If Prefix(GoodNo).Title = "hyena" Or Prefix(GoodNo).Title = "frog" Or Prefix(GoodNo).Title = "spider" Or Prefix(GoodNo).Title = "raven" _
-            Or Prefix(GoodNo).Title = "snake" Or Prefix(GoodNo).Title = "serpent" Or Prefix(GoodNo).Title = "drake" Or Prefix(GoodNo).Title = "dragon" _
-            Or Prefix(GoodNo).Title = "wyrm" Or Prefix(GoodNo).Title = "hydra" Then
+        If Prefix(Prex).Title = "hyena" Or Prefix(Prex).Title = "frog" Or Prefix(Prex).Title = "spider" Or Prefix(Prex).Title = "raven" _
+            Or Prefix(Prex).Title = "snake" Or Prefix(Prex).Title = "serpent" Or Prefix(Prex).Title = "drake" Or Prefix(Prex).Title = "dragon" _
+            Or Prefix(Prex).Title = "wyrm" Or Prefix(Prex).Title = "hydra" Then
             ' Random.Next excludes its upper bound, so the +1 lets MaxValue itself be rolled.
             ' Example: MinValue 1, MaxValue 10 gives 1 to 10. MinValue must not exceed MaxValue +
             ' 1, and the roll must fit a Short.
-            LVar = CShort(RandItm.Next(Prefix(GoodNo).MinValue, Prefix(GoodNo).MaxValue + 1))
+            LVar = CShort(RandItm.Next(Prefix(Prex).MinValue, Prefix(Prex).MaxValue + 1))
             If LVar > 0 Then
                 IVar.Affects = "+" + CStr(LVar) + " Mana"
             Else
@@ -28,10 +28,10 @@ Partial Public Module Items
             TnItemAff(IVar.MagNo).IncMana = LVar
 
         End If
-        If Prefix(GoodNo).Title = "vulnerable" Or Prefix(GoodNo).Title = "rusted" Or Prefix(GoodNo).Title = "fine" Or Prefix(GoodNo).Title = "strong" _
-            Or Prefix(GoodNo).Title = "grand" Or Prefix(GoodNo).Title = "valiant" Or Prefix(GoodNo).Title = "glorious" Or Prefix(GoodNo).Title = "blessed" _
-            Or Prefix(GoodNo).Title = "saintly" Or Prefix(GoodNo).Title = "awesome" Or Prefix(GoodNo).Title = "holy" Or Prefix(GoodNo).Title = "godly" Then
-            LVar = CShort(RandItm.Next(Prefix(GoodNo).MinValue, Prefix(GoodNo).MaxValue + 1))
+        If Prefix(Prex).Title = "vulnerable" Or Prefix(Prex).Title = "rusted" Or Prefix(Prex).Title = "fine" Or Prefix(Prex).Title = "strong" _
+            Or Prefix(Prex).Title = "grand" Or Prefix(Prex).Title = "valiant" Or Prefix(Prex).Title = "glorious" Or Prefix(Prex).Title = "blessed" _
+            Or Prefix(Prex).Title = "saintly" Or Prefix(Prex).Title = "awesome" Or Prefix(Prex).Title = "holy" Or Prefix(Prex).Title = "godly" Then
+            LVar = CShort(RandItm.Next(Prefix(Prex).MinValue, Prefix(Prex).MaxValue + 1))
             If LVar > 0 Then
                 IVar.Affects = "+" + CStr(LVar) + "% Armour Class"
             Else
@@ -39,10 +39,10 @@ Partial Public Module Items
             End If
             TnItemAff(IVar.MagNo).PercentAC = LVar
         End If
-        If Prefix(GoodNo).Title = "tin" Or Prefix(GoodNo).Title = "brass" Or Prefix(GoodNo).Title = "bronze" Or Prefix(GoodNo).Title = "iron" _
-            Or Prefix(GoodNo).Title = "steel" Or Prefix(GoodNo).Title = "silver" Or Prefix(GoodNo).Title = "gold" Or Prefix(GoodNo).Title = "platinum" _
-            Or Prefix(GoodNo).Title = "mithril" Or Prefix(GoodNo).Title = "meteoric" Or Prefix(GoodNo).Title = "weird" Or Prefix(GoodNo).Title = "strange" Then
-            LVar = CShort(RandItm.Next(Prefix(GoodNo).MinValue, Prefix(GoodNo).MaxValue + 1))
+        If Prefix(Prex).Title = "tin" Or Prefix(Prex).Title = "brass" Or Prefix(Prex).Title = "bronze" Or Prefix(Prex).Title = "iron" _
+            Or Prefix(Prex).Title = "steel" Or Prefix(Prex).Title = "silver" Or Prefix(Prex).Title = "gold" Or Prefix(Prex).Title = "platinum" _
+            Or Prefix(Prex).Title = "mithril" Or Prefix(Prex).Title = "meteoric" Or Prefix(Prex).Title = "weird" Or Prefix(Prex).Title = "strange" Then
+            LVar = CShort(RandItm.Next(Prefix(Prex).MinValue, Prefix(Prex).MaxValue + 1))
             If LVar > 0 Then
                 IVar.Affects = "+" + CStr(LVar) + "% To Hit"
             Else
@@ -52,10 +52,10 @@ Partial Public Module Items
         End If
         ' "fine." with the dot is a different title from the armour-class "fine" above, so each
         ' matches only its own list.
-        If Prefix(GoodNo).Title = "clumsy" Or Prefix(GoodNo).Title = "dull" Or Prefix(GoodNo).Title = "sharp" Or Prefix(GoodNo).Title = "fine." _
-            Or Prefix(GoodNo).Title = "Warrior's" Or Prefix(GoodNo).Title = "soldier's" Or Prefix(GoodNo).Title = "lord's" Or Prefix(GoodNo).Title = "knight's" _
-            Or Prefix(GoodNo).Title = "master's" Or Prefix(GoodNo).Title = "champion's" Or Prefix(GoodNo).Title = "king's" Or Prefix(GoodNo).Title = "doppelganger's" Then
-            LVar = CShort(RandItm.Next(Prefix(GoodNo).MinValue, Prefix(GoodNo).MaxValue + 1))
+        If Prefix(Prex).Title = "clumsy" Or Prefix(Prex).Title = "dull" Or Prefix(Prex).Title = "sharp" Or Prefix(Prex).Title = "fine." _
+            Or Prefix(Prex).Title = "Warrior's" Or Prefix(Prex).Title = "soldier's" Or Prefix(Prex).Title = "lord's" Or Prefix(Prex).Title = "knight's" _
+            Or Prefix(Prex).Title = "master's" Or Prefix(Prex).Title = "champion's" Or Prefix(Prex).Title = "king's" Or Prefix(Prex).Title = "doppelganger's" Then
+            LVar = CShort(RandItm.Next(Prefix(Prex).MinValue, Prefix(Prex).MaxValue + 1))
             If LVar > 0 Then
                 IVar.Affects = "+" + CStr(LVar) + "% To Hit"
             Else
@@ -66,9 +66,9 @@ Partial Public Module Items
             ' The damage half has its own table entry, the prefix name with "d" appended, so its
             ' range is set apart from the to-hit range. That entry must exist for every title in
             ' this list.
-            Dim tmpIntVar As Integer = FindItPrefix(PrefixName + "d")
-            RollNo = tmpIntVar
-            LVar = CShort(RandItm.Next(Prefix(tmpIntVar).MinValue, Prefix(tmpIntVar).MaxValue + 1))
+            Dim DmgPrex As Integer = FindItPrefix(PrefixName + "d")
+            RollNo = DmgPrex
+            LVar = CShort(RandItm.Next(Prefix(DmgPrex).MinValue, Prefix(DmgPrex).MaxValue + 1))
 
             If LVar > 0 Then
                 ' Affects is replaced here, so the item text shows the damage bonus while both
@@ -80,10 +80,10 @@ Partial Public Module Items
             End If
             TnItemAff(IVar.MagNo).PercentDamage = LVar
         End If
-        If Prefix(GoodNo).Title = "useless" Or Prefix(GoodNo).Title = "bent" Or Prefix(GoodNo).Title = "weak" Or Prefix(GoodNo).Title = "jagged" Or Prefix(GoodNo).Title = "deadly" _
-            Or Prefix(GoodNo).Title = "heavy" Or Prefix(GoodNo).Title = "vicious" Or Prefix(GoodNo).Title = "brutal" Or Prefix(GoodNo).Title = "massive" Or Prefix(GoodNo).Title = "savage" _
-            Or Prefix(GoodNo).Title = "ruthless" Or Prefix(GoodNo).Title = "merciless" Or Prefix(GoodNo).Title = "decay" Or Prefix(GoodNo).Title = "crystalline" Then
-            LVar = CShort(RandItm.Next(Prefix(GoodNo).MinValue, Prefix(GoodNo).MaxValue + 1))
+        If Prefix(Prex).Title = "useless" Or Prefix(Prex).Title = "bent" Or Prefix(Prex).Title = "weak" Or Prefix(Prex).Title = "jagged" Or Prefix(Prex).Title = "deadly" _
+            Or Prefix(Prex).Title = "heavy" Or Prefix(Prex).Title = "vicious" Or Prefix(Prex).Title = "brutal" Or Prefix(Prex).Title = "massive" Or Prefix(Prex).Title = "savage" _
+            Or Prefix(Prex).Title = "ruthless" Or Prefix(Prex).Title = "merciless" Or Prefix(Prex).Title = "decay" Or Prefix(Prex).Title = "crystalline" Then
+            LVar = CShort(RandItm.Next(Prefix(Prex).MinValue, Prefix(Prex).MaxValue + 1))
             If LVar > 0 Then
                 IVar.Affects = "+" + CStr(LVar) + "% To Damage"
             Else
@@ -91,19 +91,19 @@ Partial Public Module Items
             End If
             TnItemAff(IVar.MagNo).PercentDamage = LVar
         End If
-        If Prefix(GoodNo).Title = "flaming" Then
-            LVar = CShort(RandItm.Next(Prefix(GoodNo).MinValue, Prefix(GoodNo).MaxValue + 1))
+        If Prefix(Prex).Title = "flaming" Then
+            LVar = CShort(RandItm.Next(Prefix(Prex).MinValue, Prefix(Prex).MaxValue + 1))
             IVar.Affects = "+" + CStr(LVar) + " Fire Damage"
             TnItemAff(IVar.MagNo).FireDam = LVar
         End If
-        If Prefix(GoodNo).Title = "lightning" Then
-            LVar = CShort(RandItm.Next(Prefix(GoodNo).MinValue, Prefix(GoodNo).MaxValue + 1))
+        If Prefix(Prex).Title = "lightning" Then
+            LVar = CShort(RandItm.Next(Prefix(Prex).MinValue, Prefix(Prex).MaxValue + 1))
             IVar.Affects = "+" + CStr(LVar) + " Lightning Damage"
             TnItemAff(IVar.MagNo).LightningDam = LVar
         End If
-        If Prefix(GoodNo).Title = "white" Or Prefix(GoodNo).Title = "pearl" Or Prefix(GoodNo).Title = "ivory" Or Prefix(GoodNo).Title = "crystal" _
-            Or Prefix(GoodNo).Title = "diamond" Then
-            LVar = CShort(RandItm.Next(Prefix(GoodNo).MinValue, Prefix(GoodNo).MaxValue + 1))
+        If Prefix(Prex).Title = "white" Or Prefix(Prex).Title = "pearl" Or Prefix(Prex).Title = "ivory" Or Prefix(Prex).Title = "crystal" _
+            Or Prefix(Prex).Title = "diamond" Then
+            LVar = CShort(RandItm.Next(Prefix(Prex).MinValue, Prefix(Prex).MaxValue + 1))
             If LVar > 0 Then
                 IVar.Affects = "+" + CStr(LVar) + "% Resist Magic"
             Else
@@ -113,8 +113,8 @@ Partial Public Module Items
             ' ranges must stay within that.
             TnItemAff(IVar.MagNo).MagicRes = CSByte(LVar)
         End If
-        If Prefix(GoodNo).Title = "red" Or Prefix(GoodNo).Title = "crimson" Or Prefix(GoodNo).Title = "crimson" Or Prefix(GoodNo).Title = "garnet" Or Prefix(GoodNo).Title = "ruby" Then
-            LVar = CShort(RandItm.Next(Prefix(GoodNo).MinValue, Prefix(GoodNo).MaxValue + 1))
+        If Prefix(Prex).Title = "red" Or Prefix(Prex).Title = "crimson" Or Prefix(Prex).Title = "crimson" Or Prefix(Prex).Title = "garnet" Or Prefix(Prex).Title = "ruby" Then
+            LVar = CShort(RandItm.Next(Prefix(Prex).MinValue, Prefix(Prex).MaxValue + 1))
             If LVar > 0 Then
                 IVar.Affects = "+" + CStr(LVar) + "% Resist Fire"
             Else
@@ -122,8 +122,8 @@ Partial Public Module Items
             End If
             TnItemAff(IVar.MagNo).FireRes = CSByte(LVar)
         End If
-        If Prefix(GoodNo).Title = "blue" Or Prefix(GoodNo).Title = "azure" Or Prefix(GoodNo).Title = "lapis" Or Prefix(GoodNo).Title = "cobalt" Or Prefix(GoodNo).Title = "sapphire" Then
-            LVar = CShort(RandItm.Next(Prefix(GoodNo).MinValue, Prefix(GoodNo).MaxValue + 1))
+        If Prefix(Prex).Title = "blue" Or Prefix(Prex).Title = "azure" Or Prefix(Prex).Title = "lapis" Or Prefix(Prex).Title = "cobalt" Or Prefix(Prex).Title = "sapphire" Then
+            LVar = CShort(RandItm.Next(Prefix(Prex).MinValue, Prefix(Prex).MaxValue + 1))
             If LVar > 0 Then
                 IVar.Affects = "+" + CStr(LVar) + "% Resist Lightning"
             Else
@@ -131,8 +131,8 @@ Partial Public Module Items
             End If
             TnItemAff(IVar.MagNo).LightningRes = CSByte(LVar)
         End If
-        If Prefix(GoodNo).Title = "topaz" Or Prefix(GoodNo).Title = "amber" Or Prefix(GoodNo).Title = "jade" Or Prefix(GoodNo).Title = "obsidian" Or Prefix(GoodNo).Title = "emerald" Then
-            LVar = CShort(RandItm.Next(Prefix(GoodNo).MinValue, Prefix(GoodNo).MaxValue + 1))
+        If Prefix(Prex).Title = "topaz" Or Prefix(Prex).Title = "amber" Or Prefix(Prex).Title = "jade" Or Prefix(Prex).Title = "obsidian" Or Prefix(Prex).Title = "emerald" Then
+            LVar = CShort(RandItm.Next(Prefix(Prex).MinValue, Prefix(Prex).MaxValue + 1))
             If LVar > 0 Then
                 IVar.Affects = "+" + CStr(LVar) + "% Resist All"
             Else
@@ -143,25 +143,25 @@ Partial Public Module Items
             TnItemAff(IVar.MagNo).LightningRes = CSByte(LVar)
             TnItemAff(IVar.MagNo).MagicRes = CSByte(LVar)
         End If
-        If Prefix(GoodNo).Title = "angel's" Or Prefix(GoodNo).Title = "arch-angel's" Then
-            LVar = CShort(RandItm.Next(Prefix(GoodNo).MinValue, Prefix(GoodNo).MaxValue + 1))
+        If Prefix(Prex).Title = "angel's" Or Prefix(Prex).Title = "arch-angel's" Then
+            LVar = CShort(RandItm.Next(Prefix(Prex).MinValue, Prefix(Prex).MaxValue + 1))
             IVar.Affects = "+" + CStr(LVar) + " Spell Levels"
             TnItemAff(IVar.MagNo).IncSpellLvl = CSByte(LVar)
         End If
-        If Prefix(GoodNo).Title = "plentiful" Or Prefix(GoodNo).Title = "bountiful" Then
-            LVar = CShort(RandItm.Next(Prefix(GoodNo).MinValue, Prefix(GoodNo).MaxValue + 1))
+        If Prefix(Prex).Title = "plentiful" Or Prefix(Prex).Title = "bountiful" Then
+            LVar = CShort(RandItm.Next(Prefix(Prex).MinValue, Prefix(Prex).MaxValue + 1))
             ' Only the text is set here, but LVar still feeds the value scaling below.
             IVar.Affects = "+" + CStr(LVar) + " * Charges"
         End If
 
         ' The prefix's Min is always added, whatever the roll.
-        IVar.Value = IVar.Value + Prefix(GoodNo).Min
+        IVar.Value = IVar.Value + Prefix(Prex).Min
 
         ' Raises the value by the rolled share of the prefix's price span. Example: Min 100, Max
         ' 500, MaxValue 10, roll 5 adds 100 at the line above, then 5/10 * 400 = 200 here. A
         ' negative roll lowers the value. If no title list matched, LVar is still 0 and only Min
         ' is added. A MaxValue of 0 makes the ratio infinite or NaN, and CInt then throws.
-        IVar.Value = CInt(IVar.Value + ((CDbl(LVar) / CDbl(Prefix(RollNo).MaxValue)) * (Prefix(GoodNo).Max - Prefix(GoodNo).Min)))
+        IVar.Value = CInt(IVar.Value + ((CDbl(LVar) / CDbl(Prefix(RollNo).MaxValue)) * (Prefix(Prex).Max - Prefix(Prex).Min)))
         Return IVar
     End Function
 #End Region

@@ -5,19 +5,19 @@ Partial Public Module Items
     ''' no text and no stat.
     ''' </summary>
     Public Function TnAddSuffixInfo(ByVal IVar As ItemVar, ByVal SuffixName As String) As ItemVar
-        Dim y As Random = ItRnd
-        Dim Count As Short
+        Dim Ran As Random = ItRnd
+        Dim Sufx As Short
         Dim Number As Short
 
-        Count = FindItSuffix(SuffixName)
+        Sufx = FindItSuffix(SuffixName)
 
-        If (Suffix(Count).Title = "frailty" Or Suffix(Count).Title = "weakness" Or Suffix(Count).Title = "strength" Or _
-            Suffix(Count).Title = "might" Or Suffix(Count).Title = "power" Or Suffix(Count).Title = "giants" Or _
-            Suffix(Count).Title = "titans") Then
+        If (Suffix(Sufx).Title = "frailty" Or Suffix(Sufx).Title = "weakness" Or Suffix(Sufx).Title = "strength" Or _
+            Suffix(Sufx).Title = "might" Or Suffix(Sufx).Title = "power" Or Suffix(Sufx).Title = "giants" Or _
+            Suffix(Sufx).Title = "titans") Then
 
             ' Random.Next excludes its upper bound, hence the +1. With MinValue 1 and MaxValue 5
             ' the roll is 1 to 5 inclusive.
-            Number = y.Next(Suffix(Count).MinValue, Suffix(Count).MaxValue + 1)
+            Number = Ran.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 
             ' Only positive rolls get an explicit "+"; a negative number already carries its "-"
             ' when concatenated, and zero prints as "0".
@@ -32,11 +32,11 @@ Partial Public Module Items
             TnItemAff(IVar.MagNo).IncStr = Number
         End If
 
-        If (Suffix(Count).Title = "the fool" Or Suffix(Count).Title = "dyslexia" Or Suffix(Count).Title = "magic" Or _
-            Suffix(Count).Title = "the mind" Or Suffix(Count).Title = "brilliance" Or Suffix(Count).Title = "sorcery" Or _
-            Suffix(Count).Title = "wizardry") Then
+        If (Suffix(Sufx).Title = "the fool" Or Suffix(Sufx).Title = "dyslexia" Or Suffix(Sufx).Title = "magic" Or _
+            Suffix(Sufx).Title = "the mind" Or Suffix(Sufx).Title = "brilliance" Or Suffix(Sufx).Title = "sorcery" Or _
+            Suffix(Sufx).Title = "wizardry") Then
 
-            Number = y.Next(Suffix(Count).MinValue, Suffix(Count).MaxValue + 1)
+            Number = Ran.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 
             If Number > 0 Then
                 IVar.Affects = IVar.Affects & "+" & Number & " Magic"
@@ -48,11 +48,11 @@ Partial Public Module Items
 
         End If
 
-        If (Suffix(Count).Title = "paralysis" Or Suffix(Count).Title = "atrophy" Or Suffix(Count).Title = "dexterity" Or _
-            Suffix(Count).Title = "skill" Or Suffix(Count).Title = "accuracy" Or Suffix(Count).Title = "precision" Or _
-            Suffix(Count).Title = "perfection") Then
+        If (Suffix(Sufx).Title = "paralysis" Or Suffix(Sufx).Title = "atrophy" Or Suffix(Sufx).Title = "dexterity" Or _
+            Suffix(Sufx).Title = "skill" Or Suffix(Sufx).Title = "accuracy" Or Suffix(Sufx).Title = "precision" Or _
+            Suffix(Sufx).Title = "perfection") Then
 
-            Number = y.Next(Suffix(Count).MinValue, Suffix(Count).MaxValue + 1)
+            Number = Ran.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
             If Number > 0 Then
                 IVar.Affects = IVar.Affects & "+" & Number & " Dexterity"
             Else
@@ -63,11 +63,11 @@ Partial Public Module Items
 
         End If
 
-        If (Suffix(Count).Title = "illness" Or Suffix(Count).Title = "disease" Or Suffix(Count).Title = "vitality" Or _
-            Suffix(Count).Title = "zest" Or Suffix(Count).Title = "vim" Or Suffix(Count).Title = "vigor" Or _
-            Suffix(Count).Title = "life") Then
+        If (Suffix(Sufx).Title = "illness" Or Suffix(Sufx).Title = "disease" Or Suffix(Sufx).Title = "vitality" Or _
+            Suffix(Sufx).Title = "zest" Or Suffix(Sufx).Title = "vim" Or Suffix(Sufx).Title = "vigor" Or _
+            Suffix(Sufx).Title = "life") Then
 
-            Number = y.Next(Suffix(Count).MinValue, Suffix(Count).MaxValue + 1)
+            Number = Ran.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 
             If Number > 0 Then
                 IVar.Affects = IVar.Affects & "+" & Number & " Vitality"
@@ -79,11 +79,11 @@ Partial Public Module Items
 
         End If
 
-        If (Suffix(Count).Title = "trouble" Or Suffix(Count).Title = "the pit" Or Suffix(Count).Title = "the sky" Or _
-            Suffix(Count).Title = "the moon" Or Suffix(Count).Title = "the stars" Or Suffix(Count).Title = "the heavens" Or _
-            Suffix(Count).Title = "the zodiac") Then
+        If (Suffix(Sufx).Title = "trouble" Or Suffix(Sufx).Title = "the pit" Or Suffix(Sufx).Title = "the sky" Or _
+            Suffix(Sufx).Title = "the moon" Or Suffix(Sufx).Title = "the stars" Or Suffix(Sufx).Title = "the heavens" Or _
+            Suffix(Sufx).Title = "the zodiac") Then
 
-            Number = y.Next(Suffix(Count).MinValue, Suffix(Count).MaxValue + 1)
+            Number = Ran.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 
             If Number > 0 Then
                 IVar.Affects = IVar.Affects & "+" & Number & " All Attributes"
@@ -99,13 +99,13 @@ Partial Public Module Items
 
         End If
 
-        If (Suffix(Count).Title = "the vulture" Or Suffix(Count).Title = "the jackal" Or _
-            Suffix(Count).Title = "the fox" Or Suffix(Count).Title = "the jaguar" Or _
-            Suffix(Count).Title = "the eagle" Or Suffix(Count).Title = "the wolf" Or _
-            Suffix(Count).Title = "the tiger" Or Suffix(Count).Title = "the lion" Or _
-            Suffix(Count).Title = "the mammoth" Or Suffix(Count).Title = "the whale") Then
+        If (Suffix(Sufx).Title = "the vulture" Or Suffix(Sufx).Title = "the jackal" Or _
+            Suffix(Sufx).Title = "the fox" Or Suffix(Sufx).Title = "the jaguar" Or _
+            Suffix(Sufx).Title = "the eagle" Or Suffix(Sufx).Title = "the wolf" Or _
+            Suffix(Sufx).Title = "the tiger" Or Suffix(Sufx).Title = "the lion" Or _
+            Suffix(Sufx).Title = "the mammoth" Or Suffix(Sufx).Title = "the whale") Then
 
-            Number = y.Next(Suffix(Count).MinValue, Suffix(Count).MaxValue + 1)
+            Number = Ran.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 
             If Number > 0 Then
                 IVar.Affects = IVar.Affects & "+" & Number & " Life"
@@ -116,10 +116,10 @@ Partial Public Module Items
 
         End If
 
-        If (Suffix(Count).Title = "quality" Or Suffix(Count).Title = "maiming" Or Suffix(Count).Title = "slaying" Or _
-            Suffix(Count).Title = "gore" Or Suffix(Count).Title = "carnage" Or Suffix(Count).Title = "slaughter") Then
+        If (Suffix(Sufx).Title = "quality" Or Suffix(Sufx).Title = "maiming" Or Suffix(Sufx).Title = "slaying" Or _
+            Suffix(Sufx).Title = "gore" Or Suffix(Sufx).Title = "carnage" Or Suffix(Sufx).Title = "slaughter") Then
 
-            Number = y.Next(Suffix(Count).MinValue, Suffix(Count).MaxValue + 1)
+            Number = Ran.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 
             If Number > 0 Then
                 IVar.Affects = IVar.Affects & "+" & Number & " Damage Done"
@@ -130,11 +130,11 @@ Partial Public Module Items
 
         End If
 
-        If (Suffix(Count).Title = "pain" Or Suffix(Count).Title = "tears" Or Suffix(Count).Title = "health" Or _
-            Suffix(Count).Title = "protection" Or Suffix(Count).Title = "absorption" Or Suffix(Count).Title = "deflection" Or _
-            Suffix(Count).Title = "osmosis") Then
+        If (Suffix(Sufx).Title = "pain" Or Suffix(Sufx).Title = "tears" Or Suffix(Sufx).Title = "health" Or _
+            Suffix(Sufx).Title = "protection" Or Suffix(Sufx).Title = "absorption" Or Suffix(Sufx).Title = "deflection" Or _
+            Suffix(Sufx).Title = "osmosis") Then
 
-            Number = y.Next(Suffix(Count).MinValue, Suffix(Count).MaxValue + 1)
+            Number = Ran.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
             ' A positive roll reduces damage taken, so it is shown with "-"; a negative roll is
             ' shown as "+" with its magnitude.
             If Number > 0 Then
@@ -147,7 +147,7 @@ Partial Public Module Items
 
         End If
 
-        If (Suffix(Count).Title = "corruption") Then
+        If (Suffix(Sufx).Title = "corruption") Then
 
             ' This replaces Affects instead of appending to it, so earlier text is discarded. No
             ' roll happens, so Number stays 0 and the value step below adds only Min.
@@ -156,44 +156,44 @@ Partial Public Module Items
         End If
 
 
-        If (Suffix(Count).Title = "flame" Or Suffix(Count).Title = "fire" Or Suffix(Count).Title = "burning") Then
+        If (Suffix(Sufx).Title = "flame" Or Suffix(Sufx).Title = "fire" Or Suffix(Sufx).Title = "burning") Then
 
-            Number = y.Next(Suffix(Count).MinValue, Suffix(Count).MaxValue + 1)
+            Number = Ran.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
             IVar.Affects = IVar.Affects & "+" & Number & " Fire Damage"
             TnItemAff(IVar.MagNo).FireDam = Number
 
         End If
 
-        If (Suffix(Count).Title = "shock" Or Suffix(Count).Title = "lightning" Or Suffix(Count).Title = "thunder") Then
+        If (Suffix(Sufx).Title = "shock" Or Suffix(Sufx).Title = "lightning" Or Suffix(Sufx).Title = "thunder") Then
 
-            Number = y.Next(Suffix(Count).MinValue, Suffix(Count).MaxValue + 1)
+            Number = Ran.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
             IVar.Affects = IVar.Affects & "+" & Number & " Lightning Damage"
             TnItemAff(IVar.MagNo).LightningDam = Number
 
         End If
 
-        If (Suffix(Count).Title = "the leech" Or Suffix(Count).Title = "blood") Then
+        If (Suffix(Sufx).Title = "the leech" Or Suffix(Sufx).Title = "blood") Then
 
-            Number = y.Next(Suffix(Count).MinValue, Suffix(Count).MaxValue + 1)
+            Number = Ran.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
             IVar.Affects = IVar.Affects & "+" & Number & "% Steal Life"
             TnItemAff(IVar.MagNo).PercentStealLife = Number
 
         End If
 
-        If (Suffix(Count).Title = "the bat" Or Suffix(Count).Title = "vampires") Then
+        If (Suffix(Sufx).Title = "the bat" Or Suffix(Sufx).Title = "vampires") Then
 
-            Number = y.Next(Suffix(Count).MinValue, Suffix(Count).MaxValue + 1)
+            Number = Ran.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
             IVar.Affects = IVar.Affects & "+" & Number & "% Steal Mana"
             TnItemAff(IVar.MagNo).PercentStealMana = Number
 
         End If
 
-        If (Suffix(Count).Title = "fragility" Or Suffix(Count).Title = "brittleness" Or _
-            Suffix(Count).Title = "sturdiness" Or Suffix(Count).Title = "craftsmanship" Or _
-            Suffix(Count).Title = "structure" Or Suffix(Count).Title = "many" Or Suffix(Count).Title = "plenty" Or _
-            Suffix(Count).Title = "the ages") Then
+        If (Suffix(Sufx).Title = "fragility" Or Suffix(Sufx).Title = "brittleness" Or _
+            Suffix(Sufx).Title = "sturdiness" Or Suffix(Sufx).Title = "craftsmanship" Or _
+            Suffix(Sufx).Title = "structure" Or Suffix(Sufx).Title = "many" Or Suffix(Sufx).Title = "plenty" Or _
+            Suffix(Sufx).Title = "the ages") Then
 
-            Number = y.Next(Suffix(Count).MinValue, Suffix(Count).MaxValue + 1)
+            Number = Ran.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
             If Number > 0 Then
                 IVar.Affects = IVar.Affects & "+" & Number & "% Durability"
             Else
@@ -205,12 +205,12 @@ Partial Public Module Items
 
         'Finally Calc value for the item
 
-        IVar.Value = IVar.Value + Suffix(Count).Min
+        IVar.Value = IVar.Value + Suffix(Sufx).Min
         ' Value scales with how close the roll is to MaxValue, and "/" here is floating-point
         ' division. With Min 100, Max 500, MaxValue 10 and a roll of 5, Value rises by 100 + (5 /
         ' 10) * 400 = 300. A negative roll lowers the total below Min, and an unmatched title
         ' leaves Number at 0.
-        IVar.Value = IVar.Value + (Number / Suffix(Count).MaxValue) * (Suffix(Count).Max - Suffix(Count).Min)
+        IVar.Value = IVar.Value + (Number / Suffix(Sufx).MaxValue) * (Suffix(Sufx).Max - Suffix(Sufx).Min)
         Return IVar
 
     End Function

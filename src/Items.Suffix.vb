@@ -10,17 +10,17 @@ Partial Public Module Items
 	''' </summary>
 	Sub AddSuffixInfo(ByVal ItemNo As Short, ByVal SuffixName As String)
 		Dim RndItem As System.Random = ItRnd
-		Dim Now As Short
+		Dim Sufx As Short
 		Dim Extra As Short
 		
 		' The extra parentheses pass a copy of SuffixName, so FindItSuffix cannot change the
 		' caller's variable.
-		Now = FindItSuffix((SuffixName))
+		Sufx = FindItSuffix((SuffixName))
 		
-		If Suffix(Now).Title = "frailty" Or Suffix(Now).Title = "weakness" Or Suffix(Now).Title = "strength" Or Suffix(Now).Title = "might" Or Suffix(Now).Title = "power" Or Suffix(Now).Title = "giants" Or Suffix(Now).Title = "titans" Then
+		If Suffix(Sufx).Title = "frailty" Or Suffix(Sufx).Title = "weakness" Or Suffix(Sufx).Title = "strength" Or Suffix(Sufx).Title = "might" Or Suffix(Sufx).Title = "power" Or Suffix(Sufx).Title = "giants" Or Suffix(Sufx).Title = "titans" Then
 			' Random.Next excludes its upper bound, so the +1 makes MaxValue reachable: MinValue 1
 			' and MaxValue 5 roll 1 to 5.
-			Extra = RndItem.Next(Suffix(Now).MinValue, Suffix(Now).MaxValue + 1)
+			Extra = RndItem.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 			If Extra > 0 Then
 				ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "+" & Extra & " Strength"
 			Else
@@ -31,8 +31,8 @@ Partial Public Module Items
 			ItemAff(ItemList(ItemNo).MagNo).IncStr = Extra
 		End If
 		
-		If Suffix(Now).Title = "the fool" Or Suffix(Now).Title = "dyslexia" Or Suffix(Now).Title = "magic" Or Suffix(Now).Title = "the mind" Or Suffix(Now).Title = "brilliance" Or Suffix(Now).Title = "sorcery" Or Suffix(Now).Title = "wizardry" Then
-			Extra = RndItem.Next(Suffix(Now).MinValue, Suffix(Now).MaxValue + 1)
+		If Suffix(Sufx).Title = "the fool" Or Suffix(Sufx).Title = "dyslexia" Or Suffix(Sufx).Title = "magic" Or Suffix(Sufx).Title = "the mind" Or Suffix(Sufx).Title = "brilliance" Or Suffix(Sufx).Title = "sorcery" Or Suffix(Sufx).Title = "wizardry" Then
+			Extra = RndItem.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 			If Extra > 0 Then
 				ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "+" & Extra & " Magic"
 			Else
@@ -41,8 +41,8 @@ Partial Public Module Items
 			ItemAff(ItemList(ItemNo).MagNo).IncMag = Extra
 		End If
 		
-		If Suffix(Now).Title = "paralysis" Or Suffix(Now).Title = "atrophy" Or Suffix(Now).Title = "dexterity" Or Suffix(Now).Title = "skill" Or Suffix(Now).Title = "accuracy" Or Suffix(Now).Title = "precision" Or Suffix(Now).Title = "perfection" Then
-			Extra = RndItem.Next(Suffix(Now).MinValue, Suffix(Now).MaxValue + 1)
+		If Suffix(Sufx).Title = "paralysis" Or Suffix(Sufx).Title = "atrophy" Or Suffix(Sufx).Title = "dexterity" Or Suffix(Sufx).Title = "skill" Or Suffix(Sufx).Title = "accuracy" Or Suffix(Sufx).Title = "precision" Or Suffix(Sufx).Title = "perfection" Then
+			Extra = RndItem.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 			If Extra > 0 Then
 				ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "+" & Extra & " Dexterity"
 			Else
@@ -51,8 +51,8 @@ Partial Public Module Items
 			ItemAff(ItemList(ItemNo).MagNo).IncDex = Extra
 		End If
 		
-		If Suffix(Now).Title = "illness" Or Suffix(Now).Title = "disease" Or Suffix(Now).Title = "vitality" Or Suffix(Now).Title = "zest" Or Suffix(Now).Title = "vim" Or Suffix(Now).Title = "vigor" Or Suffix(Now).Title = "life" Then
-			Extra = RndItem.Next(Suffix(Now).MinValue, Suffix(Now).MaxValue + 1)
+		If Suffix(Sufx).Title = "illness" Or Suffix(Sufx).Title = "disease" Or Suffix(Sufx).Title = "vitality" Or Suffix(Sufx).Title = "zest" Or Suffix(Sufx).Title = "vim" Or Suffix(Sufx).Title = "vigor" Or Suffix(Sufx).Title = "life" Then
+			Extra = RndItem.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 			If Extra > 0 Then
 				ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "+" & Extra & " Vitality"
 			Else
@@ -61,8 +61,8 @@ Partial Public Module Items
 			ItemAff(ItemList(ItemNo).MagNo).IncVit = Extra
 		End If
 		
-		If Suffix(Now).Title = "trouble" Or Suffix(Now).Title = "the pit" Or Suffix(Now).Title = "the sky" Or Suffix(Now).Title = "the moon" Or Suffix(Now).Title = "the stars" Or Suffix(Now).Title = "the heavens" Or Suffix(Now).Title = "the zodiac" Then
-			Extra = RndItem.Next(Suffix(Now).MinValue, Suffix(Now).MaxValue + 1)
+		If Suffix(Sufx).Title = "trouble" Or Suffix(Sufx).Title = "the pit" Or Suffix(Sufx).Title = "the sky" Or Suffix(Sufx).Title = "the moon" Or Suffix(Sufx).Title = "the stars" Or Suffix(Sufx).Title = "the heavens" Or Suffix(Sufx).Title = "the zodiac" Then
+			Extra = RndItem.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 			If Extra > 0 Then
 				ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "+" & Extra & " All Attributes"
 			Else
@@ -76,8 +76,8 @@ Partial Public Module Items
 			ItemAff(ItemList(ItemNo).MagNo).IncVit = ItemAff(ItemList(ItemNo).MagNo).IncVit + Extra
 		End If
 		
-		If Suffix(Now).Title = "the vulture" Or Suffix(Now).Title = "the jackal" Or Suffix(Now).Title = "the fox" Or Suffix(Now).Title = "the jaguar" Or Suffix(Now).Title = "the eagle" Or Suffix(Now).Title = "the wolf" Or Suffix(Now).Title = "the tiger" Or Suffix(Now).Title = "the lion" Or Suffix(Now).Title = "the mammoth" Or Suffix(Now).Title = "the whale" Then
-			Extra = RndItem.Next(Suffix(Now).MinValue, Suffix(Now).MaxValue + 1)
+		If Suffix(Sufx).Title = "the vulture" Or Suffix(Sufx).Title = "the jackal" Or Suffix(Sufx).Title = "the fox" Or Suffix(Sufx).Title = "the jaguar" Or Suffix(Sufx).Title = "the eagle" Or Suffix(Sufx).Title = "the wolf" Or Suffix(Sufx).Title = "the tiger" Or Suffix(Sufx).Title = "the lion" Or Suffix(Sufx).Title = "the mammoth" Or Suffix(Sufx).Title = "the whale" Then
+			Extra = RndItem.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 			If Extra > 0 Then
 				ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "+" & Extra & " Life"
 			Else
@@ -86,8 +86,8 @@ Partial Public Module Items
 			ItemAff(ItemList(ItemNo).MagNo).IncLife = Extra
 		End If
 		
-		If Suffix(Now).Title = "quality" Or Suffix(Now).Title = "maiming" Or Suffix(Now).Title = "slaying" Or Suffix(Now).Title = "gore" Or Suffix(Now).Title = "carnage" Or Suffix(Now).Title = "slaughter" Then
-			Extra = RndItem.Next(Suffix(Now).MinValue, Suffix(Now).MaxValue + 1)
+		If Suffix(Sufx).Title = "quality" Or Suffix(Sufx).Title = "maiming" Or Suffix(Sufx).Title = "slaying" Or Suffix(Sufx).Title = "gore" Or Suffix(Sufx).Title = "carnage" Or Suffix(Sufx).Title = "slaughter" Then
+			Extra = RndItem.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 			If Extra > 0 Then
 				ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "+" & Extra & " Damage Done"
 			Else
@@ -96,8 +96,8 @@ Partial Public Module Items
 			ItemAff(ItemList(ItemNo).MagNo).IncDamage = Extra
 		End If
 		
-		If Suffix(Now).Title = "pain" Or Suffix(Now).Title = "tears" Or Suffix(Now).Title = "health" Or Suffix(Now).Title = "protection" Or Suffix(Now).Title = "absorption" Or Suffix(Now).Title = "deflection" Or Suffix(Now).Title = "osmosis" Then
-			Extra = RndItem.Next(Suffix(Now).MinValue, Suffix(Now).MaxValue + 1)
+		If Suffix(Sufx).Title = "pain" Or Suffix(Sufx).Title = "tears" Or Suffix(Sufx).Title = "health" Or Suffix(Sufx).Title = "protection" Or Suffix(Sufx).Title = "absorption" Or Suffix(Sufx).Title = "deflection" Or Suffix(Sufx).Title = "osmosis" Then
+			Extra = RndItem.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 			' A positive Extra reduces damage taken, so it is shown with a minus sign and stored
 			' as LessDmgTaken.
 			If Extra > 0 Then
@@ -110,38 +110,38 @@ Partial Public Module Items
 		
 		' No bonus is rolled here, so Extra keeps its default of 0 and only Min is added to the
 		' price.
-		If Suffix(Now).Title = "corruption" Then
+		If Suffix(Sufx).Title = "corruption" Then
 			ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "-999 Mana"
 		End If
 		
-		If Suffix(Now).Title = "flame" Or Suffix(Now).Title = "fire" Or Suffix(Now).Title = "burning" Then
-			Extra = RndItem.Next(Suffix(Now).MinValue, Suffix(Now).MaxValue + 1)
+		If Suffix(Sufx).Title = "flame" Or Suffix(Sufx).Title = "fire" Or Suffix(Sufx).Title = "burning" Then
+			Extra = RndItem.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 			' Fire, lightning and steal bonuses always get a "+" prefix, whatever the sign of the
 			' roll.
 			ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "+" & Extra & " Fire Damage"
 			ItemAff(ItemList(ItemNo).MagNo).FireDam = Extra
 		End If
 		
-		If Suffix(Now).Title = "shock" Or Suffix(Now).Title = "lightning" Or Suffix(Now).Title = "thunder" Then
-			Extra = RndItem.Next(Suffix(Now).MinValue, Suffix(Now).MaxValue + 1)
+		If Suffix(Sufx).Title = "shock" Or Suffix(Sufx).Title = "lightning" Or Suffix(Sufx).Title = "thunder" Then
+			Extra = RndItem.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 			ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "+" & Extra & " Lightning Damage"
 			ItemAff(ItemList(ItemNo).MagNo).LightningDam = Extra
 		End If
 		
-		If Suffix(Now).Title = "the leech" Or Suffix(Now).Title = "blood" Then
-			Extra = RndItem.Next(Suffix(Now).MinValue, Suffix(Now).MaxValue + 1)
+		If Suffix(Sufx).Title = "the leech" Or Suffix(Sufx).Title = "blood" Then
+			Extra = RndItem.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 			ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "+" & Extra & "% Steal Life"
 			ItemAff(ItemList(ItemNo).MagNo).PercentStealLife = Extra
 		End If
 		
-		If Suffix(Now).Title = "the bat" Or Suffix(Now).Title = "vampires" Then
-			Extra = RndItem.Next(Suffix(Now).MinValue, Suffix(Now).MaxValue + 1)
+		If Suffix(Sufx).Title = "the bat" Or Suffix(Sufx).Title = "vampires" Then
+			Extra = RndItem.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 			ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "+" & Extra & "% Steal Mana"
 			ItemAff(ItemList(ItemNo).MagNo).PercentStealMana = Extra
 		End If
 		
-		If Suffix(Now).Title = "fragility" Or Suffix(Now).Title = "brittleness" Or Suffix(Now).Title = "sturdiness" Or Suffix(Now).Title = "craftsmanship" Or Suffix(Now).Title = "structure" Or Suffix(Now).Title = "many" Or Suffix(Now).Title = "plenty" Or Suffix(Now).Title = "the ages" Then
-			Extra = RndItem.Next(Suffix(Now).MinValue, Suffix(Now).MaxValue + 1)
+		If Suffix(Sufx).Title = "fragility" Or Suffix(Sufx).Title = "brittleness" Or Suffix(Sufx).Title = "sturdiness" Or Suffix(Sufx).Title = "craftsmanship" Or Suffix(Sufx).Title = "structure" Or Suffix(Sufx).Title = "many" Or Suffix(Sufx).Title = "plenty" Or Suffix(Sufx).Title = "the ages" Then
+			Extra = RndItem.Next(Suffix(Sufx).MinValue, Suffix(Sufx).MaxValue + 1)
 			If Extra > 0 Then
 				ItemList(ItemNo).Affects = ItemList(ItemNo).Affects & "+" & Extra & "% Durability"
 			Else
@@ -154,7 +154,7 @@ Partial Public Module Items
 		' The price gets the suffix's Min plus a share of (Max - Min) equal to Extra / MaxValue.
 		' With Min 100, Max 500, Extra 3 and MaxValue 6, that is 100 + 0.5 * 400 = 300. A negative
 		' Extra lowers the price below Min.
-		ItemList(ItemNo).Value = ItemList(ItemNo).Value + Suffix(Now).Min
-		ItemList(ItemNo).Value = ItemList(ItemNo).Value + (Extra / Suffix(Now).MaxValue) * (Suffix(Now).Max - Suffix(Now).Min)
+		ItemList(ItemNo).Value = ItemList(ItemNo).Value + Suffix(Sufx).Min
+		ItemList(ItemNo).Value = ItemList(ItemNo).Value + (Extra / Suffix(Sufx).MaxValue) * (Suffix(Sufx).Max - Suffix(Sufx).Min)
 	End Sub
 End Module
