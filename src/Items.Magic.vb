@@ -3,7 +3,7 @@ Partial Public Module Items
     Public Sub GetItMagic(ByVal ItemNo As Short, ByVal iLvl As Byte, ByVal AllowCursed As Boolean, Optional ByVal UniqueMon As Boolean = False)
 
         Dim Counter As Short, Num As Short
-        Dim Value As SByte
+        Dim Mult As SByte
         Dim PorS() As String
         Dim NumGen As Random = ItRnd
 
@@ -79,11 +79,11 @@ Partial Public Module Items
                 AddPrefixInfo(ItemNo, PorS(Counter))
                 ' A positive multiplier scales the price up. For example, multiplier 3 turns a
                 ' value of 100 into 300, while a cursed -4 turns it into 25.
-                Value = Prefix(FindItPrefix(PorS(Counter))).Multiplier
-                If Value > 0 Then
-                    ItemList(ItemNo).Value = ItemList(ItemNo).Value * Value
+                Mult = Prefix(FindItPrefix(PorS(Counter))).Multiplier
+                If Mult > 0 Then
+                    ItemList(ItemNo).Value = ItemList(ItemNo).Value * Mult
                 Else
-                    ItemList(ItemNo).Value = ItemList(ItemNo).Value / -Value
+                    ItemList(ItemNo).Value = ItemList(ItemNo).Value / -Mult
                 End If
 
             ElseIf Num <= 833 Then
@@ -127,11 +127,11 @@ Partial Public Module Items
 
                 ItemList(ItemNo).ItName = ItemList(ItemNo).ItType & " of " & PorS(Counter)
                 AddSuffixInfo(ItemNo, PorS(Counter))
-                Value = Suffix(FindItSuffix(PorS(Counter))).Multiplier
-                If Value > 0 Then
-                    ItemList(ItemNo).Value = ItemList(ItemNo).Value * Value
+                Mult = Suffix(FindItSuffix(PorS(Counter))).Multiplier
+                If Mult > 0 Then
+                    ItemList(ItemNo).Value = ItemList(ItemNo).Value * Mult
                 Else
-                    ItemList(ItemNo).Value = ItemList(ItemNo).Value / -Value
+                    ItemList(ItemNo).Value = ItemList(ItemNo).Value / -Mult
                 End If
             Else
                 'One prefix and one suffix
@@ -178,7 +178,7 @@ Partial Public Module Items
                 AddPrefixInfo(ItemNo, PorS(Counter))
                 ' This holds only the prefix multiplier. The price is not changed until the suffix
                 ' has been chosen.
-                Value = Prefix(FindItPrefix(PorS(Counter))).Multiplier
+                Mult = Prefix(FindItPrefix(PorS(Counter))).Multiplier
 
 
                 ' The candidate list is rebuilt from scratch, so prefix titles do not carry over
@@ -226,11 +226,11 @@ Partial Public Module Items
 
                 ' The two multipliers are added, not multiplied. Prefix 2 and suffix 3 scale the
                 ' price by 5, not 6; a sum of 0 leaves it as it is.
-                Value = Value + Suffix(FindItSuffix(PorS(Counter))).Multiplier
-                If Value > 0 Then
-                    ItemList(ItemNo).Value = ItemList(ItemNo).Value * Value
-                ElseIf Value < 0 Then
-                    ItemList(ItemNo).Value = ItemList(ItemNo).Value / -Value
+                Mult = Mult + Suffix(FindItSuffix(PorS(Counter))).Multiplier
+                If Mult > 0 Then
+                    ItemList(ItemNo).Value = ItemList(ItemNo).Value * Mult
+                ElseIf Mult < 0 Then
+                    ItemList(ItemNo).Value = ItemList(ItemNo).Value / -Mult
                 End If
 
                 ' The floor of 1 is applied only when both affixes are given.

@@ -6,7 +6,7 @@ Partial Public Module Items
     ''' the item.
     ''' </summary>
     Public Sub GetItUnique(ByVal ItemNo As Short, ByVal iLvl As Byte, Optional ByVal ItType As String = "")
-        Dim ITNum2 As Short
+        Dim Pick As Short
         Dim RndNo As Random = ItRnd, IList As String()
 
         ' IF IT IS NOT SPECIFIED WHICH ITEM TO GENERATE THEN...
@@ -35,11 +35,11 @@ Partial Public Module Items
                 End If
             Next
             ' RANDOMLY CHOOSE ONE OF THE ITEMS FROM THE LIST
-            ITNum2 = RndNo.Next(0, IList.Length)
+            Pick = RndNo.Next(0, IList.Length)
             ' If no unique qualifies, the list still holds its single unset slot. Next(0, 1)
             ' returns 0, so that unset value becomes ItType. In that case no case below matches,
             ' and the name becomes just " (U)".
-            ItemList(ItemNo).ItType = IList(ITNum2)
+            ItemList(ItemNo).ItType = IList(Pick)
         Else
 
             ' IF ONE WAS SPECIFIED, THEN GENERATE THAT ONE

@@ -175,31 +175,31 @@ Partial Public Module Items
     Public Sub LoadItemDefaults(ByVal ItemNo As Short)
         Dim I As Short
         Dim Ran As Random = ItRnd
-        ' ItemVar is a value type, since its array elements are used without New. TnItem is
+        ' ItemVar is a value type, since its array elements are used without New. ItVar is
         ' therefore a copy, and the last line writes it back.
-        Dim TnItem As ItemVar = ItemList(ItemNo)
+        Dim ItVar As ItemVar = ItemList(ItemNo)
         ' If no ItType entry matches, the item is written back unchanged.
         For I = 0 To ItType.Length - 1
-            If TnItem.ItType = ItType(I).ItType Then
-                TnItem.ItName = ItType(I).ItType
+            If ItVar.ItType = ItType(I).ItType Then
+                ItVar.ItName = ItType(I).ItType
                 ' The upper bound of Random.Next is exclusive, hence the +1 so MaxAC can be
                 ' rolled.
-                TnItem.AC = Ran.Next(ItType(I).MinAC, ItType(I).MaxAC + 1)
-                TnItem.MinDam = ItType(I).MinDam
-                TnItem.MaxDam = ItType(I).MaxDam
+                ItVar.AC = Ran.Next(ItType(I).MinAC, ItType(I).MaxAC + 1)
+                ItVar.MinDam = ItType(I).MinDam
+                ItVar.MaxDam = ItType(I).MaxDam
                 If ItType(I).Durability = 999 Then
-                    TnItem.CurrDurability = ItType(I).Durability
+                    ItVar.CurrDurability = ItType(I).Durability
                 Else
                     ' Durability is rolled from a quarter to three quarters of the maximum. A
                     ' maximum of 40 gives 11 to 29.
-                    TnItem.CurrDurability = Ran.Next(1 + (ItType(I).Durability / 4), 3 * (ItType(I).Durability / 4))
+                    ItVar.CurrDurability = Ran.Next(1 + (ItType(I).Durability / 4), 3 * (ItType(I).Durability / 4))
                 End If
-                TnItem.Value = ItType(I).Value
-                TnItem.Affects = ""
+                ItVar.Value = ItType(I).Value
+                ItVar.Affects = ""
                 Exit For
             End If
         Next
-        ItemList(ItemNo) = TnItem
+        ItemList(ItemNo) = ItVar
     End Sub
 
     ''' <summary>
@@ -330,22 +330,22 @@ Partial Public Module Items
         Dim I, LoChan, LastInd As Short
         Dim Chance As Short
         Dim Ran As Random = ItRnd
-        Dim MagChance, HiChan As Short
+        Dim TrapChan, HiChan As Short
         Dim dLvlMod As Byte = dLvl
         Dim HasMagical As Integer
 
         If ContainerType = "Sarc" Then
             LoChan = 225
             HiChan = 300
-            ' For containers, MagChance is the upper end of the trap band, not a magic roll. A
+            ' TrapChan is the upper end of the trap band. A
             ' sarcophagus gives 1-225 gold, 226-300 an item, 301-500 a monster, and nothing above
             ' that.
-            MagChance = 500
+            TrapChan = 500
             HasMagical = -1
         ElseIf ContainerType = "Chest" Then
             LoChan = 650
             HiChan = 1000
-            MagChance = 1000
+            TrapChan = 1000
             ' 87.5% of chests give gold (65%) or an item (35%) at double depth, and only class J
             ' becomes magical. The other chests skip gold and always yield a magic item at normal
             ' depth.
@@ -358,7 +358,7 @@ Partial Public Module Items
         ElseIf ContainerType = "Body" Then
             LoChan = 650
             HiChan = 1000
-            MagChance = 1000
+            TrapChan = 1000
             ' A body gives gold 65% of the time, otherwise an item with magic rolled by depth. An
             ' unknown container type leaves every threshold at 0 and yields nothing.
             HasMagical = -1
@@ -404,7 +404,7 @@ Partial Public Module Items
             End If
 
             If ItemList(LastInd).Value < 0 Then ItemList(LastInd).Value = 1
-        ElseIf Chance <= MagChance Then '"Trapped" Container type - small chance for a monster to pop out
+        ElseIf Chance <= TrapChan Then '"Trapped" Container type - small chance for a monster to pop out
             ' Only a sarcophagus reaches this branch, because the chest and body ranges already
             ' end at 1000.
             CreateMonster(2, X, Y)
@@ -415,30 +415,30 @@ Partial Public Module Items
     End Function
 
     ''' <summary>
-    ''' ChancePercent uses the 1-1000 scale. HasObject 2 gives 0-1 items, 4 gives 0-2 and 6 gives
+    ''' ChanceRoll uses the 1-1000 scale. HasObject 2 gives 0-1 items, 4 gives 0-2 and 6 gives
     ''' 0-3, each count in an equal band. Any other value gives 0.
     ''' </summary>
-    Public Function GetChestItemCount(ByVal ChancePercent As Short, ByVal X As SByte, ByVal Y As SByte) As Byte
+    Public Function GetChestItemCount(ByVal ChanceRoll As Short, ByVal X As SByte, ByVal Y As SByte) As Byte
         If GetMapSquare(X, Y).HasObject = 2 Then  'archer's chest (watch out for arrows)
-            If ChancePercent <= 500 Then
+            If ChanceRoll <= 500 Then
                 GetChestItemCount = 0
             Else
                 GetChestItemCount = 1
             End If
         ElseIf GetMapSquare(X, Y).HasObject = 4 Then 'emerald chest (BOOMS)
-            If ChancePercent <= 333 Then
+            If ChanceRoll <= 333 Then
                 GetChestItemCount = 0
-            ElseIf ChancePercent <= 666 Then
+            ElseIf ChanceRoll <= 666 Then
                 GetChestItemCount = 1
             Else
                 GetChestItemCount = 2
             End If
         ElseIf GetMapSquare(X, Y).HasObject = 6 Then 'ruby chest (BOOMS)
-            If ChancePercent <= 250 Then
+            If ChanceRoll <= 250 Then
                 GetChestItemCount = 0
-            ElseIf ChancePercent <= 500 Then
+            ElseIf ChanceRoll <= 500 Then
                 GetChestItemCount = 1
-            ElseIf ChancePercent <= 750 Then
+            ElseIf ChanceRoll <= 750 Then
                 GetChestItemCount = 2
             Else
                 GetChestItemCount = 3
