@@ -8,15 +8,15 @@ Partial Public Module Items
     ''' </summary>
     Public Sub MakeWirtIt()
         Dim r As Random = ItRnd
-        Dim s As String = ""
-        Dim i, rnd As Short
+        Dim IClass As String = ""
+        Dim i, RndVal As Short
         Dim ItVar As New ItemVar
         Dim iLvl As Byte = GetShopIlvl()
         Dim TempTypes() As String
         ' Each of the five classes A, S, W, B and J gets 200 of the 1000 rolls, a 20% chance each.
-        rnd = r.Next(1, 1001)
+        RndVal = r.Next(1, 1001)
         ReDim TempTypes(0)
-        If rnd <= 200 Then
+        If RndVal <= 200 Then
             For i = 0 To ItType.Length - 1
                 If ItType(i).qlvl >= (iLvl / 2) And ItType(i).qlvl <= iLvl And ItType(i).ItemClass = "A" Then
                     If TempTypes.Length = 1 And TempTypes(0) = "" Then
@@ -29,8 +29,8 @@ Partial Public Module Items
             Next
             ' The class letter goes to TnGetItMagic, which offers only affixes whose Occurance
             ' lists it.
-            s = "A"
-        ElseIf rnd <= 400 Then
+            IClass = "A"
+        ElseIf RndVal <= 400 Then
             For i = 0 To ItType.Length - 1
                 If ItType(i).qlvl >= (iLvl / 2) And ItType(i).qlvl <= iLvl And ItType(i).ItemClass = "S" Then
                     If TempTypes.Length = 1 And TempTypes(0) = "" Then
@@ -41,8 +41,8 @@ Partial Public Module Items
                     End If
                 End If
             Next
-            s = "S"
-        ElseIf rnd <= 600 Then
+            IClass = "S"
+        ElseIf RndVal <= 600 Then
             For i = 0 To ItType.Length - 1
                 ' Classes W and B accept qlvl up to twice the shop level, while A and S stop at
                 ' the shop level. At shop level 6, A takes qlvl 3 to 6 and W takes 3 to 12.
@@ -55,8 +55,8 @@ Partial Public Module Items
                     End If
                 End If
             Next
-            s = "W"
-        ElseIf rnd <= 800 Then
+            IClass = "W"
+        ElseIf RndVal <= 800 Then
             For i = 0 To ItType.Length - 1
                 If ItType(i).qlvl >= (iLvl / 2) And ItType(i).qlvl <= (2 * iLvl) And ItType(i).ItemClass = "B" Then
                     If TempTypes.Length = 1 And TempTypes(0) = "" Then
@@ -67,7 +67,7 @@ Partial Public Module Items
                     End If
                 End If
             Next
-            s = "B"
+            IClass = "B"
         Else
             For i = 0 To ItType.Length - 1
                 ' Class J has no lower bound, so any J type at or below the shop level can appear.
@@ -80,7 +80,7 @@ Partial Public Module Items
                     End If
                 End If
             Next
-            s = "J"
+            IClass = "J"
         End If
         ' No type of the rolled class fits the shop level, so the class is rolled again.
         If TempTypes(0) = "" Then
@@ -95,7 +95,7 @@ Partial Public Module Items
         ItVar = TnDefaultMagicItem(ItVar)
         ' Affixes are rolled at twice the shop level, so iLvl must stay at most 127 for 2 * iLvl
         ' to fit the Byte parameter.
-        ItVar = TnGetItMagic(ItVar, 2 * iLvl, s)
+        ItVar = TnGetItMagic(ItVar, 2 * iLvl, IClass)
         If ItVar.Value < 0 Then ItVar.Value = 1
 
         WirtIt = ItVar
@@ -107,7 +107,7 @@ Partial Public Module Items
     ''' such affix up to the level lists the class letter, the item comes back without it.
     ''' </summary>
     Public Function TnGetItMagic(ByVal IVar As ItemVar, ByVal iLvl As Byte, ByVal IClass As String) As ItemVar
-        Dim ix, rnd As Short
+        Dim ix, RndVal As Short
         Dim r As Random = ItRnd
         Dim Title() As String
         Dim Mu As SByte
@@ -121,10 +121,10 @@ Partial Public Module Items
         ' Cleared before rolling, so a retry from the end of this function starts with an empty
         ' Affects.
         IVar.Affects = ""
-        rnd = r.Next(1, 1001)
+        RndVal = r.Next(1, 1001)
         ' Of the 1000 rolls, 1 to 208 give a prefix only, 209 to 833 a suffix only and 834 to 1000
         ' both, about 21%, 62% and 17%.
-        If rnd <= 208 Then
+        If RndVal <= 208 Then
             ReDim Title(0)
             For ix = 0 To Prefix.Length - 1
                 ' The class letter must appear after the first character of Occurance, because a
@@ -168,7 +168,7 @@ Partial Public Module Items
             IVar = TnAddPrefixInfo(IVar, Title(ix))
             Mu = Prefix(FindItPrefix(Title(ix))).Multiplier
             IVar.Value = IVar.Value * Mu
-        ElseIf rnd <= 833 Then
+        ElseIf RndVal <= 833 Then
             ReDim Title(0)
             For ix = 0 To Suffix.Length - 1
                 If Suffix(ix).qLvl >= (iLvl / 2) And Suffix(ix).qLvl <= iLvl And Suffix(ix).Occurance.IndexOf(IClass) > 0 Then
