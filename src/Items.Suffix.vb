@@ -13,9 +13,7 @@ Partial Public Module Items
 		Dim Sufx As Short
 		Dim Extra As Short
 		
-		' The extra parentheses pass a copy of SuffixName, so FindItSuffix cannot change the
-		' caller's variable.
-		Sufx = FindItSuffix((SuffixName))
+		Sufx = FindItSuffix(SuffixName)
 		
 		If Suffix(Sufx).Title = "frailty" Or Suffix(Sufx).Title = "weakness" Or Suffix(Sufx).Title = "strength" Or Suffix(Sufx).Title = "might" Or Suffix(Sufx).Title = "power" Or Suffix(Sufx).Title = "giants" Or Suffix(Sufx).Title = "titans" Then
 			' Random.Next excludes its upper bound, so the +1 makes MaxValue reachable: MinValue 1

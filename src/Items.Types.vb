@@ -21,7 +21,6 @@ Public Module Items
         Dim ItemClass As Char 'Weapon, Chest etc
     End Structure
     Structure MagicItems
-        'Depricated, no longer used (complete.dia randomly generated on game start instead)
         Dim Title As String 'E.g of, E.g 'Of incineration'
         Dim MinValue, MaxValue As Short 'Size of extra damage
         Dim Occurance As String 'Place where it appears, i.e prefix/suffix
