@@ -178,7 +178,7 @@ Partial Public Module Items
     Public Sub MakeAdriaIt()
         Dim j As Short
         Dim TmpArr(0) As String
-        Dim counter As Short
+        Dim Pick As Short
         Dim rndNo As Random = ItRnd
         Dim RndVal As Short
         Dim ilvl As Byte
@@ -247,9 +247,9 @@ Partial Public Module Items
         End If
 
         ' Picks one matching name uniformly. The result is 0 to Length - 1.
-        counter = rndNo.Next(0, TmpArr.Length)
+        Pick = rndNo.Next(0, TmpArr.Length)
 
-        TmpIVar.ItType = TmpArr(counter)
+        TmpIVar.ItType = TmpArr(Pick)
         TmpIVar = LoadShopItemDefaults(TmpIVar)
         ' Shop items start with Count 0.
         TmpIVar.Count = 0
@@ -267,7 +267,7 @@ Partial Public Module Items
     Public Sub MakeGrisBasIt()
         Dim j As Short
         Dim TmpArr(0) As String
-        Dim counter As Short
+        Dim Pick As Short
         Dim rndNo As Random = ItRnd
         Dim RndVal As Short
         Dim ilvl As Byte
@@ -342,9 +342,9 @@ Partial Public Module Items
             TmpMagic = "J"
         End If
 
-        counter = rndNo.Next(0, TmpArr.Length)
+        Pick = rndNo.Next(0, TmpArr.Length)
 
-        TmpIVar.ItType = TmpArr(counter)
+        TmpIVar.ItType = TmpArr(Pick)
         TmpIVar = LoadShopItemDefaults(TmpIVar)
         TmpIVar.Count = 0
         If TmpMagic = "J" Then
@@ -359,7 +359,7 @@ Partial Public Module Items
     Public Sub MakeGrisPremIt(ByVal iLvlMod As SByte)
         Dim j As Short
         Dim TmpArr(0) As String
-        Dim counter As Short
+        Dim Pick As Short
         Dim rndNo As Random = ItRnd
         Dim RndVal As Short
         Dim ilvl As Byte
@@ -434,9 +434,9 @@ Partial Public Module Items
             TmpMagic = "J"
         End If
 
-        counter = rndNo.Next(0, TmpArr.Length)
+        Pick = rndNo.Next(0, TmpArr.Length)
 
-        TmpIVar.ItType = TmpArr(counter)
+        TmpIVar.ItType = TmpArr(Pick)
         TmpIVar = LoadShopItemDefaults(TmpIVar)
         TmpIVar.Count = 0
         TmpIVar = TnDefaultMagicItem(TmpIVar)
@@ -450,7 +450,7 @@ Partial Public Module Items
     Public Sub MakePepinIt()
         Dim j As Short
         Dim TmpArr(0) As String
-        Dim counter As Short
+        Dim Pick As Short
         Dim rndNo As Random = ItRnd
         Dim RndVal As Short
         Dim ilvl As Byte
@@ -487,9 +487,9 @@ Partial Public Module Items
             Next j
         End If
 
-        counter = rndNo.Next(0, TmpArr.Length)
+        Pick = rndNo.Next(0, TmpArr.Length)
 
-        TmpIVar.ItType = TmpArr(counter)
+        TmpIVar.ItType = TmpArr(Pick)
         TmpIVar = LoadShopItemDefaults(TmpIVar)
         TmpIVar.Count = 0
         If TmpIVar.Value < 0 Then TmpIVar.Value = 1
