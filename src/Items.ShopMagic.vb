@@ -7,14 +7,14 @@ Partial Public Module Items
     ''' then affixes and price from TnGetItMagic.
     ''' </summary>
     Public Sub MakeWirtIt()
-        Dim r As Random = ItRnd
+        Dim Ran As Random = ItRnd
         Dim IClass As String = ""
         Dim i, RndVal As Short
         Dim ItVar As New ItemVar
         Dim iLvl As Byte = GetShopIlvl()
         Dim TempTypes() As String
         ' Each of the five classes A, S, W, B and J gets 200 of the 1000 rolls, a 20% chance each.
-        RndVal = r.Next(1, 1001)
+        RndVal = Ran.Next(1, 1001)
         ReDim TempTypes(0)
         If RndVal <= 200 Then
             For i = 0 To ItType.Length - 1
@@ -88,7 +88,7 @@ Partial Public Module Items
             Exit Sub
         End If
         ' Next excludes its upper bound, so every collected type can be picked.
-        i = r.Next(0, TempTypes.Length)
+        i = Ran.Next(0, TempTypes.Length)
         ItVar.ItType = TempTypes(i)
         ItVar = LoadShopItemDefaults(ItVar)
         ItVar.Count = 0
@@ -108,7 +108,7 @@ Partial Public Module Items
     ''' </summary>
     Public Function TnGetItMagic(ByVal IVar As ItemVar, ByVal iLvl As Byte, ByVal IClass As String) As ItemVar
         Dim ix, RndVal As Short
-        Dim r As Random = ItRnd
+        Dim Ran As Random = ItRnd
         Dim Title() As String
         Dim Mu As SByte
         ' Potions take no affixes and keep their name and price.
@@ -121,7 +121,7 @@ Partial Public Module Items
         ' Cleared before rolling, so a retry from the end of this function starts with an empty
         ' Affects.
         IVar.Affects = ""
-        RndVal = r.Next(1, 1001)
+        RndVal = Ran.Next(1, 1001)
         ' Of the 1000 rolls, 1 to 208 give a prefix only, 209 to 833 a suffix only and 834 to 1000
         ' both, about 21%, 62% and 17%.
         If RndVal <= 208 Then
@@ -163,7 +163,7 @@ Partial Public Module Items
             If Title.Length = 1 And Title(0) = "" Then
                 Return IVar
             End If
-            ix = r.Next(0, Title.Length)
+            ix = Ran.Next(0, Title.Length)
             IVar.ItName = Title(ix) + " " + IVar.ItType
             IVar = TnAddPrefixInfo(IVar, Title(ix))
             Mu = Prefix(FindItPrefix(Title(ix))).Multiplier
@@ -200,7 +200,7 @@ Partial Public Module Items
             If Title.Length = 1 And Title(0) = "" Then
                 Return IVar
             End If
-            ix = r.Next(0, Title.Length)
+            ix = Ran.Next(0, Title.Length)
             IVar.ItName = IVar.ItType + " of " + Title(ix)
             IVar = TnAddSuffixInfo(IVar, Title(ix))
             Mu = Suffix(FindItSuffix(Title(ix))).Multiplier
@@ -238,7 +238,7 @@ Partial Public Module Items
             If Title.Length = 1 And Title(0) = "" Then
                 Return IVar
             End If
-            ix = r.Next(0, Title.Length)
+            ix = Ran.Next(0, Title.Length)
             IVar.ItName = Title(ix) + " " + IVar.ItType
             IVar = TnAddPrefixInfo(IVar, Title(ix))
             Mu = Prefix(FindItPrefix(Title(ix))).Multiplier
@@ -272,7 +272,7 @@ Partial Public Module Items
             If Title.Length = 1 And Title(0) = "" Then
                 Return IVar
             End If
-            ix = r.Next(0, Title.Length)
+            ix = Ran.Next(0, Title.Length)
             ' ItName already holds the prefixed name here, which gives "Prefix Type of Suffix".
             IVar.ItName = IVar.ItName + " of " + Title(ix)
             IVar = TnAddSuffixInfo(IVar, Title(ix))
@@ -376,14 +376,14 @@ Partial Public Module Items
     ''' value of 0 means nothing is equipped there.
     ''' </summary>
     Public Sub RemDurability(ByVal RemType As Char)
-        Dim r As Random = ItRnd, RemForReal As Boolean = False
+        Dim Ran As Random = ItRnd, RemForReal As Boolean = False
         Select Case RemType
             Case "B" 'ToHit check remove durability
                 If DiabChar.CharVar.ItBody <> 0 And DiabChar.CharVar.ItHead <> 0 Then
                     ' Next(1, 100) yields 1 to 99. With both pieces worn, 1 to 50 wears the body
                     ' first and 51 to 75 the head first, each falling back to the other piece when
                     ' the first is already at 0. Rolls of 76 to 99 wear nothing.
-                    Select Case CByte(r.Next(1, 100))
+                    Select Case CByte(Ran.Next(1, 100))
                         Case Is <= 50
                             ' Items already at 0 are skipped, so durability never drops below 0.
                             If ItemList(DiabChar.CharVar.ItBody).CurrDurability > 0 Then
@@ -422,7 +422,7 @@ Partial Public Module Items
                     End Select
                 ElseIf DiabChar.CharVar.ItBody <> 0 Then
                     ' With only one piece worn, 75 of the 99 possible rolls wear it.
-                    Select Case CByte(r.Next(1, 100))
+                    Select Case CByte(Ran.Next(1, 100))
                         Case Is <= 75
                             If ItemList(DiabChar.CharVar.ItBody).CurrDurability > 0 Then
                                 If ItemList(DiabChar.CharVar.ItBody).CurrDurability = 999 Then Exit Sub
@@ -433,7 +433,7 @@ Partial Public Module Items
                             End If
                     End Select
                 ElseIf DiabChar.CharVar.ItHead <> 0 Then
-                    Select Case CByte(r.Next(1, 100))
+                    Select Case CByte(Ran.Next(1, 100))
                         Case Is <= 75
                             If ItemList(DiabChar.CharVar.ItHead).CurrDurability > 0 Then
                                 If ItemList(DiabChar.CharVar.ItHead).CurrDurability = 999 Then Exit Sub
@@ -446,7 +446,7 @@ Partial Public Module Items
                 End If
             Case "S" 'MissMon shield chance
                 If DiabChar.CharVar.ItHand2 <> 0 Then
-                    Select Case r.Next(1, 100)
+                    Select Case Ran.Next(1, 100)
                         ' 10 of the 99 possible rolls wear the second-hand item.
                         Case Is <= 10
                             If ItemList(DiabChar.CharVar.ItHand2).CurrDurability > 0 Then
@@ -460,7 +460,7 @@ Partial Public Module Items
                 End If
             Case "W" 'MonHit weapon chance
                 If DiabChar.CharVar.ItHand1 <> 0 Then
-                    Select Case r.Next(1, 100)
+                    Select Case Ran.Next(1, 100)
                         ' 5 of the 99 possible rolls wear the first-hand item.
                         Case Is <= 5
                             If ItemList(DiabChar.CharVar.ItHand1).CurrDurability > 0 Then
@@ -475,7 +475,7 @@ Partial Public Module Items
             Case "O" 'MonHit weapon regular chance
                 If DiabChar.CharVar.ItHand1 <> 0 Then
                     ' Next(1, 1000) yields 1 to 999, and 25 of those wear the weapon, about 2.5%.
-                    Select Case r.Next(1, 1000)
+                    Select Case Ran.Next(1, 1000)
                         Case Is <= 25
                             If ItemList(DiabChar.CharVar.ItHand1).CurrDurability > 0 Then
                                 If ItemList(DiabChar.CharVar.ItHand1).CurrDurability = 999 Then Exit Sub
