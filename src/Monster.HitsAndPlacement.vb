@@ -1,7 +1,4 @@
 Partial Public Module Monster
-#Region "Monster data"
-
-#End Region
 #Region "Hitting"
     Public Sub MonHitChar(ByVal c As Byte)
         Dim medk As Byte

@@ -1,9 +1,3 @@
-Imports System.Collections.Generic
-
-Imports DiabloWM5.PDiablo.Missile
-
-Imports DiabloWM5.PDiablo.Map
-
 Partial Public Module Monster
     ''' <summary>
     ''' Shared data for one monster type, including its animation frame lists. Mon1 and Mon2 are the
