@@ -1,18 +1,18 @@
 Partial Public Module Monster
 #Region "Hitting"
-    Public Sub MonHitChar(ByVal c As Byte)
-        Dim medk As Byte
+    Public Sub MonHitChar(ByVal MonNo As Byte)
+        Dim BlockBonus As Byte
         Dim DamMon As Short
         Dim toHit As Short
-        Dim a As Random
-        Dim chardex As Short
+        Dim rand As Random
+        Dim BlockChance As Short
         Dim monlev As SByte
 
-        a = New Random
-        If MonList(c).MonType = 1 Then
+        rand = New Random
+        If MonList(MonNo).MonType = 1 Then
             toHit = Mon1.ToHit
             monlev = Mon1.MonLevel
-        ElseIf MonList(c).MonType = 2 Then
+        ElseIf MonList(MonNo).MonType = 2 Then
             toHit = Mon2.ToHit
             monlev = Mon2.MonLevel
         Else
@@ -36,21 +36,21 @@ Partial Public Module Monster
         ElseIf GameVars.LevelNo = 16 Then
             If toHit < 30 Then toHit = 30
         End If
-        If (a.Next(1, 101) <= toHit) Then
+        If (rand.Next(1, 101) <= toHit) Then
             If CharVar.CBlockFrames > 0 And (CharAction = 2 Or CharAction = 3) Then
                 If CharVar.CharPrefix = "r" Then
-                    medk = 20
+                    BlockBonus = 20
                 ElseIf CharVar.CharPrefix = "w" Then
-                    medk = 30
+                    BlockBonus = 30
                 ElseIf CharVar.CharPrefix = "s" Then
-                    medk = 10
+                    BlockBonus = 10
                 End If
                 ' Block chance in percent is dexterity, plus 2 per level the hero is above the
-                ' monster, plus a class bonus. A prefix other than r, w or s leaves medk at 0.
+                ' monster, plus a class bonus. A prefix other than r, w or s leaves BlockBonus at 0.
                 ' Example: dexterity 25, hero level 5 against monster level 3, prefix w gives 25 +
                 ' 4 + 30 = 59 percent.
-                chardex = CharVar.CurrDex + ((CharVar.Level - monlev) * 2) + medk
-                If a.Next(1, 101) <= chardex Then
+                BlockChance = CharVar.CurrDex + ((CharVar.Level - monlev) * 2) + BlockBonus
+                If rand.Next(1, 101) <= BlockChance Then
                     CharActCounter = 0
                     CharAction = 5
                     RemDurability("S"c)
@@ -60,15 +60,15 @@ Partial Public Module Monster
                 End If
             End If
 
-            SoundPlay(CharVar.SoundPrefix + "\Hit" & a.Next(1, 3) & ".wav")
-            If MonList(c).MonType = 1 Then
+            SoundPlay(CharVar.SoundPrefix + "\Hit" & rand.Next(1, 3) & ".wav")
+            If MonList(MonNo).MonType = 1 Then
                 ' The upper bound of Random.Next is exclusive, so the +1 makes MaxDam reachable.
                 ' MinDam must not exceed MaxDam + 1.
-                DamMon = a.Next(Mon1.MinDam, Mon1.MaxDam + 1)
-            ElseIf MonList(c).MonType = 2 Then
-                DamMon = a.Next(Mon2.MinDam, Mon2.MaxDam + 1)
+                DamMon = rand.Next(Mon1.MinDam, Mon1.MaxDam + 1)
+            ElseIf MonList(MonNo).MonType = 2 Then
+                DamMon = rand.Next(Mon2.MinDam, Mon2.MaxDam + 1)
             Else
-                DamMon = a.Next(MonU.MinDam, MonU.MaxDam + 1)
+                DamMon = rand.Next(MonU.MinDam, MonU.MaxDam + 1)
             End If
             DamMon -= CharVar.LessDmgTaken
             ' Damage is only subtracted when it stays positive after reduction, so LessDmgTaken
@@ -84,10 +84,10 @@ Partial Public Module Monster
             End If
         Else
             ' Type 3 uses Mon1's swing sounds. Type 2 and every other type use Mon2's.
-            If MonList(c).MonType = 1 Or MonList(c).MonType = 3 Then
-                SoundPlay(Mon1.MonFolder + "\a" & a.Next(1, 3) & ".wav")
+            If MonList(MonNo).MonType = 1 Or MonList(MonNo).MonType = 3 Then
+                SoundPlay(Mon1.MonFolder + "\a" & rand.Next(1, 3) & ".wav")
             Else
-                SoundPlay(Mon2.MonFolder + "\a" & a.Next(1, 3) & ".wav")
+                SoundPlay(Mon2.MonFolder + "\a" & rand.Next(1, 3) & ".wav")
             End If
         End If
 
@@ -102,14 +102,14 @@ Partial Public Module Monster
         End If
     End Sub
     Public Function MonHitCharRanged(ByVal X As Byte, ByVal Y As Byte, ByVal SpellOrWeap As SByte, ByVal FiredBy As String) As Boolean
-        Dim medk As Byte
+        Dim BlockBonus As Byte
         Dim DamMon As Short
         Dim toHit As Short
-        Dim a As Random
-        Dim chardex As Short
+        Dim rand As Random
+        Dim BlockChance As Short
         Dim monlev As SByte
 
-        a = New Random
+        rand = New Random
         MonHitCharRanged = False
         ' Map coordinates are shifted by the screen origin, so the projectile only counts when it
         ' sits on the hero's screen cell. Everything else, including the death check, is skipped
@@ -142,17 +142,17 @@ Partial Public Module Monster
             toHit -= CharVar.AC
 
             If toHit < 10 Then toHit = 10
-            If (a.Next(1, 101) <= toHit) Then
+            If (rand.Next(1, 101) <= toHit) Then
                 If CharVar.CBlockFrames > 0 And (CharAction = 2 Or CharAction = 3) Then
                     If CharVar.CharPrefix = "r" Then
-                        medk = 20
+                        BlockBonus = 20
                     ElseIf CharVar.CharPrefix = "w" Then
-                        medk = 30
+                        BlockBonus = 30
                     ElseIf CharVar.CharPrefix = "s" Then
-                        medk = 10
+                        BlockBonus = 10
                     End If
-                    chardex = CharVar.CurrDex + ((CharVar.Level - monlev) * 2) + medk
-                    If a.Next(1, 101) <= chardex Then
+                    BlockChance = CharVar.CurrDex + ((CharVar.Level - monlev) * 2) + BlockBonus
+                    If rand.Next(1, 101) <= BlockChance Then
                         CharActCounter = 0
                         CharAction = 5
                         RemDurability("S"c)
@@ -162,13 +162,13 @@ Partial Public Module Monster
                     End If
                 End If
 
-                SoundPlay(CharVar.SoundPrefix + "\Hit" & a.Next(1, 3) & ".wav")
+                SoundPlay(CharVar.SoundPrefix + "\Hit" & rand.Next(1, 3) & ".wav")
                 If FiredBy = "1" Then
-                    DamMon = a.Next(Mon1.MinDam, Mon1.MaxDam + 1)
+                    DamMon = rand.Next(Mon1.MinDam, Mon1.MaxDam + 1)
                 ElseIf FiredBy = "2" Then
-                    DamMon = a.Next(Mon2.MinDam, Mon2.MaxDam + 1)
+                    DamMon = rand.Next(Mon2.MinDam, Mon2.MaxDam + 1)
                 Else
-                    DamMon = a.Next(MonU.MinDam, MonU.MaxDam + 1)
+                    DamMon = rand.Next(MonU.MinDam, MonU.MaxDam + 1)
                 End If
                 DamMon -= CharVar.LessDmgTaken
                 If DamMon > 0 Then CharVar.CurrHP -= DamMon
@@ -193,10 +193,10 @@ Partial Public Module Monster
     End Function
 #End Region
 #Region "Info"
-    Public Function RangeMonDistToChar(ByVal c As Byte) As Boolean
+    Public Function RangeMonDistToChar(ByVal MonNo As Byte) As Boolean
         Dim distfromchar As SByte
         'Is monster in range??
-        distfromchar = Math.Abs(GameVars.CharX - (MonList(c).X - GameVars.ScrLhsX)) + Math.Abs(GameVars.CharY - (MonList(c).Y - GameVars.ScrTopY))
+        distfromchar = Math.Abs(GameVars.CharX - (MonList(MonNo).X - GameVars.ScrLhsX)) + Math.Abs(GameVars.CharY - (MonList(MonNo).Y - GameVars.ScrTopY))
 
         If distfromchar > 4 Then
             RangeMonDistToChar = False
@@ -208,7 +208,7 @@ Partial Public Module Monster
         Dim writey As Short
         Dim thisMon As Mon_Generic
         Dim isuni As Boolean
-        Dim l As Short
+        Dim BoxX As Short
 
         If GetMapSquare(X, Y).HasMonster = False Then
             ' With no monster on the square, item details are shown instead, but only while the
@@ -232,9 +232,9 @@ Partial Public Module Monster
         ' The text is centred on x = 161 at 4 pixels per character, and the black box is sized
         ' from the armour class line. Example: a line of 19 characters gives 161 - 38 = 123 before
         ' scaling by ResType.
-        l = (161 - 4 * Len("Armour Class :   " & thisMon.AC) / 2) * Diablo.ResType
+        BoxX = (161 - 4 * Len("Armour Class :   " & thisMon.AC) / 2) * Diablo.ResType
         ' The box is 24 pixels high, enough for the three 8-pixel rows written below.
-        DrGr.FillRectangle(New SolidBrush(Color.Black), New Rectangle(l, 195 * Diablo.ResType, 4 * Len("Armour Class :   " & thisMon.AC) * Diablo.ResType, 24 * Diablo.ResType))
+        DrGr.FillRectangle(New SolidBrush(Color.Black), New Rectangle(BoxX, 195 * Diablo.ResType, 4 * Len("Armour Class :   " & thisMon.AC) * Diablo.ResType, 24 * Diablo.ResType))
         writey = 195
         If isuni Then
             WriteGametext(thisMon.MonName, 161 - (4 * (thisMon.MonName.Length / 2)), writey, 7, Color.Gold)
@@ -267,13 +267,13 @@ Partial Public Module Monster
     Public Sub CreateMapMonsterList(ByVal LevelNo As Byte)
         Dim numofmons As Byte
         Dim moncounter As Byte
-        Dim monarray As New List(Of CellLoc)
-        Dim a As New Random
+        Dim MonCells As New List(Of CellLoc)
+        Dim rand As New Random
         Dim tCell As New CellLoc
 
         ReDim MonList(0)
         ' The upper bound is exclusive, so a random level gets 75 to 93 monsters.
-        numofmons = a.Next(75, 94)
+        numofmons = rand.Next(75, 94)
         ' This must come before any CreateMonster below, because GetMonHP reads GameVars.LevelNo.
         GameVars.LevelNo = LevelNo
         Load_Map(False)
@@ -365,46 +365,46 @@ Partial Public Module Monster
             ' The loop only ends once enough cells are found, so the map needs at least numofmons
             ' walkable cells outside the entry square.
             Do Until moncounter >= numofmons
-                tCell.x = a.Next(0, 32)
-                tCell.y = a.Next(0, 32)
+                tCell.x = rand.Next(0, 32)
+                tCell.y = rand.Next(0, 32)
 
                 'Only allow walkable cells to have monsters on them
-                If Not monarray.Contains(tCell) AndAlso WalkCell(tCell.x, tCell.y) Then
+                If Not MonCells.Contains(tCell) AndAlso WalkCell(tCell.x, tCell.y) Then
 
                     'Filters player start cell from having monster on it
                     If Not ((tCell.x > GameVars.MapEntryX - 5) And (tCell.x < GameVars.MapEntryX + 5) And (tCell.y > GameVars.MapEntryY - 5) And (tCell.y < GameVars.MapEntryY + 5)) Then
-                        monarray.Add(tCell)
+                        MonCells.Add(tCell)
                         CreateMonster(2, tCell.x, tCell.y)
                         moncounter += 1
                     End If
                 End If
             Loop
         Else
-            If LevelNo = 32 Then numofmons = a.Next(17, 22)
+            If LevelNo = 32 Then numofmons = rand.Next(17, 22)
 
             Do Until moncounter >= numofmons
-                tCell.x = a.Next(0, 32)
-                tCell.y = a.Next(0, 32)
+                tCell.x = rand.Next(0, 32)
+                tCell.y = rand.Next(0, 32)
 
                 'Only allow walkable cells to have monsters on them
-                If Not monarray.Contains(tCell) AndAlso WalkCell(tCell.x, tCell.y) Then
+                If Not MonCells.Contains(tCell) AndAlso WalkCell(tCell.x, tCell.y) Then
 
                     'Filters player start cell from having monster on it
                     If Not ((tCell.x > GameVars.MapEntryX - 5) And (tCell.x < GameVars.MapEntryX + 5) And (tCell.y > GameVars.MapEntryY - 5) And (tCell.y < GameVars.MapEntryY + 5)) Then
-                        monarray.Add(tCell)
+                        MonCells.Add(tCell)
                         ' An upper bound of 3 gives type 1 or type 2 only.
-                        CreateMonster(a.Next(1, 3), tCell.x, tCell.y)
+                        CreateMonster(rand.Next(1, 3), tCell.x, tCell.y)
                         moncounter += 1
                     End If
                 End If
             Loop
             ' The loop ends right after a placement, so tCell still holds the last regular
             ' monster's cell. The unique monster, type 3 or 4, gets a free cell of its own.
-            Do While monarray.Contains(tCell) OrElse Not WalkCell(tCell.x, tCell.y) OrElse ((tCell.x > GameVars.MapEntryX - 5) And (tCell.x < GameVars.MapEntryX + 5) And (tCell.y > GameVars.MapEntryY - 5) And (tCell.y < GameVars.MapEntryY + 5))
-                tCell.x = a.Next(0, 32)
-                tCell.y = a.Next(0, 32)
+            Do While MonCells.Contains(tCell) OrElse Not WalkCell(tCell.x, tCell.y) OrElse ((tCell.x > GameVars.MapEntryX - 5) And (tCell.x < GameVars.MapEntryX + 5) And (tCell.y > GameVars.MapEntryY - 5) And (tCell.y < GameVars.MapEntryY + 5))
+                tCell.x = rand.Next(0, 32)
+                tCell.y = rand.Next(0, 32)
             Loop
-            If Not (LevelNo = 32) And Not (LevelNo = 15) Then CreateMonster(a.Next(3, 5), tCell.x, tCell.y)
+            If Not (LevelNo = 32) And Not (LevelNo = 15) Then CreateMonster(rand.Next(3, 5), tCell.x, tCell.y)
 
             'Specifically for maze level in "The Chamber of Boneshade"
             If LevelNo = 15 Then CreateMonster(3, tCell.x, tCell.y)
@@ -413,9 +413,9 @@ Partial Public Module Monster
         SaveMap()
         SaveMon()
     End Sub
-    Public Sub StoneMon(ByVal MonHit As Byte)
-        MonList(MonHit).MonAction = 5
-        MonList(MonHit).MonTimerTick = 0
+    Public Sub StoneMon(ByVal MonNo As Byte)
+        MonList(MonNo).MonAction = 5
+        MonList(MonNo).MonTimerTick = 0
     End Sub
     ' GetMonHP's one generator: a Random made per call takes its seed from the clock on the
     ' phone, so the level builder's monsters, made within one tick, would get equal hit points.
