@@ -600,17 +600,17 @@ Partial Public Module Monster
                 ' Values 50 to 99 are half of Next(0, 100), so a surviving mage teleports on half
                 ' the hits that land.
                 If rand.Next(0, 100) > 49 Then
-                    Dim R1, R2 As SByte
+                    Dim JumpX, JumpY As SByte
                     Dim NewScr As Mon_Screen
                     ' Offsets run from -3 to 3 on each axis.
-                    R1 = CSByte(rand.Next(-3, 4))
-                    R2 = CSByte(rand.Next(-3, 4))
+                    JumpX = CSByte(rand.Next(-3, 4))
+                    JumpY = CSByte(rand.Next(-3, 4))
                     ' Exit Function here still returns the HitMon already set, so a refused
                     ' teleport keeps the hit.
-                    If Not Map.MonCheckValid(CSByte(X + R1), CSByte(Y + R2)) Then Exit Function
-                    If Map.MapList(X + R1, Y + R2).HasMonster Then Exit Function
-                    MonList(Mo).X = CSByte(X + R1)
-                    MonList(Mo).Y = CSByte(Y + R2)
+                    If Not Map.MonCheckValid(CSByte(X + JumpX), CSByte(Y + JumpY)) Then Exit Function
+                    If Map.MapList(X + JumpX, Y + JumpY).HasMonster Then Exit Function
+                    MonList(Mo).X = CSByte(X + JumpX)
+                    MonList(Mo).Y = CSByte(Y + JumpY)
                     NewScr.MonNo = Mo
                     ' The screen entry is rebuilt so its line of sight matches the new cell.
                     NewScr.MonLos = LineOfSight(CByte(Mo))

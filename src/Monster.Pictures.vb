@@ -446,18 +446,18 @@ Partial Public Module Monster
         GC.WaitForPendingFinalizers()
 
         tmp = DiabGetImage(FullFolder & "W.png")
-        Dim SR2 As Short
+        Dim SWalkW2 As Short
         ' The Mage walk keeps every frame, ignores FrameSkip and applies no tint, so frame i sits
         ' at index i.
         If Mon2.MonFolder = "Mage" Then
-            SR2 = tmp.Width / Mon2.MWalkFrames / Diablo.ResType
+            SWalkW2 = tmp.Width / Mon2.MWalkFrames / Diablo.ResType
             For i = 0 To Mon2.MWalkFrames - 1
-                Mon2.MonWalk.Add(GetPicSection(tmp, i * (SR2 * Diablo.ResType), 0, SR2 * Diablo.ResType, tmp.Height))
+                Mon2.MonWalk.Add(GetPicSection(tmp, i * (SWalkW2 * Diablo.ResType), 0, SWalkW2 * Diablo.ResType, tmp.Height))
             Next i
         ElseIf Mon2.MWalkFrames <= 104 Then
-            SR2 = tmp.Width / Mon2.MWalkFrames / Diablo.ResType
+            SWalkW2 = tmp.Width / Mon2.MWalkFrames / Diablo.ResType
             For i = 0 To Mon2.MWalkFrames - 1 Step Diablo.FrameSkip
-                Mon2.MonWalk.Add(GetPicSection(tmp, i * (SR2 * Diablo.ResType), 0, SR2 * Diablo.ResType, tmp.Height))
+                Mon2.MonWalk.Add(GetPicSection(tmp, i * (SWalkW2 * Diablo.ResType), 0, SWalkW2 * Diablo.ResType, tmp.Height))
                 ' Mon2's tints depend on the level number; only Leoric's is keyed on the monster.
                 ' As with Mon1, the Ifs are separate, so the Leoric tint is applied after any
                 ' level tint.
@@ -481,9 +481,9 @@ Partial Public Module Monster
                 End If
             Next i
         Else
-            SR2 = tmp.Width / 104 / Diablo.ResType
+            SWalkW2 = tmp.Width / 104 / Diablo.ResType
             For i = 0 To 103 Step Diablo.FrameSkip
-                Mon2.MonWalk.Add(GetPicSection(tmp, i * (SR2 * Diablo.ResType), 0, SR2 * Diablo.ResType, tmp.Height))
+                Mon2.MonWalk.Add(GetPicSection(tmp, i * (SWalkW2 * Diablo.ResType), 0, SWalkW2 * Diablo.ResType, tmp.Height))
                 If GameVars.LevelNo = 4 Then
                     Mon2.MonWalk(i / Diablo.FrameSkip) = RedToBlue(CType(Mon2.MonWalk(i / Diablo.FrameSkip), Bitmap))
                 End If
@@ -507,7 +507,7 @@ Partial Public Module Monster
             tmp = Nothing
             tmp = DiabGetImage(FullFolder & "W2.png")
             For i = 104 To Mon2.MWalkFrames - 1 Step Diablo.FrameSkip
-                Mon2.MonWalk.Add(GetPicSection(tmp, ((i - 104) * (SR2 * Diablo.ResType)), 0, SR2 * Diablo.ResType, tmp.Height))
+                Mon2.MonWalk.Add(GetPicSection(tmp, ((i - 104) * (SWalkW2 * Diablo.ResType)), 0, SWalkW2 * Diablo.ResType, tmp.Height))
                 If GameVars.LevelNo = 4 Then
                     Mon2.MonWalk(i / Diablo.FrameSkip) = RedToBlue(CType(Mon2.MonWalk(i / Diablo.FrameSkip), Bitmap))
                 End If
@@ -541,7 +541,7 @@ fixit:
         CurFrame = Mon2.MWalkFrames - 1
         ' Past 104 frames tmp holds W2.png, whose frames are counted from 104.
         If Mon2.MWalkFrames > 104 Then CurFrame -= 104
-        Mon2.MonWalk.Add(GetPicSection(tmp, (CurFrame * (SR2 * Diablo.ResType)), 0, SR2 * Diablo.ResType, tmp.Height))
+        Mon2.MonWalk.Add(GetPicSection(tmp, (CurFrame * (SWalkW2 * Diablo.ResType)), 0, SWalkW2 * Diablo.ResType, tmp.Height))
         If GameVars.LevelNo = 4 Then
             Mon2.MonWalk(Mon2.MonWalk.Count - 1) = RedToBlue(CType(Mon2.MonWalk(Mon2.MonWalk.Count - 1), Bitmap))
         End If

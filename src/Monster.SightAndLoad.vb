@@ -6,13 +6,13 @@ Imports System.IO
 Partial Public Module Monster
 
     Public Function LineOfSight(ByVal MonNo As Byte) As Boolean 'Calculates whether monster has a line of sight to character
-        Dim TermXm As Short
-        Dim TermYm As Short
+        Dim PointX As Short
+        Dim PointY As Short
         Dim ScrX As Short
         Dim ScrY As Short
         Dim ScrMonX As Short
         Dim ScrMonY As Short
-        Dim Destination As Byte
+        Dim StepCount As Byte
         Dim CellLoc As CellLoc
         Dim StepX As Short
         Dim StepY As Short
@@ -96,34 +96,34 @@ Partial Public Module Monster
                     ' The step count is the longer screen axis divided by ResType * 10, and the
                     ' assignment rounds it. For example, StepX = 100 with ResType 2 gives 5 steps.
                     ' The result must fit in a Byte.
-                    Destination = Math.Abs(StepX / (Diablo.ResType * 10))
+                    StepCount = Math.Abs(StepX / (Diablo.ResType * 10))
                 Else
-                    Destination = Math.Abs(StepY / (Diablo.ResType * 10))
+                    StepCount = Math.Abs(StepY / (Diablo.ResType * 10))
                 End If
 
                 ' Points that round to no steps apart are treated as having no line of sight.
-                If Destination = 0 Then Return False
+                If StepCount = 0 Then Return False
 
                 ' Each step is rounded to whole pixels, so the last sample can drift slightly from
                 ' the character's point.
-                StepX = StepX / Destination
-                StepY = StepY / Destination
+                StepX = StepX / StepCount
+                StepY = StepY / StepCount
 
                 'Start at monster location, and go 1 cell at a time until character location is reached
 
-                TermXm = ScrMonX + StepX
-                TermYm = ScrMonY + StepY
+                PointX = ScrMonX + StepX
+                PointY = ScrMonY + StepY
 
-                ' Only the Destination - 1 points strictly between monster and character are
+                ' Only the StepCount - 1 points strictly between monster and character are
                 ' tested, never either end point.
-                For i = 1 To Destination - 1
+                For i = 1 To StepCount - 1
                     ' ClickCell returns a screen-relative cell, so the scroll offsets are added
                     ' back before reading the map.
-                    CellLoc = ClickCell(TermXm, TermYm)
+                    CellLoc = ClickCell(PointX, PointY)
                     If GetMapSquare(CellLoc.x + GameVars.ScrLhsX, CellLoc.y + GameVars.ScrTopY).CellBg = 2 Or GetMapSquare(CellLoc.x + GameVars.ScrLhsX, CellLoc.y + GameVars.ScrTopY).CellBg = 5 Then Return False 'No line of sight
 
-                    TermXm = TermXm + StepX
-                    TermYm = TermYm + StepY
+                    PointX = PointX + StepX
+                    PointY = PointY + StepY
 
                 Next
                 Return True
