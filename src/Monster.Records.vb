@@ -53,9 +53,9 @@ Partial Public Module Monster
         Dim ImContainer As Image
 
         Dim N As Byte
-        Dim T As String
+        Dim FullFolder As String
 
-        T = "Monsters" & "\" & Mon1.MonFolder & "\"
+        FullFolder = "Monsters" & "\" & Mon1.MonFolder & "\"
 
         ' Only Mon1.MonAttack is tested because the Else branch always creates all eight lists
         ' together. Clearing lets a reload reuse the existing lists.
@@ -88,7 +88,7 @@ Partial Public Module Monster
         GC.WaitForPendingFinalizers()
 
         'Load walk motion
-        ImContainer = DiabGetImage(T & "W.png")
+        ImContainer = DiabGetImage(FullFolder & "W.png")
 
         ' Frames sit side by side in one strip, each 48 * ResType pixels wide. With ResType 2 and
         ' FrameSkip 2, an 8-frame strip yields frames 0, 2, 4 and 6, cut at x = 0, 192, 384 and
@@ -108,7 +108,7 @@ Partial Public Module Monster
         Diablo.ShowProgBar(10)
 
         'Load attack motion
-        ImContainer = DiabGetImage(T & "A.png")
+        ImContainer = DiabGetImage(FullFolder & "A.png")
         For N = 0 To Mon1.MAttFrames - 1 Step Diablo.FrameSkip
             Mon1.MonAttack.Add(GetPicSection(ImContainer, N * (48 * Diablo.ResType), 0, 48 * Diablo.ResType, ImContainer.Height))
         Next
@@ -121,7 +121,7 @@ Partial Public Module Monster
         Diablo.ShowProgBar(14)
 
         'Load death motion
-        ImContainer = DiabGetImage(T & "D.png")
+        ImContainer = DiabGetImage(FullFolder & "D.png")
         For N = 0 To Mon1.MDeathFrames - 1 Step Diablo.FrameSkip
             Mon1.MonDeath.Add(GetPicSection(ImContainer, N * (48 * Diablo.ResType), 0, 48 * Diablo.ResType, ImContainer.Height))
         Next
@@ -129,13 +129,13 @@ Partial Public Module Monster
         ImContainer = Nothing
         Diablo.ShowProgBar(20)
 
-        T = "Monsters" & "\" & Mon2.MonFolder & "\"
+        FullFolder = "Monsters" & "\" & Mon2.MonFolder & "\"
 
         GC.Collect()
         GC.WaitForPendingFinalizers()
 
         'Load walk motion
-        ImContainer = DiabGetImage(T & "W.png")
+        ImContainer = DiabGetImage(FullFolder & "W.png")
         For N = 0 To Mon2.MWalkFrames - 1 Step Diablo.FrameSkip
             Mon2.MonWalk.Add(GetPicSection(ImContainer, N * (48 * Diablo.ResType), 0, 48 * Diablo.ResType, ImContainer.Height))
         Next
@@ -148,7 +148,7 @@ Partial Public Module Monster
         Diablo.ShowProgBar(23)
 
         'Load attack motion
-        ImContainer = DiabGetImage(T & "A.png")
+        ImContainer = DiabGetImage(FullFolder & "A.png")
         For N = 0 To Mon2.MAttFrames - 1 Step Diablo.FrameSkip
             Mon2.MonAttack.Add(GetPicSection(ImContainer, N * (48 * Diablo.ResType), 0, 48 * Diablo.ResType, ImContainer.Height))
         Next
@@ -161,7 +161,7 @@ Partial Public Module Monster
         Diablo.ShowProgBar(26)
 
         'Load death motion
-        ImContainer = DiabGetImage(T & "D.png")
+        ImContainer = DiabGetImage(FullFolder & "D.png")
         For N = 0 To Mon2.MDeathFrames - 1 Step Diablo.FrameSkip
             Mon2.MonDeath.Add(GetPicSection(ImContainer, N * (48 * Diablo.ResType), 0, 48 * Diablo.ResType, ImContainer.Height))
         Next
@@ -174,7 +174,7 @@ Partial Public Module Monster
 
     Public Sub SaveMon()
         Dim N As Byte
-        Dim MList As Byte = 0
+        Dim LiveCount As Byte = 0
         Dim Sw As IO.StreamWriter
         Dim Str As String
 
@@ -205,14 +205,14 @@ Partial Public Module Monster
             Sw = New IO.StreamWriter(Diablo.MainLoc & "Mon" & Map.GetMapNo & ".dia", False)
         End If
 
-        ' N and MList are Byte, so MonList must hold at most 255 entries or the counter overflows.
+        ' N and LiveCount are Byte, so MonList must hold at most 255 entries or the counter overflows.
         For N = 0 To MonList.Length - 1 Step 1
-            If MonList(N).MonDead = False Then MList += 1
+            If MonList(N).MonDead = False Then LiveCount += 1
         Next
 
         ' The header is the living count and must equal the number of lines written below. Both
         ' loops skip dead monsters.
-        Sw.WriteLine(MList)
+        Sw.WriteLine(LiveCount)
         For N = 0 To MonList.Length - 1 Step 1
             With MonList(N)
                 If .MonDead = False Then

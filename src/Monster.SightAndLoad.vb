@@ -211,7 +211,7 @@ Partial Public Module Monster
             MonList(2).MonType = 2
             MonList(2).X = 11
             MonList(2).Y = 23
-            MonList(2).MonAction = &H4
+            MonList(2).MonAction = 4
             MonList(2).MonActCounter = 0
 
             MonList(3).CurrHP = 1
@@ -258,7 +258,7 @@ Partial Public Module Monster
                 MonList(8).MonType = 1
                 MonList(8).X = 27
                 MonList(8).Y = 6
-                MonList(8).MonAction = &H4
+                MonList(8).MonAction = 4
                 MonList(8).MonActCounter = 0
             End If
 
