@@ -106,7 +106,7 @@ Partial Public Module Monster
                                 End If
                                 UpdateRedrawBounds(X1, Y1, CShort(Mon1.MonAttack(Picture).Width), CShort(Mon1.MonAttack(Picture).Height))
                             End If
-                        ElseIf MonList(MonNum).MonAction = 6 Then
+                        ElseIf MonList(MonNum).MonAction = GameConsts.MonHitTaken Then
 
                             Y1 = CShort(Y1 - (Mon1.MonHit(Picture).Height - Diablo.hei))
                             If (Y1 + Mon1.MonHit(Picture).Height) > MainTop.Height Then
@@ -124,7 +124,7 @@ Partial Public Module Monster
                                 End If
                                 UpdateRedrawBounds(X1, Y1, CShort(Mon1.MonHit(Picture).Width), CShort(Mon1.MonHit(Picture).Height))
                             End If
-                        ElseIf MonList(MonNum).MonAction = 4 Then
+                        ElseIf MonList(MonNum).MonAction = GameConsts.MonDeath Then
 
                             Y1 = CShort(Y1 - (Mon1.MonDeath(Picture).Height - Diablo.hei))
 
@@ -210,7 +210,7 @@ Partial Public Module Monster
                                 End If
                                 UpdateRedrawBounds(X1, Y1, CShort(Mon2.MonAttack(Picture).Width), CShort(Mon2.MonAttack(Picture).Height))
                             End If
-                        ElseIf MonList(MonNum).MonAction = 6 Then
+                        ElseIf MonList(MonNum).MonAction = GameConsts.MonHitTaken Then
 
                             Y1 = CShort(Y1 - (Mon2.MonHit(Picture).Height - Diablo.hei))
                             If (Y1 + Mon2.MonHit(Picture).Height) > MainTop.Height Then
@@ -228,7 +228,7 @@ Partial Public Module Monster
                                 End If
                                 UpdateRedrawBounds(X1, Y1, CShort(Mon2.MonHit(Picture).Width), CShort(Mon2.MonHit(Picture).Height))
                             End If
-                        ElseIf MonList(MonNum).MonAction = 4 Then
+                        ElseIf MonList(MonNum).MonAction = GameConsts.MonDeath Then
 
                             ' An index past the last large death frame falls back to frame 0.
                             If Picture >= Mon2.MonDeath.Count Then Picture = 0

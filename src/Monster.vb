@@ -207,8 +207,8 @@ Partial Public Module Monster
                         MonScrList(B1) = MonScrItem
                     End If
                 End If
-            ElseIf MonList(B2).MonAction = 6 Then
-                '## 6 - monster in range of ranged attack ###
+            ElseIf MonList(B2).MonAction = GameConsts.MonHitTaken Then
+                '## 6 = Hit taken ###
                 If MonList(B2).MonActCounter >= MHitFr / 2 / My.Forms.Diablo.FrameSkip Then
                     MonList(B2).MonActCounter = 0
 
@@ -226,7 +226,7 @@ Partial Public Module Monster
                         MonList(B2).MonAction = 2                           'No longer in attacking range, go back to walking
                     End If
                 End If
-            ElseIf MonList(B2).MonAction = 4 Then
+            ElseIf MonList(B2).MonAction = GameConsts.MonDeath Then
                 '## 4 = Dying ## 4
                 Dim MonMaxCount As Integer, MonLevel As Byte
 
