@@ -213,7 +213,7 @@ Partial Public Module Monster
         If GetMapSquare(X, Y).HasMonster = False Then
             ' With no monster on the square, item details are shown instead, but only while the
             ' game timer is running.
-            If GetMapSquare(X, Y).Treasure <> 0 And CBool(MainTimer.Enabled) = True Then WriteItemInfo(GetMapSquare(X, Y).Treasure)
+            If GetMapSquare(X, Y).Treasure <> 0 And MainTimer.Enabled = True Then WriteItemInfo(GetMapSquare(X, Y).Treasure)
             Exit Sub
         End If
 

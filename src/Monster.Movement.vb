@@ -134,19 +134,19 @@ Partial Public Module Monster
 
         Dim dX, dY As SByte
         If Monster.X > Monster.DestX Then
-            dX = CSByte(-1)
+            dX = -1
         ElseIf Monster.X < Monster.DestX Then
-            dX = CSByte(1)
+            dX = 1
         Else
-            dX = CSByte(0)
+            dX = 0
         End If
 
         If Monster.Y > Monster.DestY Then
-            dY = CSByte(-1)
+            dY = -1
         ElseIf Monster.Y < Monster.DestY Then
-            dY = CSByte(1)
+            dY = 1
         Else
-            dY = CSByte(0)
+            dY = 0
         End If
         ' When the direct cell is blocked, diagonals try their two straight neighbours first, then
         ' other diagonals. Straight moves try only the two diagonals beside them. The first
