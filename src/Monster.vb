@@ -47,15 +47,15 @@ Partial Public Module Monster
             Return
         End If
 
-        Dim B1 As Byte, B2 As SByte
+        Dim I As Byte, MonNo As SByte
 
-        For B1 = 0 To MonScrList.Count - 1
-            B2 = MonScrList(B1).MonNo
+        For I = 0 To MonScrList.Count - 1
+            MonNo = MonScrList(I).MonNo
 
-            If B2 = -1 Then Exit For
+            If MonNo = -1 Then Exit For
 
-            If MonList(B2).MonDead = False Then
-                MapList(MonList(B2).X, MonList(B2).Y).HasMonster = True
+            If MonList(MonNo).MonDead = False Then
+                MapList(MonList(MonNo).X, MonList(MonNo).Y).HasMonster = True
             End If
         Next
     End Sub
@@ -102,29 +102,29 @@ Partial Public Module Monster
             Exit Function
         End If
 
-        Dim B1 As Byte, B2 As SByte
+        Dim I As Byte, MonNo As SByte
         Dim MonScrItem As Mon_Screen
 
         Dim MAttFr, MHitFr As Byte                              'Variables to store data from monster type of monster being updated
         Dim RangTy As Byte
         Dim MWalkFr As Byte
 
-        For B1 = 0 To MonScrList.Count - 1
+        For I = 0 To MonScrList.Count - 1
             ' The For bound is fixed when the loop starts, so this stops the pass if
             ' MonScrList shrank during it.
-            If B1 > MonScrList.Count - 1 Then Exit For
-            B2 = MonScrList(B1).MonNo
+            If I > MonScrList.Count - 1 Then Exit For
+            MonNo = MonScrList(I).MonNo
 
             ' A MonNo of -1 marks the end of the used entries in MonScrList. The result stays as
             ' the monsters before it left it.
-            If B2 = -1 Then                                     'Exit loop if end of list
+            If MonNo = -1 Then                                     'Exit loop if end of list
                 Exit For
             End If
 
-            If MonList(B2).MonDead = True Then Continue For
+            If MonList(MonNo).MonDead = True Then Continue For
 
             'First, work out which monster type the monster being updated is
-            If MonList(B2).MonType = 1 Or MonList(B2).MonType = 3 Then  'Either a normal type 1, or an OOS type 3
+            If MonList(MonNo).MonType = 1 Or MonList(MonNo).MonType = 3 Then  'Either a normal type 1, or an OOS type 3
                 MAttFr = Mon1.MAttFrames
                 MWalkFr = Mon1.MWalkFrames
                 MHitFr = Mon1.MHitFrames
@@ -144,98 +144,98 @@ Partial Public Module Monster
 
             End If
 
-            MonList(B2).MonActCounter += 1 'Increment monster counter
+            MonList(MonNo).MonActCounter += 1 'Increment monster counter
 
-            If MonList(B2).MonAction = 3 Then
+            If MonList(MonNo).MonAction = 3 Then
                 '### 3 = Attacking ### 3
-                If MonList(B2).MonActCounter >= (MAttFr / 8) / My.Forms.Diablo.FrameSkip Then     'Reached end of attack animation
-                    MonList(B2).MonActCounter = 0                           'Set to start of animation
+                If MonList(MonNo).MonActCounter >= (MAttFr / 8) / My.Forms.Diablo.FrameSkip Then     'Reached end of attack animation
+                    MonList(MonNo).MonActCounter = 0                           'Set to start of animation
 
-                    If IsAdjacent(MonList(B2).X, MonList(B2).Y, GameVars.ScrLhsX + GameVars.CharX, GameVars.ScrTopY + GameVars.CharY) = False And _
-                        (((MonList(B2).MonType = 1 Or MonList(B2).MonType = 3) And Mon1.RangedType = 0) Or _
-                        ((MonList(B2).MonType = 2 Or MonList(B2).MonType = 4) And Mon2.RangedType = 0)) Then
-                        MonList(B2).MonAction = 2                           'Switch back to walking type if meele and distance from character is great enough
-                    ElseIf ((MonList(B2).MonType = 1 Or MonList(B2).MonType = 3) And Mon1.RangedType > 0) Or _
-                        ((MonList(B2).MonType = 2 Or MonList(B2).MonType = 4) And Mon2.RangedType > 0) Then
-                        If RangeMonDistToChar(B2) = False Or MonScrList(B1).MonLos = False Then
-                            MonList(B2).MonAction = 2
+                    If IsAdjacent(MonList(MonNo).X, MonList(MonNo).Y, GameVars.ScrLhsX + GameVars.CharX, GameVars.ScrTopY + GameVars.CharY) = False And _
+                        (((MonList(MonNo).MonType = 1 Or MonList(MonNo).MonType = 3) And Mon1.RangedType = 0) Or _
+                        ((MonList(MonNo).MonType = 2 Or MonList(MonNo).MonType = 4) And Mon2.RangedType = 0)) Then
+                        MonList(MonNo).MonAction = 2                           'Switch back to walking type if meele and distance from character is great enough
+                    ElseIf ((MonList(MonNo).MonType = 1 Or MonList(MonNo).MonType = 3) And Mon1.RangedType > 0) Or _
+                        ((MonList(MonNo).MonType = 2 Or MonList(MonNo).MonType = 4) And Mon2.RangedType > 0) Then
+                        If RangeMonDistToChar(MonNo) = False Or MonScrList(I).MonLos = False Then
+                            MonList(MonNo).MonAction = 2
                         End If
                     End If
-                ElseIf MonList(B2).MonActCounter = CInt((MAttFr / 8) / 3 * 2 / My.Forms.Diablo.FrameSkip) Then    'If 2/3rds of a cycle, attack character
-                    If ((MonList(B2).MonType = 1 Or MonList(B2).MonType = 3) And Mon1.RangedType > 0) Or _
-                        ((MonList(B2).MonType = 2 Or MonList(B2).MonType = 4) And Mon2.RangedType > 0) Then
+                ElseIf MonList(MonNo).MonActCounter = CInt((MAttFr / 8) / 3 * 2 / My.Forms.Diablo.FrameSkip) Then    'If 2/3rds of a cycle, attack character
+                    If ((MonList(MonNo).MonType = 1 Or MonList(MonNo).MonType = 3) And Mon1.RangedType > 0) Or _
+                        ((MonList(MonNo).MonType = 2 Or MonList(MonNo).MonType = 4) And Mon2.RangedType > 0) Then
 
                         '## Type is a ranged type! Call fireranged sub to fire projectile ###
                         Dim tx As Short = ((GameVars.CharY + GameVars.CharX) - 1) * (My.Forms.Diablo.wid / 2)
                         Dim ty As Short = ((GameVars.CharY - GameVars.CharX) - 1) * (My.Forms.Diablo.hei / 2)
-                        FireRanged(MonList(B2).MonType, RangTy, MonList(B2).X - GameVars.ScrLhsX, MonList(B2).Y - GameVars.ScrTopY, tx, ty)
+                        FireRanged(MonList(MonNo).MonType, RangTy, MonList(MonNo).X - GameVars.ScrLhsX, MonList(MonNo).Y - GameVars.ScrTopY, tx, ty)
                     Else
                         '###Type is meele, do normal attack###
-                        MonHitChar(B2)
+                        MonHitChar(MonNo)
                     End If
                 End If
-            ElseIf MonList(B2).MonAction = 2 Then
+            ElseIf MonList(MonNo).MonAction = 2 Then
                 '### 2 = Moving ### 2
-                If MonList(B2).MonActCounter >= (MWalkFr / 8) / My.Forms.Diablo.FrameSkip Then    'Reached end of walk animation
-                    MonList(B2).MonActCounter = 0                           'Set to start of animation
+                If MonList(MonNo).MonActCounter >= (MWalkFr / 8) / My.Forms.Diablo.FrameSkip Then    'Reached end of walk animation
+                    MonList(MonNo).MonActCounter = 0                           'Set to start of animation
 
                     ' GetMonMoveDir and ChangeMonCell return an updated monster, so the result
                     ' must be written back into MonList.
-                    MonList(B2) = GetMonMoveDir(MonList(B2))                'Get new direction
+                    MonList(MonNo) = GetMonMoveDir(MonList(MonNo))                'Get new direction
                     ' Applies to ranged monsters as well as melee ones.
-                    If IsAdjacent(MonList(B2).X, MonList(B2).Y, GameVars.ScrLhsX + GameVars.CharX, GameVars.ScrTopY + GameVars.CharY) = True Then
-                        MonList(B2).MonAction = 3                           'Stop moving and attack when close, meele only
-                    ElseIf ((MonList(B2).MonType = 1 Or MonList(B2).MonType = 3) And Mon1.RangedType > 0) Or _
-                        ((MonList(B2).MonType = 2 Or MonList(B2).MonType = 4) And Mon2.RangedType > 0) Then   'For ranged, attack when in range
+                    If IsAdjacent(MonList(MonNo).X, MonList(MonNo).Y, GameVars.ScrLhsX + GameVars.CharX, GameVars.ScrTopY + GameVars.CharY) = True Then
+                        MonList(MonNo).MonAction = 3                           'Stop moving and attack when close, meele only
+                    ElseIf ((MonList(MonNo).MonType = 1 Or MonList(MonNo).MonType = 3) And Mon1.RangedType > 0) Or _
+                        ((MonList(MonNo).MonType = 2 Or MonList(MonNo).MonType = 4) And Mon2.RangedType > 0) Then   'For ranged, attack when in range
                         ' Ranged monsters need both range and line of sight before they
                         ' attack.
-                        If RangeMonDistToChar(B2) = True And MonScrList(B1).MonLos = True Then
-                            MonList(B2).MonAction = 3
+                        If RangeMonDistToChar(MonNo) = True And MonScrList(I).MonLos = True Then
+                            MonList(MonNo).MonAction = 3
                         End If
                     End If
-                ElseIf MonList(B2).MonActCounter = CInt((MWalkFr / 8) / 2 / My.Forms.Diablo.FrameSkip + 0.1) Then 'Half way, change position
-                    If IsAdjacent(MonList(B2).X, MonList(B2).Y, GameVars.ScrLhsX + GameVars.CharX, GameVars.ScrTopY + GameVars.CharY) = True Then
-                        MonList(B2).MonAction = 3                           'Stop moving and attack when close, meele only
+                ElseIf MonList(MonNo).MonActCounter = CInt((MWalkFr / 8) / 2 / My.Forms.Diablo.FrameSkip + 0.1) Then 'Half way, change position
+                    If IsAdjacent(MonList(MonNo).X, MonList(MonNo).Y, GameVars.ScrLhsX + GameVars.CharX, GameVars.ScrTopY + GameVars.CharY) = True Then
+                        MonList(MonNo).MonAction = 3                           'Stop moving and attack when close, meele only
                     Else
-                        MonList(B2) = ChangeMonCell(MonList(B2))                    'Change position
+                        MonList(MonNo) = ChangeMonCell(MonList(MonNo))                    'Change position
                         ' MonLos is recomputed only after a cell change, and the whole entry
                         ' is written back to MonScrList.
                         With MonScrItem
-                            .MonNo = B2
-                            .MonLos = LineOfSight(B2)
+                            .MonNo = MonNo
+                            .MonLos = LineOfSight(MonNo)
                         End With
-                        MonScrList(B1) = MonScrItem
+                        MonScrList(I) = MonScrItem
                     End If
                 End If
-            ElseIf MonList(B2).MonAction = GameConsts.MonHitTaken Then
+            ElseIf MonList(MonNo).MonAction = GameConsts.MonHitTaken Then
                 '## 6 = Hit taken ###
-                If MonList(B2).MonActCounter >= MHitFr / 2 / My.Forms.Diablo.FrameSkip Then
-                    MonList(B2).MonActCounter = 0
+                If MonList(MonNo).MonActCounter >= MHitFr / 2 / My.Forms.Diablo.FrameSkip Then
+                    MonList(MonNo).MonActCounter = 0
 
-                    MonList(B2) = GetMonMoveDir(MonList(B2))                'Get new direction
-                    If IsAdjacent(MonList(B2).X, MonList(B2).Y, GameVars.ScrLhsX + GameVars.CharX, GameVars.ScrTopY + GameVars.CharY) = True Then
-                        MonList(B2).MonAction = 3                           'Attack character
-                    ElseIf ((MonList(B2).MonType = 1 Or MonList(B2).MonType = 3) And Mon1.RangedType > 0) Or _
-                        ((MonList(B2).MonType = 2 Or MonList(B2).MonType = 4) And Mon2.RangedType > 0) Then   'For ranged, attack when in range
+                    MonList(MonNo) = GetMonMoveDir(MonList(MonNo))                'Get new direction
+                    If IsAdjacent(MonList(MonNo).X, MonList(MonNo).Y, GameVars.ScrLhsX + GameVars.CharX, GameVars.ScrTopY + GameVars.CharY) = True Then
+                        MonList(MonNo).MonAction = 3                           'Attack character
+                    ElseIf ((MonList(MonNo).MonType = 1 Or MonList(MonNo).MonType = 3) And Mon1.RangedType > 0) Or _
+                        ((MonList(MonNo).MonType = 2 Or MonList(MonNo).MonType = 4) And Mon2.RangedType > 0) Then   'For ranged, attack when in range
                         ' Unlike walking, line of sight is not checked here. A ranged monster
                         ' out of range keeps action 6 and repeats this wait.
-                        If RangeMonDistToChar(B2) = True Then
-                            MonList(B2).MonAction = 3
+                        If RangeMonDistToChar(MonNo) = True Then
+                            MonList(MonNo).MonAction = 3
                         End If
                     Else
-                        MonList(B2).MonAction = 2                           'No longer in attacking range, go back to walking
+                        MonList(MonNo).MonAction = 2                           'No longer in attacking range, go back to walking
                     End If
                 End If
-            ElseIf MonList(B2).MonAction = GameConsts.MonDeath Then
+            ElseIf MonList(MonNo).MonAction = GameConsts.MonDeath Then
                 '## 4 = Dying ## 4
                 Dim MonMaxCount As Integer, MonLevel As Byte
 
                 ' Types 3 and 4 take death frames and level from MonU. The death length has no
                 ' division by 8, unlike the other animations.
-                If MonList(B2).MonType = 1 Then
+                If MonList(MonNo).MonType = 1 Then
                     MonMaxCount = Mon1.MDeathFrames / My.Forms.Diablo.FrameSkip
                     MonLevel = Mon1.MonLevel
-                ElseIf MonList(B2).MonType = 2 Then
+                ElseIf MonList(MonNo).MonType = 2 Then
                     MonMaxCount = Mon2.MDeathFrames / My.Forms.Diablo.FrameSkip
                     MonLevel = Mon2.MonLevel
                 Else
@@ -243,27 +243,27 @@ Partial Public Module Monster
                     MonLevel = MonU.MonLevel
                 End If
 
-                If MonList(B2).MonActCounter >= MonMaxCount Then       'Stop rendering
+                If MonList(MonNo).MonActCounter >= MonMaxCount Then       'Stop rendering
                     ' MonDead is set before the all-dead scans below, so those scans count
                     ' this monster as dead.
-                    MonList(B2).MonDead = True
+                    MonList(MonNo).MonDead = True
 
-                    MapList(MonList(B2).X, MonList(B2).Y).HasMonster = False    'Monster is dead, set MaplistItem to false
+                    MapList(MonList(MonNo).X, MonList(MonNo).Y).HasMonster = False    'Monster is dead, set MaplistItem to false
 
                     ' Type 3 stores 3, type 4 stores 2, and types 1 and 2 store their own
                     ' type. A value of 3 also marks a cell with mixed corpses.
-                    If MapList(MonList(B2).X, MonList(B2).Y).HasCorpse = 0 Then
+                    If MapList(MonList(MonNo).X, MonList(MonNo).Y).HasCorpse = 0 Then
                         'No corpse there, set item
-                        If MonList(B2).MonType = 3 Then
-                            MapList(MonList(B2).X, MonList(B2).Y).HasCorpse = 3
-                        ElseIf MonList(B2).MonType = 4 Then
-                            MapList(MonList(B2).X, MonList(B2).Y).HasCorpse = 2
+                        If MonList(MonNo).MonType = 3 Then
+                            MapList(MonList(MonNo).X, MonList(MonNo).Y).HasCorpse = 3
+                        ElseIf MonList(MonNo).MonType = 4 Then
+                            MapList(MonList(MonNo).X, MonList(MonNo).Y).HasCorpse = 2
                         Else
-                            MapList(MonList(B2).X, MonList(B2).Y).HasCorpse = MonList(B2).MonType 'This is a normal type
+                            MapList(MonList(MonNo).X, MonList(MonNo).Y).HasCorpse = MonList(MonNo).MonType 'This is a normal type
                         End If
-                    ElseIf MapList(MonList(B2).X, MonList(B2).Y).HasCorpse <> If(MonList(B2).MonType = 4, 2, MonList(B2).MonType) Then
+                    ElseIf MapList(MonList(MonNo).X, MonList(MonNo).Y).HasCorpse <> If(MonList(MonNo).MonType = 4, 2, MonList(MonNo).MonType) Then
                         'A different type of corpse is already there, set to multiple
-                        MapList(MonList(B2).X, MonList(B2).Y).HasCorpse = 3
+                        MapList(MonList(MonNo).X, MonList(MonNo).Y).HasCorpse = 3
                     End If
 
                     Dim ItNo As Short
@@ -276,16 +276,16 @@ Partial Public Module Monster
                         ItemList(ItNo).MagNo = DefaultMagicItem(ItNo)
                         GetItUnique(ItNo, 1, "The Butcher's Cleaver")
                         ItemList(ItNo).Identified = False
-                        AddTreasure(MonList(B2).X, MonList(B2).Y, ItNo)
+                        AddTreasure(MonList(MonNo).X, MonList(MonNo).Y, ItNo)
 
                         ' The two extra drops go one cell either side of the body.
-                        AddTreasure(CByte(MonList(B2).X + 1), MonList(B2).Y, GenerateMonItem(4, False))     'Add the oil to around butcher
-                        AddTreasure(CByte(MonList(B2).X - 1), MonList(B2).Y, GenerateMonItem(4, False))
+                        AddTreasure(CByte(MonList(MonNo).X + 1), MonList(MonNo).Y, GenerateMonItem(4, False))     'Add the oil to around butcher
+                        AddTreasure(CByte(MonList(MonNo).X - 1), MonList(MonNo).Y, GenerateMonItem(4, False))
 
                         GameVars.ButcherQuest = 10
                         SoundPlay(CharVar.SoundPrefix & "\ButcherDead.wav")
                     ElseIf GameVars.LevelNo = 31 Then
-                        If MonList(B2).MonType = 2 Then
+                        If MonList(MonNo).MonType = 2 Then
                             'Killed leoric, create Undead crown and magic book
                             ItNo = ItemList.Length
                             ReDim Preserve ItemList(ItNo)
@@ -294,10 +294,10 @@ Partial Public Module Monster
                             GetItUnique(ItNo, 1, "The Undead Crown")
                             ItemList(ItNo).Identified = False
 
-                            AddTreasure(MonList(B2).X, MonList(B2).Y, ItNo)
+                            AddTreasure(MonList(MonNo).X, MonList(MonNo).Y, ItNo)
 
-                            AddTreasure(CByte(MonList(B2).X + 1), MonList(B2).Y, GenerateMonItem(9, False))
-                            AddTreasure(CByte(MonList(B2).X - 1), MonList(B2).Y, GenerateMonItem(9, False))
+                            AddTreasure(CByte(MonList(MonNo).X + 1), MonList(MonNo).Y, GenerateMonItem(9, False))
+                            AddTreasure(CByte(MonList(MonNo).X - 1), MonList(MonNo).Y, GenerateMonItem(9, False))
 
                             GameVars.LeoricQuest = 9
                             SoundPlay(CharVar.SoundPrefix & "\LeoricDead.wav")
@@ -305,15 +305,15 @@ Partial Public Module Monster
                         Else
                             If GameVars.LeoricQuest < 9 Then
                                 CreateMonster(1, 17, 15)    'Not quest created leoric, create a new leoric
-                                AddTreasure(MonList(B2).X, MonList(B2).Y, GenerateMonItem(MonLevel, False))
+                                AddTreasure(MonList(MonNo).X, MonList(MonNo).Y, GenerateMonItem(MonLevel, False))
                             End If
                         End If
                     ElseIf GameVars.LevelNo = 32 Then
-                        AddTreasure(MonList(B2).X, MonList(B2).Y, GenerateMonItem(MonLevel, False))
+                        AddTreasure(MonList(MonNo).X, MonList(MonNo).Y, GenerateMonItem(MonLevel, False))
                         ' Every monster in MonList is scanned, not just those in MonScrList.
                         Dim AllDead As Boolean = True
-                        For B3 As Byte = 0 To CByte(MonList.Length - 1)
-                            If MonList(B3).MonDead = False Then AllDead = False
+                        For J As Byte = 0 To CByte(MonList.Length - 1)
+                            If MonList(J).MonDead = False Then AllDead = False
                         Next
 
 
@@ -327,14 +327,14 @@ Partial Public Module Monster
                         ReDim Preserve ItemList(ItNo)
                         ItemList(ItNo).MagNo = DefaultMagicItem(ItNo)
                         GetItUnique(ItNo, 7, "")
-                        AddTreasure(MonList(B2).X, MonList(B2).Y, ItNo)
+                        AddTreasure(MonList(MonNo).X, MonList(MonNo).Y, ItNo)
 
                         GameVars.GharbadQuest = 10
                         SoundPlay(CharVar.SoundPrefix & "\Gharbad.wav")
                     ElseIf GameVars.LevelNo = 34 Then
-                        If MonList(B2).MonType = 1 Then
+                        If MonList(MonNo).MonType = 1 Then
                             'Killed Ogden
-                            AddTreasure(MonList(B2).X, MonList(B2).Y, GenerateMonItem(MonLevel, True))
+                            AddTreasure(MonList(MonNo).X, MonList(MonNo).Y, GenerateMonItem(MonLevel, True))
                             GameVars.OgdenQuest = 9
                         Else
                             If GameVars.OgdenQuest <= 3 Then
@@ -343,21 +343,21 @@ Partial Public Module Monster
                                 ReDim Preserve ItemList(ItNo)
                                 ItemList(ItNo).ItType = "Ogden's Sign"
                                 LoadItemDefaults(ItNo)
-                                AddTreasure(MonList(B2).X, MonList(B2).Y, ItNo)
+                                AddTreasure(MonList(MonNo).X, MonList(MonNo).Y, ItNo)
 
                                 ' The sign drops only once, because the quest moves to 4 and
                                 ' later kills drop normal loot.
                                 GameVars.OgdenQuest = 4
                             Else
-                                AddTreasure(MonList(B2).X, MonList(B2).Y, GenerateMonItem(MonLevel, False))
+                                AddTreasure(MonList(MonNo).X, MonList(MonNo).Y, GenerateMonItem(MonLevel, False))
                             End If
                         End If
                     ElseIf GameVars.LevelNo = 36 Then
                         'Add item to every monster killed on blind level, check all dead then create quest item
-                        AddTreasure(MonList(B2).X, MonList(B2).Y, GenerateMonItem(MonLevel, False))
+                        AddTreasure(MonList(MonNo).X, MonList(MonNo).Y, GenerateMonItem(MonLevel, False))
                         Dim AllDead As Boolean = True
-                        For B3 As Byte = 0 To CByte(MonList.Length - 1)
-                            If MonList(B3).MonDead = False Then AllDead = False
+                        For J As Byte = 0 To CByte(MonList.Length - 1)
+                            If MonList(J).MonDead = False Then AllDead = False
                         Next
 
                         If AllDead = True Then
@@ -367,14 +367,14 @@ Partial Public Module Monster
                             ItemList(ItNo).MagNo = DefaultMagicItem(ItNo)
                             GetItUnique(ItNo, 1, "Optic Amulet")
                             ItemList(ItNo).Identified = False
-                            AddTreasure(MonList(B2).X, MonList(B2).Y, ItNo)
+                            AddTreasure(MonList(MonNo).X, MonList(MonNo).Y, ItNo)
 
                             GameVars.BlindQuest = 10
 
                         End If
                     ElseIf GameVars.LevelNo = 38 Then
                         'Killed zhar, add item to monster cell
-                        AddTreasure(MonList(B2).X, MonList(B2).Y, GenerateMonItem(MonLevel, True))
+                        AddTreasure(MonList(MonNo).X, MonList(MonNo).Y, GenerateMonItem(MonLevel, True))
                         GameVars.ZharQuest = 10
                         SoundPlay(CharVar.SoundPrefix & "\Zhar.wav")
                     ElseIf GameVars.MushroomQuest = 6 Then
@@ -382,15 +382,15 @@ Partial Public Module Monster
                         ReDim Preserve ItemList(ItNo)
                         ItemList(ItNo).ItType = "Demon's Brain"
                         LoadItemDefaults(ItNo)
-                        AddTreasure(MonList(B2).X, MonList(B2).Y, ItNo)
+                        AddTreasure(MonList(MonNo).X, MonList(MonNo).Y, ItNo)
 
                         GameVars.MushroomQuest = 7
                     Else
                         'Add a random item to the killed monster
-                        If MonList(B2).MonType > 2 Then
-                            AddTreasure(MonList(B2).X, MonList(B2).Y, GenerateMonItem(MonLevel, True))
+                        If MonList(MonNo).MonType > 2 Then
+                            AddTreasure(MonList(MonNo).X, MonList(MonNo).Y, GenerateMonItem(MonLevel, True))
                         Else
-                            AddTreasure(MonList(B2).X, MonList(B2).Y, GenerateMonItem(MonLevel, False))
+                            AddTreasure(MonList(MonNo).X, MonList(MonNo).Y, GenerateMonItem(MonLevel, False))
                         End If
                     End If
 
@@ -398,20 +398,20 @@ Partial Public Module Monster
                     DrawMain(1)
 
                 End If
-            ElseIf MonList(B2).MonAction = 5 Then
+            ElseIf MonList(MonNo).MonAction = 5 Then
                 '#### monster is held #### 5
-                MonList(B2).MonActCounter -= 1
+                MonList(MonNo).MonActCounter -= 1
                 ' Adds about one timer period per pass. With MonTimer 100 and a Duration of
                 ' 3000, the monster wakes on the 31st pass, since 31 x 99 = 3069.
-                MonList(B2).MonTimerTick += MonTimer - 1
-                If MonList(B2).MonTimerTick >= Spells(ScrMagic.Hold).Duration Then      'Wake up monster
-                    MonList(B2).MonTimerTick = 0
-                    MonList(B2).MonAction = 2
+                MonList(MonNo).MonTimerTick += MonTimer - 1
+                If MonList(MonNo).MonTimerTick >= Spells(ScrMagic.Hold).Duration Then      'Wake up monster
+                    MonList(MonNo).MonTimerTick = 0
+                    MonList(MonNo).MonAction = 2
                 End If
             Else
                 '###Monster is stood still (1)
-                MonList(B2).MonActCounter = 0
-                MonList(B2).MonAction = 2   'Start walking
+                MonList(MonNo).MonActCounter = 0
+                MonList(MonNo).MonAction = 2   'Start walking
             End If
             ' Set to True once any live monster has been processed in this pass.
             MonTimerUpdate = True
@@ -442,65 +442,65 @@ MDone:
             Exit Function
         End If
 
-        Dim B1 As Byte, B2 As SByte
+        Dim I As Byte, MonNo As SByte
 
-        For B1 = 0 To MonScrList.Count - 1
-            If B1 > MonScrList.Count - 1 Then Exit For
-            B2 = MonScrList(B1).MonNo
+        For I = 0 To MonScrList.Count - 1
+            If I > MonScrList.Count - 1 Then Exit For
+            MonNo = MonScrList(I).MonNo
 
-            If B2 = -1 Then                                     'Exit loop if end of list
+            If MonNo = -1 Then                                     'Exit loop if end of list
                 Exit For
             End If
 
-            If MonList(B2).MonDead = True Then Continue For
+            If MonList(MonNo).MonDead = True Then Continue For
 
 
             'These actions occur to all town characters
-            MonList(B2).MonActCounter += 1 'Increment monster counter
+            MonList(MonNo).MonActCounter += 1 'Increment monster counter
             ' The MonList index identifies each town character, so MonNumType values must
             ' match their slots.
-            Select Case B2
+            Select Case MonNo
 
                 Case MonNumType.Fallen
                     ' Thresholds divide by FrameSkip without rounding, so 15/2 is 7.5 and the
                     ' counter wraps at 8.
-                    If MonList(B2).MonActCounter >= 15 / My.Forms.Diablo.FrameSkip Then
-                        MonList(B2).MonActCounter = 0
+                    If MonList(MonNo).MonActCounter >= 15 / My.Forms.Diablo.FrameSkip Then
+                        MonList(MonNo).MonActCounter = 0
                     End If
                 Case MonNumType.Cain
                     ' Cain's loop restarts at frame 16, not 0. With FrameSkip 2 the counter
                     ' runs up to 17, then drops back to 8.
-                    If MonList(B2).MonActCounter >= 33 / My.Forms.Diablo.FrameSkip Then
-                        MonList(B2).MonActCounter = CInt(16 / My.Forms.Diablo.FrameSkip)
+                    If MonList(MonNo).MonActCounter >= 33 / My.Forms.Diablo.FrameSkip Then
+                        MonList(MonNo).MonActCounter = CInt(16 / My.Forms.Diablo.FrameSkip)
                     End If
                 Case MonNumType.Gillian
-                    If MonList(B2).MonActCounter >= 15 / My.Forms.Diablo.FrameSkip Then
-                        MonList(B2).MonActCounter = 0
+                    If MonList(MonNo).MonActCounter >= 15 / My.Forms.Diablo.FrameSkip Then
+                        MonList(MonNo).MonActCounter = 0
                     End If
                 Case MonNumType.Pepin
-                    If MonList(B2).MonActCounter >= 24 / My.Forms.Diablo.FrameSkip Then
-                        MonList(B2).MonActCounter = 0
+                    If MonList(MonNo).MonActCounter >= 24 / My.Forms.Diablo.FrameSkip Then
+                        MonList(MonNo).MonActCounter = 0
                     End If
                 Case MonNumType.Griswold
-                    If MonList(B2).MonActCounter >= 19 / My.Forms.Diablo.FrameSkip Then
-                        MonList(B2).MonActCounter = 0
+                    If MonList(MonNo).MonActCounter >= 19 / My.Forms.Diablo.FrameSkip Then
+                        MonList(MonNo).MonActCounter = 0
                     End If
                 Case MonNumType.Ogden
                     ' Ogden and Lester also loop back to frame 20 rather than 0.
-                    If MonList(B2).MonActCounter >= 37 / My.Forms.Diablo.FrameSkip Then
-                        MonList(B2).MonActCounter = CInt(20 / My.Forms.Diablo.FrameSkip)
+                    If MonList(MonNo).MonActCounter >= 37 / My.Forms.Diablo.FrameSkip Then
+                        MonList(MonNo).MonActCounter = CInt(20 / My.Forms.Diablo.FrameSkip)
                     End If
                 Case MonNumType.Adria
-                    If MonList(B2).MonActCounter >= 19 / My.Forms.Diablo.FrameSkip Then
-                        MonList(B2).MonActCounter = 0
+                    If MonList(MonNo).MonActCounter >= 19 / My.Forms.Diablo.FrameSkip Then
+                        MonList(MonNo).MonActCounter = 0
                     End If
                 Case MonNumType.Lester
-                    If MonList(B2).MonActCounter >= 39 / My.Forms.Diablo.FrameSkip Then
-                        MonList(B2).MonActCounter = CInt(20 / My.Forms.Diablo.FrameSkip)
+                    If MonList(MonNo).MonActCounter >= 39 / My.Forms.Diablo.FrameSkip Then
+                        MonList(MonNo).MonActCounter = CInt(20 / My.Forms.Diablo.FrameSkip)
                     End If
                 Case MonNumType.Isaac 'Stand still
-                    If MonList(B2).MonActCounter >= 7 / My.Forms.Diablo.FrameSkip Then
-                        MonList(B2).MonActCounter = 0
+                    If MonList(MonNo).MonActCounter >= 7 / My.Forms.Diablo.FrameSkip Then
+                        MonList(MonNo).MonActCounter = 0
                     End If
             End Select
             TownTimerUpdate = True
