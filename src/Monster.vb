@@ -62,7 +62,7 @@ Partial Public Module Monster
 
     ''' <summary>
     ''' Each monster in MonScrList moves through its action states: 1 idle, 2 walking, 3
-    ''' attacking, 4 dying, 5 held, 6 waiting before range is checked again.
+    ''' attacking, 4 dying, 5 held, 6 recovering from a hit before range is checked again.
     ''' </summary>
     Public Function MonTimerUpdate() As Boolean
 
